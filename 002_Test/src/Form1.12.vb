@@ -68,8 +68,8 @@ Partial Public Class Form1
         ' For Each over the single RawMaterial element walks its child entries. Each named
         ' grandchild is summed across all entries. Name includes the namespace prefix, so
         ' strITRForm must equal the prefix used in the file, and nsmgr must map it for the XPath.
-        For Each node11 As Xml.XmlNode In xmlDoc.SelectSingleNode("//" & strITRForm & "PARTA_QD/" & strITRForm & "ManfactrConcern/" & strITRForm & "RawMaterial", nsmgr)
-            For Each node11c1 As Xml.XmlNode In node11
+        For Each node11 As System.Xml.XmlNode In xmlDoc.SelectSingleNode("//" & strITRForm & "PARTA_QD/" & strITRForm & "ManfactrConcern/" & strITRForm & "RawMaterial", nsmgr)
+            For Each node11c1 As System.Xml.XmlNode In node11
                 If node11c1.Name = strITRForm & "PurchaseQty" Then
                     ' Val reads only the leading number and ignores culture, so "12.5" gives 12.5,
                     ' "12.5kg" gives 12.5, and empty or non-numeric text adds 0.
@@ -138,8 +138,8 @@ Partial Public Class Form1
 
         ' The by-product entries are summed the same way, and the results go into the rows
         ' starting at y = 685.
-        For Each node11 As Xml.XmlNode In xmlDoc.SelectSingleNode("//" & strITRForm & "PARTA_QD/" & strITRForm & "ManfactrConcern/" & strITRForm & "FinishrByProd", nsmgr)
-            For Each node11c1 As Xml.XmlNode In node11
+        For Each node11 As System.Xml.XmlNode In xmlDoc.SelectSingleNode("//" & strITRForm & "PARTA_QD/" & strITRForm & "ManfactrConcern/" & strITRForm & "FinishrByProd", nsmgr)
+            For Each node11c1 As System.Xml.XmlNode In node11
                 If node11c1.Name = strITRForm & "OpeningStock" Then
                     StocklessProd = StocklessProd + Val(node11c1.InnerText)
                 End If

@@ -464,9 +464,9 @@ Partial Public Class Form1
             ' Capturing form from input pdf and adding it to output pdf...
             Dim form As PRAcroForm = reader.AcroForm
 
-            ' AddDocument runs only when the source has an AcroForm.
+            ' CopyAcroForm runs only when the source has an AcroForm.
             If Not form Is Nothing Then
-                writer.AddDocument(reader)
+                writer.CopyAcroForm(reader)
             End If
 
             ' Each reader is closed after its pages are copied, before the next file is opened.

@@ -1,0 +1,63 @@
+''' <summary>
+''' Runs a built program of the suite as a user does: a copy of its output folder, its exe under
+''' mono on the display, with MONO_IOMAP=all.
+''' </summary>
+Public Module Program
+    Public ReadOnly Root As String = FindRoot()
+
+    Private Function FindRoot() As String
+        Dim dir = AppDomain.CurrentDomain.BaseDirectory
+        While Not File.Exists(Path.Combine(dir, "README.md"))
+            dir = Path.GetDirectoryName(dir.TrimEnd("/"c))
+        End While
+        Return dir
+    End Function
+
+    ''' <summary>Copies part/src/bin/Debug/net48 into a new folder and returns its path.</summary>
+    Public Function CopyOutput(part As String) As String
+        Dim source = Path.Combine(Root, part, "src", "bin", "Debug", "net48")
+        Dim target = Path.Combine(Path.GetTempPath(), "suite-" & Guid.NewGuid().ToString("N"))
+        For Each f In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
+            Dim dest = Path.Combine(target, f.Substring(source.Length + 1))
+            Directory.CreateDirectory(Path.GetDirectoryName(dest))
+            File.Copy(f, dest)
+        Next
+        Return target
+    End Function
+
+    ''' <summary>Runs exe with args and waits; returns the exit code and what it printed.</summary>
+    Public Function Run(exe As String, args As String, Optional seconds As Integer = 120,
+                        Optional env As Dictionary(Of String, String) = Nothing) As (Code As Integer, Output As String)
+        Dim info As New ProcessStartInfo("mono", """" & exe & """ " & args) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True,
+            .WorkingDirectory = Path.GetDirectoryName(exe)}
+        info.EnvironmentVariables("MONO_IOMAP") = "all"
+        If env IsNot Nothing Then
+            For Each pair In env
+                info.EnvironmentVariables(pair.Key) = pair.Value
+            Next
+        End If
+        Using p = Process.Start(info)
+            Dim err = p.StandardError.ReadToEndAsync()
+            Dim out = p.StandardOutput.ReadToEnd()
+            If Not p.WaitForExit(seconds * 1000) Then
+                p.Kill()
+                Throw New TimeoutException(exe & " " & args & " did not end: " & out)
+            End If
+            Return (p.ExitCode, out & err.Result)
+        End Using
+    End Function
+
+    ''' <summary>The text of a PDF's page range, as pdftotext gives it.</summary>
+    Public Function PdfText(pdf As String, Optional first As Integer = 1, Optional last As Integer = 1,
+                            Optional password As String = Nothing) As String
+        Dim info As New ProcessStartInfo("pdftotext", If(password Is Nothing, "", "-upw " & password & " ") &
+            "-f " & first & " -l " & last & " """ & pdf & """ -") With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Using p = Process.Start(info)
+            Dim out = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return If(p.ExitCode = 0, out, Nothing)
+        End Using
+    End Function
+End Module
