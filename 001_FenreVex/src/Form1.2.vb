@@ -6,8 +6,8 @@ Imports System.Net.Mail
 Imports System.Globalization
 Imports smtpop
 Imports System.ComponentModel
-Imports System.Data.OleDb
-Imports System.Data.OleDb.OleDbDataAdapter
+Imports OleDb
+Imports OleDb.OleDbDataAdapter
 Imports Microsoft.Office.Interop.Outlook
 Imports Outlook = Microsoft.Office.Interop.Outlook
 Imports System.Security.Cryptography

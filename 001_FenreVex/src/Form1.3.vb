@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.IO.File
 Imports System.Data
 Imports System.Data.SqlClient
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.Net.Mail
 Imports System.IO.Directory
 Imports iTextSharp.text.pdf

@@ -7,7 +7,7 @@ Imports ADODB
 Imports CDO
 Imports System.Net.Mail
 Imports System.Data
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.IO
 Imports OpenPop
 Imports SmtPop

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Security.Permissions
 Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Interop.Outlook
-Imports System.Data.OleDb
+Imports OleDb
 Imports iTextSharp.text
 Imports iTextSharp.text.pdf
 Imports iTextSharp.text.html

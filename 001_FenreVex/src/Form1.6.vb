@@ -1,4 +1,4 @@
-Imports System.Data.OleDb
+Imports OleDb
 Imports Microsoft.Office
 Imports Microsoft.Office.Interop
 Imports System.IO
@@ -1049,11 +1049,4 @@ Partial Public Class Form1
 L1:
     End Sub
 
-    Private Shared Function ToFileNamePart(ByVal value As String) As String
-        If value Is Nothing Then Return value
-        For Each c As Char In Path.GetInvalidFileNameChars()
-            value = value.Replace(c, "_"c)
-        Next
-        Return value
-    End Function
 End Class

@@ -1,4 +1,4 @@
-Imports System.Data.OleDb
+Imports OleDb
 Imports System.Net.Mail
 Imports InterProcessCommunication
 Imports syscrow.MailLibrary
