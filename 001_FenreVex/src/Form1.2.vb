@@ -179,4 +179,19 @@ Err_trap:
         CheckMail2()
 
     End Sub
+    ''' <summary>
+    ''' Files an Outlook mail as the IMAP reader files its mail: it is saved as Test.eml, loaded
+    ''' into a CDO message and handed to the same filing step, then the file is deleted.
+    ''' </summary>
+    Private Sub CheckIntimationAndAcknowledgement(ByVal mail As Outlook.MailItem)
+        Dim mess As New CDO.MessageClass
+        Dim MStream As ADODB.Stream
+        mail.SaveAs(DBPath & "Document Manager\Test.eml", Outlook.OlSaveAsType.olMHTML)
+        MStream = mess.GetStream
+        MStream.Type = ADODB.StreamTypeEnum.adTypeText
+        MStream.LoadFromFile(DBPath & "Document Manager\Test.eml")
+        MStream.Flush()
+        CheckIntimationAndAcknowledgementPop3SSLIMAP(mess, mail.Body)
+        System.IO.File.Delete(DBPath & "Document Manager\Test.eml")
+    End Sub
 End Class

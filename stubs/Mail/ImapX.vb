@@ -1,0 +1,277 @@
+' Stands in for ImapX (IMAP client: folders, search, messages saved as .eml), handing the work on
+' to MailKit's ImapClient and MimeKit.
+Imports System.Runtime.CompilerServices
+Imports MailKit
+Imports MailKit.Search
+Imports MailKit.Security
+Imports ImapX.Extensions
+
+Namespace ImapX
+
+    ''' <summary>An IMAP connection.</summary>
+    Public Class ImapClient
+
+        Private ReadOnly host As String
+        Private ReadOnly port As Integer
+        Private ReadOnly useSsl As Boolean
+        Private ReadOnly client As New MailKit.Net.Imap.ImapClient()
+        Private topFolders As FolderCollection
+
+        ''' <summary>useSsl means TLS from the start (IMAPS, port 993).</summary>
+        Public Sub New(ByVal host As String, ByVal port As Integer, ByVal useSsl As Boolean)
+            Me.host = host
+            Me.port = port
+            Me.useSsl = useSsl
+        End Sub
+
+        ''' <summary>Connects; False when the server cannot be reached or the TLS handshake fails.</summary>
+        Public Function Connection() As Boolean
+            Try
+                client.Connect(host, port, If(useSsl, SecureSocketOptions.SslOnConnect, SecureSocketOptions.None))
+                Return True
+            Catch ex As Exception
+                Return False
+            End Try
+        End Function
+
+        ''' <summary>Logs in; False when the server refuses the user or password.</summary>
+        Public Function LogIn(ByVal userName As String, ByVal password As String) As Boolean
+            Try
+                client.Authenticate(userName, password)
+                Return True
+            Catch ex As Exception
+                Return False
+            End Try
+        End Function
+
+        ''' <summary>The top-level folders of the mailbox (INBOX among them).</summary>
+        Public ReadOnly Property Folders As FolderCollection
+            Get
+                If topFolders Is Nothing Then
+                    Dim root = client.GetFolder(client.PersonalNamespaces(0))
+                    topFolders = New FolderCollection(root.GetSubfolders(False).Select(Function(f) New Folder(f)).ToList())
+                End If
+                Return topFolders
+            End Get
+        End Property
+
+        ''' <summary>Ends the session (LOGOUT) and closes the connection.</summary>
+        Public Sub LogOut()
+            If client.IsConnected Then client.Disconnect(True)
+        End Sub
+
+        ''' <summary>Closes the connection if it is still open.</summary>
+        Public Sub Disconnect()
+            If client.IsConnected Then client.Disconnect(False)
+        End Sub
+
+    End Class
+
+    ''' <summary>Folders by position (from 0) or by name.</summary>
+    Public Class FolderCollection
+
+        Private ReadOnly items As List(Of Folder)
+
+        Friend Sub New(ByVal items As List(Of Folder))
+            Me.items = items
+        End Sub
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return items.Count
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(ByVal index As Integer) As Folder
+            Get
+                Return items(index)
+            End Get
+        End Property
+
+        ''' <summary>The folder with this name; Nothing when there is none.</summary>
+        Default Public ReadOnly Property Item(ByVal name As String) As Folder
+            Get
+                Return items.FirstOrDefault(Function(f) f.Name = name)
+            End Get
+        End Property
+
+    End Class
+
+    ''' <summary>One mail folder.</summary>
+    Public Class Folder
+
+        Private ReadOnly mailFolder As IMailFolder
+
+        Friend Sub New(ByVal mailFolder As IMailFolder)
+            Me.mailFolder = mailFolder
+        End Sub
+
+        Public ReadOnly Property Name As String
+            Get
+                Return mailFolder.Name
+            End Get
+        End Property
+
+        ''' <summary>The messages that meet an IMAP search text such as "From &lt;a@b.c&gt;", oldest
+        ''' first. With makeProcessed each one is downloaded at once (see Message.Process).</summary>
+        Public Function Search(ByVal query As String, ByVal makeProcessed As Boolean) As MessageCollection
+            Dim found = New MessageCollection(OpenFolder(mailFolder).Search(query.ToSearchQuery()).Select(Function(uid) New Message(mailFolder, uid)).ToList())
+            If makeProcessed Then
+                For i = 0 To found.Count - 1
+                    found(i).Process()
+                Next
+            End If
+            Return found
+        End Function
+
+        ''' <summary>Selects the folder read-only unless it is open already (one at a time in IMAP).</summary>
+        Friend Shared Function OpenFolder(ByVal mailFolder As IMailFolder) As IMailFolder
+            If Not mailFolder.IsOpen Then mailFolder.Open(FolderAccess.ReadOnly)
+            Return mailFolder
+        End Function
+
+    End Class
+
+    ''' <summary>Messages found by a search, by position from 0.</summary>
+    Public Class MessageCollection
+
+        Private ReadOnly items As List(Of Message)
+
+        Friend Sub New(ByVal items As List(Of Message))
+            Me.items = items
+        End Sub
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return items.Count
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(ByVal index As Integer) As Message
+            Get
+                Return items(index)
+            End Get
+        End Property
+
+    End Class
+
+    ''' <summary>One message on the server; Process downloads it.</summary>
+    Public Class Message
+
+        Private ReadOnly mailFolder As IMailFolder
+        Private ReadOnly uid As UniqueId
+        Private mime As MimeKit.MimeMessage
+
+        Friend Sub New(ByVal mailFolder As IMailFolder, ByVal uid As UniqueId)
+            Me.mailFolder = mailFolder
+            Me.uid = uid
+        End Sub
+
+        ''' <summary>Downloads the whole message.</summary>
+        Public Sub Process()
+            mime = Folder.OpenFolder(mailFolder).GetMessage(uid)
+        End Sub
+
+        ''' <summary>Writes the message to folderPath + fileName + ".eml" (overwriting).</summary>
+        Public Sub SaveAsEmlToFile(ByVal folderPath As String, ByVal fileName As String)
+            If mime Is Nothing Then Process()
+            If folderPath <> "" AndAlso Not folderPath.EndsWith("\") AndAlso Not folderPath.EndsWith("/") Then
+                folderPath &= Path.DirectorySeparatorChar
+            End If
+            mime.WriteTo(folderPath & fileName & ".eml")
+        End Sub
+
+        ''' <summary>The plain-text body ("" when there is none).</summary>
+        Public ReadOnly Property TextBody As MessageContent
+            Get
+                If mime Is Nothing Then Process()
+                Return New MessageContent(If(mime.TextBody, ""))
+            End Get
+        End Property
+
+    End Class
+
+    ''' <summary>A body text of a message.</summary>
+    Public Class MessageContent
+        Friend Sub New(ByVal textData As String)
+            Me.TextData = textData
+        End Sub
+        Public ReadOnly Property TextData As String
+    End Class
+
+End Namespace
+
+Namespace ImapX.Extensions
+
+    ''' <summary>Reads the IMAP search text the callers write into a MailKit query.</summary>
+    Public Module SearchText
+
+        ''' <summary>Turns IMAP SEARCH criteria, e.g. "From &lt;a@b.c&gt;" or
+        ''' "FROM a@b.c SUBJECT ""ITR-V"" SINCE 1-Apr-2024", into a query; the criteria are all
+        ''' required (AND). Keys: ALL, SEEN, UNSEEN, FROM, TO, CC, SUBJECT, BODY, TEXT, SINCE,
+        ''' BEFORE, ON. An address in angle brackets is searched as written, brackets included.</summary>
+        <Extension()>
+        Public Function ToSearchQuery(ByVal criteria As String) As SearchQuery
+            Dim words = Tokens(criteria)
+            Dim query As SearchQuery = SearchQuery.All
+            Dim i = 0
+            While i < words.Count
+                Dim key = words(i).ToUpperInvariant()
+                Dim term As SearchQuery
+                Select Case key
+                    Case "ALL" : term = SearchQuery.All
+                    Case "SEEN" : term = SearchQuery.Seen
+                    Case "UNSEEN" : term = SearchQuery.NotSeen
+                    Case Else
+                        If i + 1 >= words.Count Then Throw New FormatException("IMAP search key " & key & " lacks its value: " & criteria)
+                        i += 1
+                        Dim value = words(i)
+                        Select Case key
+                            Case "FROM" : term = SearchQuery.FromContains(value)
+                            Case "TO" : term = SearchQuery.ToContains(value)
+                            Case "CC" : term = SearchQuery.CcContains(value)
+                            Case "SUBJECT" : term = SearchQuery.SubjectContains(value)
+                            Case "BODY" : term = SearchQuery.BodyContains(value)
+                            Case "TEXT" : term = SearchQuery.MessageContains(value)
+                            Case "SINCE" : term = SearchQuery.DeliveredAfter(ImapDate(value))
+                            Case "BEFORE" : term = SearchQuery.DeliveredBefore(ImapDate(value))
+                            Case "ON" : term = SearchQuery.DeliveredOn(ImapDate(value))
+                            Case Else : Throw New NotSupportedException("IMAP search key " & key & " is not supported: " & criteria)
+                        End Select
+                End Select
+                query = If(query Is SearchQuery.All, term, query.And(term))
+                i += 1
+            End While
+            Return query
+        End Function
+
+        ' Words split at spaces; a "quoted string" is one word without its quotes.
+        Private Function Tokens(ByVal criteria As String) As List(Of String)
+            Dim words As New List(Of String)
+            Dim i = 0
+            While i < criteria.Length
+                If criteria(i) = " "c Then
+                    i += 1
+                ElseIf criteria(i) = """"c Then
+                    Dim close = criteria.IndexOf(""""c, i + 1)
+                    If close < 0 Then close = criteria.Length
+                    words.Add(criteria.Substring(i + 1, close - i - 1))
+                    i = close + 1
+                Else
+                    Dim space = criteria.IndexOf(" "c, i)
+                    If space < 0 Then space = criteria.Length
+                    words.Add(criteria.Substring(i, space - i))
+                    i = space
+                End If
+            End While
+            Return words
+        End Function
+
+        ' IMAP dates look like 1-Apr-2024.
+        Private Function ImapDate(ByVal text As String) As Date
+            Return Date.ParseExact(text, {"d-MMM-yyyy", "dd-MMM-yyyy"}, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None)
+        End Function
+
+    End Module
+
+End Namespace
