@@ -60,4 +60,38 @@ Public Module Program
             Return If(p.ExitCode = 0, out, Nothing)
         End Using
     End Function
+
+    ''' <summary>Runs a command-line tool and returns what it printed.</summary>
+    Public Function Tool(name As String, args As String, Optional env As Dictionary(Of String, String) = Nothing) As String
+        Dim info As New ProcessStartInfo(name, args) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        If env IsNot Nothing Then
+            For Each pair In env
+                info.EnvironmentVariables(pair.Key) = pair.Value
+            Next
+        End If
+        Using p = Process.Start(info)
+            Dim err = p.StandardError.ReadToEndAsync()
+            Dim out = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return out
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' A new client database made by stubs/setup, its registry values under a home of its own;
+    ''' returns that HOME (for the program's environment) and the database file.
+    ''' </summary>
+    Public Function NewDatabase() As (Home As String, Db As String)
+        Dim home = Path.Combine(Path.GetTempPath(), "suite-home-" & Guid.NewGuid().ToString("N"))
+        Tool(Path.Combine(Root, "stubs", "setup"), """" & Path.Combine(home, "db") & """",
+             New Dictionary(Of String, String) From {{"HOME", home}})
+        Return (home, Path.Combine(home, "db", "Assessee.mdb"))
+    End Function
+
+    ''' <summary>Runs SQL on the database with the sqlite3 CLI; returns its output lines.</summary>
+    Public Function Sql(db As String, statement As String) As String()
+        Return Tool("sqlite3", """" & db & """ """ & statement.Replace("""", "\""") & """").
+            Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
 End Module

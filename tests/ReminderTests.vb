@@ -1,0 +1,150 @@
+''' <summary>
+''' 003_TPReminder: the reminder grid as a user sees it (a screenshot read by tesseract) and
+''' drives it (xdotool) on the display, over a database of three clients.
+''' </summary>
+Public Class ReminderTests
+    Implements IDisposable
+
+    Private ReadOnly T As Integer = Date.Today.Day
+    Private ReadOnly Db As (Home As String, Db As String) = NewDatabase()
+    Private Program As Process
+    Private X, Y, ScaleX, ScaleY As Double
+
+    Public Sub New()
+        Sql(Db.Db, "INSERT INTO AssesseeInfo (AssesseeNo, PAN, Assessee_Name) VALUES (101, 'ABCDE1234F', 'Alpha Traders'), (102, 'BCDEF2345G', 'Beta Textiles'), (103, 'CDEFG3456H', 'Gamma Sons')")
+    End Sub
+
+    ''' <summary>A reminder for client 102 on a January day (Nothing: no date), shown that many days before.</summary>
+    Private Sub Remind(message As String, day As Integer?, before As Integer)
+        If day < 1 OrElse day > 31 Then Return   ' no such day in January: the case is left out
+        Sql(Db.Db, "INSERT INTO ReminderDetails (AssesseeNo, AssesseeName, ReminderMessage, ReminderDate, DaysBeforToRemind) VALUES (102, 'Beta Textiles', '" &
+            message & "', " & If(day Is Nothing, "NULL", "'2030-01-" & day.Value.ToString("00") & "'") & ", " & before & ")")
+    End Sub
+
+    ''' <summary>Starts TPReminder.exe and waits for its window.</summary>
+    Private Sub Start(arg As String)
+        Dim dir = CopyOutput("003_TPReminder")
+        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(dir, "TPReminder.exe") & """ " & arg) With {.UseShellExecute = False}
+        info.EnvironmentVariables("HOME") = Db.Home
+        info.EnvironmentVariables("MONO_IOMAP") = "all"
+        Program = Process.Start(info)
+        Dim window = WaitWindow("GalreRen Reminder")
+        Dim geometry = Tool("xdotool", "getwindowgeometry --shell " & window).Split(vbLf).
+            Where(Function(l) l.Contains("=")).ToDictionary(Function(l) l.Split("="c)(0), Function(l) CDbl(l.Split("="c)(1)))
+        X = geometry("X") : Y = geometry("Y")
+        ScaleX = geometry("WIDTH") / 837 : ScaleY = geometry("HEIGHT") / 480   ' the designer's client size
+        Threading.Thread.Sleep(1500)
+    End Sub
+
+    ''' <summary>Waits for a window of that title and returns its id.</summary>
+    Private Function WaitWindow(title As String) As String
+        Return Tool("timeout", "60 xdotool search --sync --name ""^" & title & "$""").Split(vbLf)(0)
+    End Function
+
+    ''' <summary>Clicks a point of the form, in the designer's coordinates.</summary>
+    Private Sub Click(formX As Integer, formY As Integer)
+        Tool("xdotool", "mousemove --sync " & CInt(X + formX * ScaleX) & " " & CInt(Y + formY * ScaleY) & " click 1")
+        Threading.Thread.Sleep(500)
+    End Sub
+
+    ''' <summary>Clicks a grid cell: its header row and rows are drawn 33 and 22 pixels high.</summary>
+    Private Sub ClickCell(row As Integer, offset As Integer)
+        Dim gridX = X + 2 * ScaleX, gridY = Y + 41 * ScaleY
+        Tool("xdotool", "mousemove --sync " & CInt(gridX + 43 + offset) & " " & CInt(gridY + 33 + 22 * row + 11) & " click 1")
+        Threading.Thread.Sleep(500)
+    End Sub
+
+    Private Sub Keys(keys As String)
+        Tool("xdotool", "key --delay 100 " & keys)
+        Threading.Thread.Sleep(500)
+    End Sub
+
+    ''' <summary>What the screen shows, as tesseract reads it.</summary>
+    Private Function Screen(Optional window As String = "root") As String
+        Dim png = Path.Combine(Db.Home, "screen.png")
+        Tool("import", "-window " & window & " -resize 200% """ & png & """")
+        Return Tool("tesseract", """" & png & """ -")
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Program IsNot Nothing AndAlso Not Program.HasExited Then Program.Kill()
+    End Sub
+
+    <Fact>
+    Public Sub ReminderViewShowsTodaysRemindersOnlyAndReadOnly()
+        Remind("Pay advance tax", T, 0)
+        Remind("Call the bank", Nothing, 2)
+        Remind("Renew licence", T Mod 28 + 1, 0)
+        Start("0")
+        Dim shown = Screen()
+        Assert.Contains("Pay advance tax", shown)
+        Assert.Contains("Call the bank", shown)
+        Assert.DoesNotContain("Renew licence", shown)
+        Assert.Contains("Message", shown)
+        Assert.DoesNotContain("befor days", shown)
+        Assert.DoesNotContain("2030", shown)
+        ClickCell(0, 320)
+        Keys("F2 X Y Z Return")
+        Assert.DoesNotContain("XYZ", Screen())
+    End Sub
+
+    <Fact>
+    Public Sub DueDayRuleHoldsAtItsEdges()
+        Remind("Upper edge", T, 3)
+        Remind("Already past", T - 1, 3)
+        Remind("Lower edge", T + 3, 3)
+        Remind("Not yet due", T + 4, 3)
+        Start("0")
+        Dim shown = Screen()
+        Assert.Contains("Upper edge", shown)
+        Assert.DoesNotContain("Already past", shown)
+        If T + 3 <= 31 Then Assert.Contains("Lower edge", shown)
+        Assert.DoesNotContain("Not yet due", shown)
+    End Sub
+
+    <Fact>
+    Public Sub DetailsSaveInsertsPickedClientAndUpdatesChangedRow()
+        Remind("Pay advance tax", T, 0)
+        Start("1")
+        Assert.Contains("Message to Disply", Screen())
+        ClickCell(1, 150)               ' the new row's client name: a list of the clients
+        Keys("alt+Down Down Down Down Return")
+        ClickCell(1, 450)
+        Tool("xdotool", "type --delay 50 ""Renew licence""")
+        Keys("Return")
+        ClickCell(0, 450)
+        Keys("ctrl+a BackSpace")
+        Tool("xdotool", "type --delay 50 ""Pay tax now""")
+        Keys("Return")
+        Click(140, 21)                  ' Save Details
+        Assert.Contains("Saved", Screen(WaitWindow("TPReminder")))
+        Keys("Return")
+        Assert.Equal({"1|102|Beta Textiles|Pay tax now", "2|103|Gamma Sons|Renew licence"},
+                     Sql(Db.Db, "SELECT ReminderID, AssesseeNo, AssesseeName, ReminderMessage FROM ReminderDetails ORDER BY ReminderID"))
+    End Sub
+
+    <Fact>
+    Public Sub ViewAllShowsEveryReminder()
+        Remind("Pay advance tax", T, 0)
+        Remind("Renew licence", T Mod 28 + 1, 0)
+        Start("1")
+        Assert.DoesNotContain("Renew licence", Screen())
+        Click(45, 21)                   ' View All
+        Dim shown = Screen()
+        Assert.Contains("Pay advance tax", shown)
+        Assert.Contains("Renew licence", shown)
+    End Sub
+
+    <Fact>
+    Public Sub CloseEndsTheProgram()
+        Start("1")
+        Click(234, 21)                  ' Close
+        Assert.True(Program.WaitForExit(20000))
+    End Sub
+
+    <Fact>
+    Public Sub AnotherArgumentAsksForTheParameter()
+        Start("7")
+        Assert.Contains("Require Parameter", Screen(WaitWindow("TPReminder")))
+    End Sub
+End Class
