@@ -186,6 +186,7 @@ Err_trap:
     Private Sub CheckIntimationAndAcknowledgement(ByVal mail As Outlook.MailItem)
         Dim mess As New CDO.MessageClass
         Dim MStream As ADODB.Stream
+        System.IO.Directory.CreateDirectory(DBPath & "Document Manager")
         mail.SaveAs(DBPath & "Document Manager\Test.eml", Outlook.OlSaveAsType.olMHTML)
         MStream = mess.GetStream
         MStream.Type = ADODB.StreamTypeEnum.adTypeText

@@ -657,7 +657,7 @@ Partial Public Class Form1
                     PAN = Replace(Replace(PANExplit(2).ToUpper, "XXX", "%"), "X", "%")
 
                     'retrival of AY
-                    DOB = msg.MessagePart.Body
+                    DOB = Body
                     AY = DOB.ToString.Substring(DOB.ToString.IndexOf("has been") - 5, 4)
 
                     ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
@@ -773,7 +773,7 @@ Partial Public Class Form1
 
                     Else
                         AssesseeNoNew = -1
-                        PANNumber = PANExplit(12)
+                        PANNumber = PANExplit(2)
                         DateOfBirth = ""
                         AssessName = "Unknown - Not Present In Master"
                         If AY <> "" Then

@@ -199,7 +199,7 @@ Partial Public Class Form1
                     objReader.Close()
                     objCmd1 = Nothing
                 End If
-            ElseIf (Microsoft.VisualBasic.Left(msg.Subject.ToUpper.Replace("FW:", "").Trim, txtIntimation.Text.Trim.Length) = txtIntimation.Text.Trim.ToUpper Or Microsoft.VisualBasic.Left(msg.Subject.ToUpper.Replace("FWD:", "").Trim, txtIntimation.Text.Trim.Length) = txtIntimation.Text.Trim.ToUpper) And msg.Subject.Contains("143") Then
+            ElseIf (Microsoft.VisualBasic.Left(msg.Subject.ToUpper.Replace("FW:", "").Trim, txtIntimation.Text.Trim.Length) = txtIntimation.Text.Trim.ToUpper Or Microsoft.VisualBasic.Left(msg.Subject.ToUpper.Replace("FWD:", "").Trim, txtIntimation.Text.Trim.Length) = txtIntimation.Text.Trim.ToUpper) And msg.Subject.Contains("245") Then
                 email_sub = msg.Subject.ToString.Replace("FW:", "").Trim()
                 email_sub = email_sub.Replace("Fw:", "").Trim()
                 email_sub = email_sub.Replace("FWD:", "").Trim()

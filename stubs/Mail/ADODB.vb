@@ -4,7 +4,6 @@
 Namespace ADODB
 
     Public Enum StreamTypeEnum
-        adTypeBinary = 1
         adTypeText = 2
     End Enum
 
@@ -13,9 +12,6 @@ Namespace ADODB
 
         Private data As Byte() = New Byte() {}
         Private ReadOnly onFlush As Action(Of Byte())
-
-        Public Sub New()
-        End Sub
 
         Friend Sub New(ByVal onFlush As Action(Of Byte()))
             Me.onFlush = onFlush

@@ -206,70 +206,15 @@ Namespace ImapX.Extensions
     ''' <summary>Reads the IMAP search text the callers write into a MailKit query.</summary>
     Public Module SearchText
 
-        ''' <summary>Turns IMAP SEARCH criteria, e.g. "From &lt;a@b.c&gt;" or
-        ''' "FROM a@b.c SUBJECT ""ITR-V"" SINCE 1-Apr-2024", into a query; the criteria are all
-        ''' required (AND). Keys: ALL, SEEN, UNSEEN, FROM, TO, CC, SUBJECT, BODY, TEXT, SINCE,
-        ''' BEFORE, ON. An address in angle brackets is searched as written, brackets included.</summary>
+        ''' <summary>Turns the criteria the callers write, FROM and a sender ("From &lt;a@b.c&gt;"),
+        ''' into a query. The sender is searched as written, angle brackets included.</summary>
         <Extension()>
         Public Function ToSearchQuery(ByVal criteria As String) As SearchQuery
-            Dim words = Tokens(criteria)
-            Dim query As SearchQuery = SearchQuery.All
-            Dim i = 0
-            While i < words.Count
-                Dim key = words(i).ToUpperInvariant()
-                Dim term As SearchQuery
-                Select Case key
-                    Case "ALL" : term = SearchQuery.All
-                    Case "SEEN" : term = SearchQuery.Seen
-                    Case "UNSEEN" : term = SearchQuery.NotSeen
-                    Case Else
-                        If i + 1 >= words.Count Then Throw New FormatException("IMAP search key " & key & " lacks its value: " & criteria)
-                        i += 1
-                        Dim value = words(i)
-                        Select Case key
-                            Case "FROM" : term = SearchQuery.FromContains(value)
-                            Case "TO" : term = SearchQuery.ToContains(value)
-                            Case "CC" : term = SearchQuery.CcContains(value)
-                            Case "SUBJECT" : term = SearchQuery.SubjectContains(value)
-                            Case "BODY" : term = SearchQuery.BodyContains(value)
-                            Case "TEXT" : term = SearchQuery.MessageContains(value)
-                            Case "SINCE" : term = SearchQuery.DeliveredAfter(ImapDate(value))
-                            Case "BEFORE" : term = SearchQuery.DeliveredBefore(ImapDate(value))
-                            Case "ON" : term = SearchQuery.DeliveredOn(ImapDate(value))
-                            Case Else : Throw New NotSupportedException("IMAP search key " & key & " is not supported: " & criteria)
-                        End Select
-                End Select
-                query = If(query Is SearchQuery.All, term, query.And(term))
-                i += 1
-            End While
-            Return query
-        End Function
-
-        ' Words split at spaces; a "quoted string" is one word without its quotes.
-        Private Function Tokens(ByVal criteria As String) As List(Of String)
-            Dim words As New List(Of String)
-            Dim i = 0
-            While i < criteria.Length
-                If criteria(i) = " "c Then
-                    i += 1
-                ElseIf criteria(i) = """"c Then
-                    Dim close = criteria.IndexOf(""""c, i + 1)
-                    If close < 0 Then close = criteria.Length
-                    words.Add(criteria.Substring(i + 1, close - i - 1))
-                    i = close + 1
-                Else
-                    Dim space = criteria.IndexOf(" "c, i)
-                    If space < 0 Then space = criteria.Length
-                    words.Add(criteria.Substring(i, space - i))
-                    i = space
-                End If
-            End While
-            Return words
-        End Function
-
-        ' IMAP dates look like 1-Apr-2024.
-        Private Function ImapDate(ByVal text As String) As Date
-            Return Date.ParseExact(text, {"d-MMM-yyyy", "dd-MMM-yyyy"}, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None)
+            Dim words = criteria.Trim().Split(New Char() {" "c}, 2)
+            If words.Length < 2 OrElse Not words(0).Equals("FROM", StringComparison.OrdinalIgnoreCase) Then
+                Throw New NotSupportedException("Only a FROM search is supported: " & criteria)
+            End If
+            Return SearchQuery.FromContains(words(1).Trim())
         End Function
 
     End Module

@@ -32,11 +32,6 @@ Namespace OpenPop.Pop3
             Return New OpenPop.Mime.Message(client.GetMessage(messageNumber - 1))
         End Function
 
-        ''' <summary>Ends the session (QUIT) and closes the connection.</summary>
-        Public Sub Disconnect()
-            If client.IsConnected Then client.Disconnect(True)
-        End Sub
-
     End Class
 
 End Namespace
@@ -124,14 +119,14 @@ Namespace OpenPop.Mime.Header
 
         Friend Sub New(ByVal mime As MimeKit.MimeMessage)
             Subject = If(mime.Subject, "")
-            DateSent = MimeContent.LocalDate(mime)
+            DateSent = If(mime.Headers(MimeKit.HeaderId.Date) Is Nothing, Date.MinValue, mime.Date.UtcDateTime)
             Dim sender = mime.From.Mailboxes.FirstOrDefault()
             If sender IsNot Nothing Then From = New RfcMailAddress(sender.Address)
         End Sub
 
         Public ReadOnly Property Subject As String
 
-        ''' <summary>The Date header in local time.</summary>
+        ''' <summary>The Date header in UTC, not converted to local time (as OpenPop gives it).</summary>
         Public ReadOnly Property DateSent As Date
 
         ''' <summary>The first sender; Nothing when the message has no From.</summary>

@@ -15,9 +15,8 @@ Namespace Microsoft.Office.Interop.Outlook
         olFolderInbox = 6
     End Enum
 
-    ' olMHTML writes the mail as MIME (an .eml file, as stored); olTXT writes its text body.
+    ' olMHTML writes the mail as MIME (an .eml file, as stored).
     Public Enum OlSaveAsType
-        olTXT = 0
         olMHTML = 10
     End Enum
 
@@ -57,8 +56,8 @@ Namespace Microsoft.Office.Interop.Outlook
             Dim stores As Folders = Folders
             If stores.Count = 0 Then Throw New InvalidOperationException("The mail store has no stores.")
             Dim store As Folder = stores.Item(1)
-            For Each inbox As Folder In store.Folders
-                If String.Equals(inbox.Name, "Inbox", StringComparison.OrdinalIgnoreCase) Then Return inbox
+            For i As Integer = 1 To store.Folders.Count
+                If String.Equals(store.Folders.Item(i).Name, "Inbox", StringComparison.OrdinalIgnoreCase) Then Return store.Folders.Item(i)
             Next
             Throw New InvalidOperationException("The store " & store.Name & " has no Inbox folder.")
         End Function
@@ -77,7 +76,6 @@ Namespace Microsoft.Office.Interop.Outlook
 
     ' The subfolders of a folder, 1-based, ordered by name (ignoring case).
     Public Class Folders
-        Implements IEnumerable
 
         Private ReadOnly _list As New List(Of Folder)
 
@@ -95,24 +93,14 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        ' By position (1 to Count) or by name.
+        ' By position, 1 to Count.
         Default Public ReadOnly Property Item(ByVal Index As Object) As Folder
             Get
-                If TypeOf Index Is String Then
-                    For Each f As Folder In _list
-                        If String.Equals(f.Name, CStr(Index), StringComparison.OrdinalIgnoreCase) Then Return f
-                    Next
-                    Throw New ArgumentException("No folder named " & CStr(Index))
-                End If
                 Dim i As Integer = CInt(Index)
                 If i < 1 OrElse i > _list.Count Then Throw New IndexOutOfRangeException("Folder index out of range: " & i)
                 Return _list(i - 1)
             End Get
         End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _list.GetEnumerator()
-        End Function
     End Class
 
     Public Class Folder
@@ -143,7 +131,6 @@ Namespace Microsoft.Office.Interop.Outlook
 
     ' The mail items of a folder (its .eml files), 1-based, ordered by file name (ignoring case).
     Public Class Items
-        Implements IEnumerable
 
         Private ReadOnly _list As New List(Of MailItem)
 
@@ -171,10 +158,6 @@ Namespace Microsoft.Office.Interop.Outlook
                 Return _list(i - 1)
             End Get
         End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _list.GetEnumerator()
-        End Function
     End Class
 
     ' One .eml file; it is read when a member is first asked for.
@@ -200,12 +183,6 @@ Namespace Microsoft.Office.Interop.Outlook
                     Return box.Address
                 Next
                 Return ""
-            End Get
-        End Property
-
-        Public ReadOnly Property Subject As String
-            Get
-                Return If(Message.Subject, "")
             End Get
         End Property
 
@@ -257,91 +234,11 @@ Namespace Microsoft.Office.Interop.Outlook
             Return text.ToString()
         End Function
 
-        Public ReadOnly Property Attachments As Attachments
-            Get
-                Return New Attachments(Message)
-            End Get
-        End Property
-
         Public Sub SaveAs(ByVal Path As String, Optional ByVal Type As Object = OlSaveAsType.olMHTML)
-            Select Case CType(Type, OlSaveAsType)
-                Case OlSaveAsType.olMHTML
-                    Message.WriteTo(Path)
-                Case OlSaveAsType.olTXT
-                    File.WriteAllText(Path, Body)
-                Case Else
-                    Throw New NotSupportedException("Save type not supported: " & Type.ToString())
-            End Select
-        End Sub
-    End Class
-
-    ' The attached files of a mail, 1-based, in the order they appear.
-    Public Class Attachments
-        Implements IEnumerable
-
-        Private ReadOnly _list As New List(Of Attachment)
-
-        Friend Sub New(ByVal message As MimeMessage)
-            For Each part As MimeEntity In message.BodyParts
-                If TypeOf part Is MimePart Then
-                    Dim file As MimePart = DirectCast(part, MimePart)
-                    If file.IsAttachment OrElse Not String.IsNullOrEmpty(file.FileName) Then _list.Add(New Attachment(part))
-                ElseIf part.IsAttachment Then
-                    _list.Add(New Attachment(part))
-                End If
-            Next
-        End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _list.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal Index As Object) As Attachment
-            Get
-                Dim i As Integer = CInt(Index)
-                If i < 1 OrElse i > _list.Count Then Throw New IndexOutOfRangeException("Attachment index out of range: " & i)
-                Return _list(i - 1)
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _list.GetEnumerator()
-        End Function
-    End Class
-
-    Public Class Attachment
-        Private ReadOnly _part As MimeEntity
-
-        Friend Sub New(ByVal part As MimeEntity)
-            _part = part
-        End Sub
-
-        ' The attached file's name; an attached mail without one is named "<subject>.eml".
-        Public ReadOnly Property FileName As String
-            Get
-                If TypeOf _part Is MimePart Then
-                    Dim name As String = DirectCast(_part, MimePart).FileName
-                    If Not String.IsNullOrEmpty(name) Then Return name
-                ElseIf _part.ContentDisposition IsNot Nothing AndAlso Not String.IsNullOrEmpty(_part.ContentDisposition.FileName) Then
-                    Return _part.ContentDisposition.FileName
-                ElseIf TypeOf _part Is MessagePart Then
-                    Return If(DirectCast(_part, MessagePart).Message.Subject, "message") & ".eml"
-                End If
-                Return "attachment"
-            End Get
-        End Property
-
-        ' Writes the decoded content to Path.
-        Public Sub SaveAsFile(ByVal Path As String)
-            Using output As FileStream = File.Create(Path)
-                If TypeOf _part Is MimePart Then
-                    DirectCast(_part, MimePart).Content.DecodeTo(output)
-                Else
-                    DirectCast(_part, MessagePart).Message.WriteTo(output)
-                End If
-            End Using
+            If CType(Type, OlSaveAsType) <> OlSaveAsType.olMHTML Then
+                Throw New NotSupportedException("Save type not supported: " & Type.ToString())
+            End If
+            Message.WriteTo(Path)
         End Sub
     End Class
 
