@@ -1,7 +1,3 @@
-Imports System.IO.Compression
-Imports System.Text
-Imports System.Threading
-
 ' FenreVex ends itself with End and refuses a second copy of itself, and the mail server and the
 ' display are shared: no test runs beside another.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -138,28 +134,8 @@ Public Class FilerOffice
 
     ''' <summary>Starts FenreVex.exe without waiting for it.</summary>
     Public Sub Start(Optional args As String = "")
-        Dim info As New ProcessStartInfo("mono", """" & Exe & """ " & args) With {
-            .UseShellExecute = False, .WorkingDirectory = Path.GetDirectoryName(Exe)}
-        info.EnvironmentVariables("MONO_IOMAP") = "all"
-        For Each pair In Variables()
-            info.EnvironmentVariables(pair.Key) = pair.Value
-        Next
-        Program = Process.Start(info)
+        Program = Launch(Exe, args, Variables())
     End Sub
-
-    ''' <summary>The visible windows with this title (WinForms gives each control an X window named by its text).</summary>
-    Public Shared Function Windows(title As String) As String()
-        Return Tool("xdotool", "search --onlyvisible --name ""^" & title & "$""").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
-    End Function
-
-    Public Shared Function WaitFor(title As String, Optional seconds As Integer = 60) As String
-        For i = 1 To seconds * 4
-            Dim found = Windows(title)
-            If found.Length > 0 Then Return found(0)
-            Thread.Sleep(250)
-        Next
-        Throw New TimeoutException("No window " & title)
-    End Function
 
     ''' <summary>Waits for a message box that says text (Ctrl+C copies a box's text), presses OK and
     ''' returns what it said.</summary>
@@ -179,18 +155,6 @@ Public Class FilerOffice
         Next
         Return said
     End Function
-
-    ''' <summary>Clicks a control at designer coordinates inside a window drawn designW wide and
-    ''' designH high in the designer (the form is scaled to its font here).</summary>
-    Public Shared Sub Click(window As String, x As Integer, y As Integer, Optional designW As Integer = 0, Optional designH As Integer = 0)
-        If designW > 0 Then
-            Dim size = Tool("xdotool", "getwindowgeometry --shell " & window).Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).
-                Where(Function(l) l.Contains("=")).ToDictionary(Function(l) l.Split("="c)(0), Function(l) CDbl(l.Split("="c)(1)))
-            x = CInt(x * size("WIDTH") / designW) : y = CInt(y * size("HEIGHT") / designH)
-        End If
-        Tool("xdotool", "mousemove --window " & window & " " & x & " " & y & " click 1")
-        Thread.Sleep(400)
-    End Sub
 
     ''' <summary>The text of the text box at designer coordinates x, y of the Pop3 Setting group
     ''' (504 x 132), copied with Ctrl+A Ctrl+C.</summary>

@@ -94,14 +94,14 @@ Public Class FilerTests
         Dim office As New FilerOffice(Reader.Form)
         Try
             office.Start()
-            FilerOffice.WaitFor("GalreRen Document Manager")
+            WaitFor("GalreRen Document Manager")
             For Each pop3 In {False, True, False}
-                FilerOffice.Click(FilerOffice.WaitFor(If(pop3, "Using Pop3 Setting", "Using Outlook for Mail")), 5, 8)
-                Assert.Equal(Not pop3, FilerOffice.Windows("Check Outlook Mail Items").Any())
-                Assert.Equal(pop3, FilerOffice.Windows("Check Pop3 Mail Items").Any())
-                Assert.Equal(pop3, FilerOffice.Windows("Pop3 Setting").Any())
+                Click(WaitFor(If(pop3, "Using Pop3 Setting", "Using Outlook for Mail")), 5, 8)
+                Assert.Equal(Not pop3, Windows("Check Outlook Mail Items").Any())
+                Assert.Equal(pop3, Windows("Check Pop3 Mail Items").Any())
+                Assert.Equal(pop3, Windows("Pop3 Setting").Any())
                 If pop3 Then
-                    FilerOffice.Click(FilerOffice.WaitFor("Pop3 Setting"), 237, 21, 504, 132)   ' the provider list
+                    Click(WaitFor("Pop3 Setting"), 237, 21, 504, 132)   ' the provider list
                     Tool("xdotool", "key --delay 300 Down Down")                              ' Yahoo, then Gmail
                     Assert.Equal("pop.gmail.com", FilerOffice.PopField(38))
                     Assert.Equal("995", FilerOffice.PopField(62))
@@ -119,13 +119,13 @@ Public Class FilerTests
         Try
             office.Start()
             Assert.Contains("Login to Mail Server Unsuccessful", FilerOffice.Answer("Login to Mail Server Unsuccessful"))
-            FilerOffice.WaitFor("GalreRen Document Manager")
-            FilerOffice.Click(FilerOffice.WaitFor("Using Pop3 Setting"), 5, 8)
+            WaitFor("GalreRen Document Manager")
+            Click(WaitFor("Using Pop3 Setting"), 5, 8)
             Assert.Equal({"127.0.0.1", "993", "cpc"}, {FilerOffice.PopField(38), FilerOffice.PopField(62), FilerOffice.PopField(84)})
             Assert.Empty(office.Rows())
             FilerOffice.PopField(106)                  ' the password, selected
             Tool("xdotool", "type cpc-pass")
-            FilerOffice.Click(FilerOffice.WaitFor("Check Pop3 Mail Items"), 10, 10)
+            Click(WaitFor("Check Pop3 Mail Items"), 10, 10)
             office.WaitForEnd()
             Assert.Equal({RowOf(MailKind.Intimation143, Client.A)}, office.Rows())
         Finally

@@ -25,11 +25,11 @@ Public Module Program
         Return target
     End Function
 
-    ''' <summary>Runs exe with args and waits; returns the exit code and what it printed.</summary>
-    Public Function Run(exe As String, args As String, Optional seconds As Integer = 120,
-                        Optional env As Dictionary(Of String, String) = Nothing) As (Code As Integer, Output As String)
+    ''' <summary>Starts exe under mono with MONO_IOMAP=all and env added, without waiting.</summary>
+    Public Function Launch(exe As String, args As String, Optional env As Dictionary(Of String, String) = Nothing,
+                           Optional capture As Boolean = False) As Process
         Dim info As New ProcessStartInfo("mono", """" & exe & """ " & args) With {
-            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True,
+            .UseShellExecute = False, .RedirectStandardOutput = capture, .RedirectStandardError = capture,
             .WorkingDirectory = Path.GetDirectoryName(exe)}
         info.EnvironmentVariables("MONO_IOMAP") = "all"
         If env IsNot Nothing Then
@@ -37,7 +37,13 @@ Public Module Program
                 info.EnvironmentVariables(pair.Key) = pair.Value
             Next
         End If
-        Using p = Process.Start(info)
+        Return Process.Start(info)
+    End Function
+
+    ''' <summary>Runs exe with args and waits; returns the exit code and what it printed.</summary>
+    Public Function Run(exe As String, args As String, Optional seconds As Integer = 120,
+                        Optional env As Dictionary(Of String, String) = Nothing) As (Code As Integer, Output As String)
+        Using p = Launch(exe, args, env, capture:=True)
             Dim err = p.StandardError.ReadToEndAsync()
             Dim out = p.StandardOutput.ReadToEnd()
             If Not p.WaitForExit(seconds * 1000) Then
@@ -93,5 +99,36 @@ Public Module Program
     Public Function Sql(db As String, statement As String) As String()
         Return Tool("sqlite3", """" & db & """ """ & statement.Replace("""", "\""") & """").
             Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
+
+    ''' <summary>The visible windows with this title (WinForms gives each control an X window named by its text).</summary>
+    Public Function Windows(title As String) As String()
+        Return Tool("xdotool", "search --onlyvisible --name ""^" & title & "$""").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
+
+    Public Function WaitFor(title As String, Optional seconds As Integer = 60) As String
+        For i = 1 To seconds * 4
+            Dim found = Windows(title)
+            If found.Length > 0 Then Return found(0)
+            Thread.Sleep(250)
+        Next
+        Throw New TimeoutException("No window " & title)
+    End Function
+
+    ''' <summary>Clicks a control at designer coordinates inside a window drawn designW wide and
+    ''' designH high in the designer (the form is scaled to its font here).</summary>
+    Public Sub Click(window As String, x As Integer, y As Integer, Optional designW As Integer = 0, Optional designH As Integer = 0)
+        If designW > 0 Then
+            Dim size = Geometry(window)
+            x = CInt(x * size("WIDTH") / designW) : y = CInt(y * size("HEIGHT") / designH)
+        End If
+        Tool("xdotool", "mousemove --window " & window & " " & x & " " & y & " click 1")
+        Thread.Sleep(400)
+    End Sub
+
+    ''' <summary>A window's X, Y, WIDTH and HEIGHT, as xdotool gives them.</summary>
+    Public Function Geometry(window As String) As Dictionary(Of String, Double)
+        Return Tool("xdotool", "getwindowgeometry --shell " & window).Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).
+            Where(Function(l) l.Contains("=")).ToDictionary(Function(l) l.Split("="c)(0), Function(l) CDbl(l.Split("="c)(1)))
     End Function
 End Module

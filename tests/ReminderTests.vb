@@ -8,7 +8,8 @@ Public Class ReminderTests
     Private ReadOnly T As Integer = Date.Today.Day
     Private ReadOnly Db As (Home As String, Db As String) = NewDatabase()
     Private Program As Process
-    Private X, Y, ScaleX, ScaleY As Double
+    Private Window As String
+    Private ScaleX, ScaleY As Double
 
     Public Sub New()
         Sql(Db.Db, "INSERT INTO AssesseeInfo (AssesseeNo, PAN, Assessee_Name) VALUES (101, 'ABCDE1234F', 'Alpha Traders'), (102, 'BCDEF2345G', 'Beta Textiles'), (103, 'CDEFG3456H', 'Gamma Sons')")
@@ -21,42 +22,24 @@ Public Class ReminderTests
             message & "', " & If(day Is Nothing, "NULL", "'2030-01-" & day.Value.ToString("00") & "'") & ", " & before & ")")
     End Sub
 
-    ''' <summary>Starts TPReminder.exe and waits for its window.</summary>
-    Private Sub Start(arg As String)
-        Dim dir = CopyOutput("003_TPReminder")
-        Dim info As New ProcessStartInfo("mono", """" & Path.Combine(dir, "TPReminder.exe") & """ " & arg) With {.UseShellExecute = False}
-        info.EnvironmentVariables("HOME") = Db.Home
-        info.EnvironmentVariables("MONO_IOMAP") = "all"
-        Program = Process.Start(info)
-        Dim window = WaitWindow("GalreRen Reminder")
-        Dim geometry = Tool("xdotool", "getwindowgeometry --shell " & window).Split(vbLf).
-            Where(Function(l) l.Contains("=")).ToDictionary(Function(l) l.Split("="c)(0), Function(l) CDbl(l.Split("="c)(1)))
-        X = geometry("X") : Y = geometry("Y")
-        ScaleX = geometry("WIDTH") / 837 : ScaleY = geometry("HEIGHT") / 480   ' the designer's client size
-        Threading.Thread.Sleep(1500)
-    End Sub
-
-    ''' <summary>Waits for a window of that title and returns its id.</summary>
-    Private Function WaitWindow(title As String) As String
-        Return Tool("timeout", "60 xdotool search --sync --name ""^" & title & "$""").Split(vbLf)(0)
-    End Function
-
-    ''' <summary>Clicks a point of the form, in the designer's coordinates.</summary>
-    Private Sub Click(formX As Integer, formY As Integer)
-        Tool("xdotool", "mousemove --sync " & CInt(X + formX * ScaleX) & " " & CInt(Y + formY * ScaleY) & " click 1")
-        Threading.Thread.Sleep(500)
+    ''' <summary>Starts TPReminder.exe and waits for its first window.</summary>
+    Private Sub Start(arg As String, Optional title As String = "GalreRen Reminder")
+        Program = Launch(Path.Combine(CopyOutput("003_TPReminder"), "TPReminder.exe"), arg,
+                         New Dictionary(Of String, String) From {{"HOME", Db.Home}})
+        Window = WaitFor(title)
+        Dim size = Geometry(Window)
+        ScaleX = size("WIDTH") / 837 : ScaleY = size("HEIGHT") / 480   ' the designer's client size
+        Thread.Sleep(1500)
     End Sub
 
     ''' <summary>Clicks a grid cell: its header row and rows are drawn 33 and 22 pixels high.</summary>
     Private Sub ClickCell(row As Integer, offset As Integer)
-        Dim gridX = X + 2 * ScaleX, gridY = Y + 41 * ScaleY
-        Tool("xdotool", "mousemove --sync " & CInt(gridX + 43 + offset) & " " & CInt(gridY + 33 + 22 * row + 11) & " click 1")
-        Threading.Thread.Sleep(500)
+        Click(Window, CInt(2 * ScaleX) + 43 + offset, CInt(41 * ScaleY) + 33 + 22 * row + 11)
     End Sub
 
     Private Sub Keys(keys As String)
         Tool("xdotool", "key --delay 100 " & keys)
-        Threading.Thread.Sleep(500)
+        Thread.Sleep(500)
     End Sub
 
     ''' <summary>What the screen shows, as tesseract reads it.</summary>
@@ -116,8 +99,8 @@ Public Class ReminderTests
         Keys("ctrl+a BackSpace")
         Tool("xdotool", "type --delay 50 ""Pay tax now""")
         Keys("Return")
-        Click(140, 21)                  ' Save Details
-        Assert.Contains("Saved", Screen(WaitWindow("TPReminder")))
+        Click(Window, 140, 21, 837, 480)                  ' Save Details
+        Assert.Contains("Saved", Screen(WaitFor("TPReminder")))
         Keys("Return")
         Assert.Equal({"1|102|Beta Textiles|Pay tax now", "2|103|Gamma Sons|Renew licence"},
                      Sql(Db.Db, "SELECT ReminderID, AssesseeNo, AssesseeName, ReminderMessage FROM ReminderDetails ORDER BY ReminderID"))
@@ -129,7 +112,7 @@ Public Class ReminderTests
         Remind("Renew licence", T Mod 28 + 1, 0)
         Start("1")
         Assert.DoesNotContain("Renew licence", Screen())
-        Click(45, 21)                   ' View All
+        Click(Window, 45, 21, 837, 480)                   ' View All
         Dim shown = Screen()
         Assert.Contains("Pay advance tax", shown)
         Assert.Contains("Renew licence", shown)
@@ -138,13 +121,13 @@ Public Class ReminderTests
     <Fact>
     Public Sub CloseEndsTheProgram()
         Start("1")
-        Click(234, 21)                  ' Close
+        Click(Window, 234, 21, 837, 480)                  ' Close
         Assert.True(Program.WaitForExit(20000))
     End Sub
 
     <Fact>
     Public Sub AnotherArgumentAsksForTheParameter()
-        Start("7")
-        Assert.Contains("Require Parameter", Screen(WaitWindow("TPReminder")))
+        Start("7", "TPReminder")
+        Assert.Contains("Require Parameter", Screen(Window))
     End Sub
 End Class
