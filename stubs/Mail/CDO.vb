@@ -56,33 +56,11 @@ Namespace CDO
 
     ''' <summary>The attached files of a message, counted from 1.</summary>
     Public Class BodyParts
-        Implements IEnumerable(Of IBodyPart)
-
-        Private ReadOnly items As List(Of IBodyPart)
+        Inherits OpenPop.Common.ItemList(Of IBodyPart)
 
         Friend Sub New(ByVal items As List(Of IBodyPart))
-            Me.items = items
+            MyBase.New(items, 1)
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return items.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal Index As Integer) As IBodyPart
-            Get
-                Return items(Index - 1)
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator(Of IBodyPart) Implements IEnumerable(Of IBodyPart).GetEnumerator
-            Return items.GetEnumerator()
-        End Function
-
-        Private Function GetEnumeratorUntyped() As Collections.IEnumerator Implements Collections.IEnumerable.GetEnumerator
-            Return items.GetEnumerator()
-        End Function
 
     End Class
 

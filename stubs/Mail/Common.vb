@@ -1,5 +1,5 @@
 ' Part of the stand-ins for the mail libraries OpenPop, SmtPop, ImapX and CDO (see Mail.vbproj):
-' MIME helpers they share, over MimeKit. It lives in OpenPop.Common, a namespace the callers import.
+' MIME helpers and the item list they share, over MimeKit. It lives in OpenPop.Common, a namespace the callers import.
 Imports MimeKit
 
 Namespace OpenPop.Common
@@ -40,6 +40,40 @@ Namespace OpenPop.Common
             Using input As New MemoryStream(raw)
                 Return MimeMessage.Load(input)
             End Using
+        End Function
+
+    End Class
+
+    ''' <summary>A read-only list whose items are counted from First (0 or 1), as each library counts them.</summary>
+    Public Class ItemList(Of T)
+        Implements IEnumerable(Of T)
+
+        Protected ReadOnly items As List(Of T)
+        Private ReadOnly first As Integer
+
+        Friend Sub New(ByVal items As List(Of T), ByVal first As Integer)
+            Me.items = items
+            Me.first = first
+        End Sub
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return items.Count
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(ByVal index As Integer) As T
+            Get
+                Return items(index - first)
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
+            Return items.GetEnumerator()
+        End Function
+
+        Private Function GetEnumeratorUntyped() As Collections.IEnumerator Implements Collections.IEnumerable.GetEnumerator
+            Return items.GetEnumerator()
         End Function
 
     End Class

@@ -69,27 +69,14 @@ Namespace ImapX
 
     ''' <summary>Folders by position (from 0) or by name.</summary>
     Public Class FolderCollection
-
-        Private ReadOnly items As List(Of Folder)
+        Inherits OpenPop.Common.ItemList(Of Folder)
 
         Friend Sub New(ByVal items As List(Of Folder))
-            Me.items = items
+            MyBase.New(items, 0)
         End Sub
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return items.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Folder
-            Get
-                Return items(index)
-            End Get
-        End Property
-
         ''' <summary>The folder with this name; Nothing when there is none.</summary>
-        Default Public ReadOnly Property Item(ByVal name As String) As Folder
+        Default Public Overloads ReadOnly Property Item(ByVal name As String) As Folder
             Get
                 Return items.FirstOrDefault(Function(f) f.Name = name)
             End Get
@@ -134,24 +121,11 @@ Namespace ImapX
 
     ''' <summary>Messages found by a search, by position from 0.</summary>
     Public Class MessageCollection
-
-        Private ReadOnly items As List(Of Message)
+        Inherits OpenPop.Common.ItemList(Of Message)
 
         Friend Sub New(ByVal items As List(Of Message))
-            Me.items = items
+            MyBase.New(items, 0)
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return items.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Message
-            Get
-                Return items(index)
-            End Get
-        End Property
 
     End Class
 

@@ -102,20 +102,10 @@ Namespace SmtPop
 
     ''' <summary>The attached files of a MimeMessage, counted from 1.</summary>
     Public Class MimeAttachments
-        Private ReadOnly items As List(Of MimeAttachment)
+        Inherits OpenPop.Common.ItemList(Of MimeAttachment)
         Friend Sub New(ByVal items As List(Of MimeAttachment))
-            Me.items = items
+            MyBase.New(items, 1)
         End Sub
-        Public ReadOnly Property Count As Integer
-            Get
-                Return items.Count
-            End Get
-        End Property
-        Default Public ReadOnly Property Item(ByVal index As Integer) As MimeAttachment
-            Get
-                Return items(index - 1)
-            End Get
-        End Property
     End Class
 
     ''' <summary>One attached file.</summary>
