@@ -38,7 +38,24 @@ Public Class FilerTests
     Public Sub OutlookCheckFilesCpcAndAdditionalMailOfEveryFolderAndMovesSearchDate()
         Dim office = FilesCpcAndAdditionalMail(Reader.Outlook)
         Assert.False(File.Exists(office.Doc("Document Manager\Test.eml")))
-        Assert.Equal({Date.Today.ToString("dd/MM/yyyy")}, Sql(office.Db, "SELECT SearchDate FROM DocumentSetting"))
+        Assert.Equal({TodayAsSaved()}, Sql(office.Db, "SELECT SearchDate FROM DocumentSetting"))
+    End Sub
+
+    ''' <summary>Today as the program saves SearchDate in the office's culture (en-IN).</summary>
+    Private Shared Function TodayAsSaved() As String
+        Return Date.Today.ToString("dd/MM/yyyy", Globalization.CultureInfo.GetCultureInfo("en-IN"))
+    End Function
+
+    <Fact>
+    Public Sub SecondOutlookCheckOnOneDayFilesTheNewMailOnce()
+        Dim office As New FilerOffice(Reader.Outlook)
+        office.Deliver(KindMail(MailKind.Intimation143, Client.A, "pdf"))
+        office.Check()
+        office.Deliver(KindMail(MailKind.Intimation143, Client.B, "pdf",
+            sent:=Date.UtcNow.ToString("ddd, dd MMM yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & " +0000"))
+        office.Check()
+        Assert.Equal({RowOf(MailKind.Intimation143, Client.A), RowOf(MailKind.Intimation143, Client.B)}, office.Rows())
+        Assert.Equal({TodayAsSaved()}, Sql(office.Db, "SELECT SearchDate FROM DocumentSetting"))
     End Sub
 
     <Fact>

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Runs a built program of the suite as a user does: a copy of its output folder, its exe under
-''' mono on the display, with MONO_IOMAP=all.
+''' mono on the display, with MONO_IOMAP=all, in the office's culture (LANG=en_IN.UTF-8).
 ''' </summary>
 Public Module Program
     Public ReadOnly Root As String = FindRoot()
@@ -25,13 +25,16 @@ Public Module Program
         Return target
     End Function
 
-    ''' <summary>Starts exe under mono with MONO_IOMAP=all and env added, without waiting.</summary>
+    ''' <summary>Starts exe under mono with MONO_IOMAP=all, LANG=en_IN.UTF-8 (LC_ALL unset) and env
+    ''' added, without waiting.</summary>
     Public Function Launch(exe As String, args As String, Optional env As Dictionary(Of String, String) = Nothing,
                            Optional capture As Boolean = False) As Process
         Dim info As New ProcessStartInfo("mono", """" & exe & """ " & args) With {
             .UseShellExecute = False, .RedirectStandardOutput = capture, .RedirectStandardError = capture,
             .WorkingDirectory = Path.GetDirectoryName(exe)}
         info.EnvironmentVariables("MONO_IOMAP") = "all"
+        info.EnvironmentVariables("LANG") = "en_IN.UTF-8"
+        info.EnvironmentVariables.Remove("LC_ALL")
         If env IsNot Nothing Then
             For Each pair In env
                 info.EnvironmentVariables(pair.Key) = pair.Value
