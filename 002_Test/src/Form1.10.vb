@@ -20,9 +20,6 @@ Partial Public Class Form1
     ''' before this is called.
     ''' </summary>
     Public Sub LoadPage9()
-        ' Any failing statement is skipped, so this method never raises an error. A missing XML
-        ' node leaves its field blank, but a failure in opening the files also passes silently.
-        On Error Resume Next
         ' The page number is appended to the caller's base path. For example, "C:\out\Return"
         ' becomes "C:\out\Return9.pdf".
         newFile = fileStr + "9.pdf"
@@ -55,6 +52,9 @@ Partial Public Class Form1
         ' The imported page is drawn first so the values are painted on top of it.
         cb.AddTemplate(copy, 0, 0)
         cb.BeginText()
+        ' Until EndText any failing statement is skipped, so a missing XML node leaves its field
+        ' blank. A failure in opening or writing the files reaches the caller.
+        On Error Resume Next
 
 
         Dim DS As New DataSet
@@ -218,6 +218,7 @@ Partial Public Class Form1
         text = xmlDoc.SelectSingleNode("//" & strITRForm & "PARTA_OI/" & strITRForm & "AmtDisallUs40A/" & strITRForm & "AmtPaidUs40A2b", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 435, 65, 0)
 
+        On Error GoTo 0
         ' The text block must be closed before the document is, or the page content is left
         ' unbalanced.
         cb.EndText()
@@ -227,6 +228,7 @@ Partial Public Class Form1
         ' the file stream is closed.
         pdfDocument.Close()
         pdfFileWriter.Close()
+        pdfReader.Close()
 
     End Sub
 

@@ -11,10 +11,6 @@ Partial Public Class Form1
     ''' to be set before it is called.
     ''' </summary>
     Public Sub LoadPage10()
-        ' Any step that throws is skipped and the next line runs. A missing XML node makes
-        ' InnerText throw, so the assignment to data never happens. That is why data is reset to
-        ' "" after each field: a missing amount prints blank instead of repeating the one before.
-        On Error Resume Next
         ' With fileStr "out_" the page is written to "out_10.pdf". FileMode.Create overwrites any
         ' existing file.
         newFile = fileStr + "10.pdf"
@@ -48,6 +44,10 @@ Partial Public Class Form1
         cb.AddTemplate(page10, 0, 0)
 
         cb.BeginText()
+        ' Any step that throws is skipped and the next line runs. A missing XML node makes
+        ' InnerText throw, so the assignment to data never happens. That is why data is reset to
+        ' "" after each field: a missing amount prints blank instead of repeating the one before.
+        On Error Resume Next
 
         'PAGE 10 WRITING
 
@@ -212,11 +212,13 @@ Partial Public Class Form1
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, data, 550, 55, 0)
 
 
+        On Error GoTo 0
         ' Every ShowTextAligned must fall between BeginText and EndText.
         cb.EndText()
         ' Closing the document writes the page out to fs, so the stream is closed only after that.
         document.Close()
         fs.Close()
+        reader.Close()
 
 
     End Sub

@@ -10,10 +10,6 @@ Partial Public Class Form1
 #Region "Page 11"
 
     Sub LoadPage11()
-        ' Any failing statement is skipped and execution carries on. A missing XML element makes
-        ' its InnerText read fail, so that field is left blank and the remaining fields are still
-        ' drawn and the file is still closed.
-        On Error Resume Next
         ' fileStr is untyped, and + joins it as text, so a value of "ret" gives "ret11.pdf".
         newFile = fileStr + "11.pdf"
         fontSize = 10
@@ -59,6 +55,10 @@ Partial Public Class Form1
         ' printed form.
         cb.AddTemplate(page11, 0, 0)
         cb.BeginText()
+        ' Any failing statement is skipped and execution carries on. A missing XML element makes
+        ' its InnerText read fail, so that field is left blank and the remaining fields are still
+        ' drawn and the file is still closed.
+        On Error Resume Next
 
         ReadXml11Page = New DataSet()
         dt = New DataTable()
@@ -134,7 +134,7 @@ Partial Public Class Form1
         strText = AnyShortExces
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strText, 550, 715, 0)
         strText = ""
-        StocklessProd = PurchaseQty = SaleQty = ClgStock = AnyShortExces = PritYrConsum = yldFinisProd = PercentYld = PrevyrManfact = 0
+        StocklessProd = 0 : PurchaseQty = 0 : SaleQty = 0 : ClgStock = 0 : AnyShortExces = 0 : PritYrConsum = 0 : yldFinisProd = 0 : PercentYld = 0 : PrevyrManfact = 0
 
         ' The by-product entries are summed the same way, and the results go into the rows
         ' starting at y = 685.
@@ -327,11 +327,13 @@ Partial Public Class Form1
         strText = xmlDoc.SelectSingleNode("//" & strITRForm & "PartB-TI/" & strITRForm & "DeductionsUndSchVIADtl/" & strITRForm & "PartBchapterVIA", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strText, 550, 65, 0)
 
+        On Error GoTo 0
         ' The text block must be ended before the document is closed, because closing writes out
         ' the page.
         cb.EndText()
         doc.Close()
         fs.Close()
+        objPDFReader.Close()
 
     End Sub
 

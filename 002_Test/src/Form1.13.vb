@@ -8,10 +8,6 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     Public Sub LoadPage12()
-        ' Any failed step is skipped and the next one runs. A missing XML node makes InnerText
-        ' throw, so that field's assignment is skipped and textToAdd keeps the empty string set
-        ' just before it.
-        On Error Resume Next
         newFile = fileStr + "12.pdf"
         fontSize = 10
         ' oldFile must point to the blank template. Each call reads it again instead of modifying
@@ -34,8 +30,10 @@ Partial Public Class Form1
 
         Dim dst As New DataSet
         Dim dt As New DataTable
+        On Error Resume Next
         dst.ReadXml(New XmlNodeReader(nodeList(0)))  'nodelist.item(0) Specifies which topic to inset first
         dt = dst.Tables(0)
+        On Error GoTo 0
 
         '=====================================================================
         Dim p1 As PdfImportedPage = writer.GetImportedPage(reader, 12)
@@ -45,6 +43,10 @@ Partial Public Class Form1
         cb.AddTemplate(p1, 0, 0)
 
         cb.BeginText()
+        ' Any failed step is skipped and the next one runs. A missing XML node makes InnerText
+        ' throw, so that field's assignment is skipped and textToAdd keeps the empty string set
+        ' just before it.
+        On Error Resume Next
         Dim textToAdd As String
 
         '=========================================================================================
@@ -228,14 +230,14 @@ Partial Public Class Form1
         Next
         '----------------------------------------------------------------------------------------------------
         'Account type (Saving or Current)
-        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartB_TTI/" & strITRForm & "Refund/" & strITRForm & "DepositToBankAccount/" & strITRForm & "BankAccountType", nsmgr).InnerText = "CUR" Then
+        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartB_TTI/" & strITRForm & "Refund/" & strITRForm & "DepositToBankAccount/" & strITRForm & "BankAccountType", nsmgr)?.InnerText = "CUR" Then
             ' img is one shared Image, so its position is set right before each Add. It must be
             ' loaded and scaled before this method runs.
             img.SetAbsolutePosition(475, 115)
             doc.Add(img)
         End If
 
-        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartB_TTI/" & strITRForm & "Refund/" & strITRForm & "DepositToBankAccount/" & strITRForm & "BankAccountType", nsmgr).InnerText = "SAV" Then
+        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartB_TTI/" & strITRForm & "Refund/" & strITRForm & "DepositToBankAccount/" & strITRForm & "BankAccountType", nsmgr)?.InnerText = "SAV" Then
             img.SetAbsolutePosition(527, 115)
             doc.Add(img)
         End If
@@ -262,8 +264,10 @@ Partial Public Class Form1
             colYES.Canvas.AddImage(img)
         End If
 
+        On Error GoTo 0
         '=====================================================================
         doc.Close()
         newFileStream.Close()
+        reader.Close()
     End Sub
 End Class

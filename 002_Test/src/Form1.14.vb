@@ -8,11 +8,6 @@ Partial Public Class Form1
 
 #Region "Page 13"
     Sub LoadPage13()
-        ' With On Error Resume Next, a failed lookup such as a missing node or a short PIN skips
-        ' only that statement and the page is still written. A missing field leaves strText as it
-        ' was, so it is cleared before each lookup to keep the previous value from being printed
-        ' again.
-        On Error Resume Next
         ' FileMode.Create overwrites any existing file of this name.
         newFile = fileStr + "13.pdf"
         fontSize = 10
@@ -30,14 +25,21 @@ Partial Public Class Form1
         Dim str As String
         Dim dsXml As New DataSet
         Dim dt As New DataTable
+        On Error Resume Next
         dsXml.ReadXml(New XmlNodeReader(nodeList.Item(0)))
         dt = dsXml.Tables(0)
+        On Error GoTo 0
         ' Page 13 of the source PDF is laid down at the origin as a background, and every value
         ' after this is drawn on top of it. The new page takes the size of source page 1.
         Dim page13 As PdfImportedPage = writer.GetImportedPage(pdfReader, 13)
         cb.AddTemplate(page13, 0, 0)
         ' ShowTextAligned calls must come between BeginText and EndText.
         cb.BeginText()
+        ' With On Error Resume Next, a failed lookup such as a missing node or a short PIN skips
+        ' only that statement and the page is still written. A missing field leaves strText as it
+        ' was, so it is cleared before each lookup to keep the previous value from being printed
+        ' again.
+        On Error Resume Next
 
         ' Every element name in the path is prefixed with strITRForm and resolved through nsmgr.
         strText = xmlDoc.SelectSingleNode("//" + strITRForm + "Verification/" + strITRForm + "Declaration/" + strITRForm + "AssesseeVerName", nsmgr).InnerText
@@ -192,6 +194,7 @@ Partial Public Class Form1
         ' Sub-items end at x = 440 and totals at x = 550.
         fontSize = 9
         cb.SetFontAndSize(bf, fontSize)
+        strText = ""
         strText = node1.SelectSingleNode(strITRForm + "Rentdetails/" + strITRForm + "AnnualLetableValue", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strText, 550, 510, 0)
         strText = ""
@@ -413,6 +416,7 @@ Partial Public Class Form1
                 spacepin = spacepin + 15
             Next
 
+            strText = ""
             ' For the third property only the address, state, PIN and co-owned mark are placed on
             ' this page.
             strText = node9.SelectSingleNode(strITRForm + "PropCoOwnedFlg", nsmgr).InnerText
@@ -427,11 +431,13 @@ Partial Public Class Form1
             End If
         End If
 
+        On Error GoTo 0
         ' Text mode must be ended before the document is closed. The document is closed before the
         ' stream so the PDF is fully written first.
         cb.EndText()
         doc.Close()
         stream.Close()
+        pdfReader.Close()
 
 
     End Sub

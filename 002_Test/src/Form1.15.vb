@@ -11,9 +11,6 @@ Partial Public Class Form1
     ''' element name in the XPath queries, which nsmgr resolves.
     ''' </summary>
     Public Sub LoadPage14()
-        ' A missing XML element makes its .InnerText lookup fail. Execution then moves to the next
-        ' statement, so that field is left blank and drawing carries on.
-        On Error Resume Next
         Dim c1 As Integer
         Dim strTempValue As String
         Dim chldNode As XmlNode
@@ -58,6 +55,9 @@ Partial Public Class Form1
         Ds = New DataSet
         Dt = New DataTable
 
+        ' A missing XML element makes its .InnerText lookup fail. Execution then moves to the next
+        ' statement, so that field is left blank and drawing carries on.
+        On Error Resume Next
         Ds.ReadXml(New XmlNodeReader(nodeList.Item(0)))
         Dt = Ds.Tables(0)
         directcontent.BeginText()
@@ -277,10 +277,12 @@ Partial Public Class Form1
         strTempValue = xmlDoc.SelectSingleNode("//" + strITRForm + "CorpScheduleBP/" + strITRForm + "BusinessIncOthThanSpec/" + strITRForm + "AdjustPLAfterDeprOthSpecInc", nsmgr).InnerText
         directcontent.ShowTextAligned(2, strTempValue, 550, 55, 0)
         strTempValue = ""
+        On Error GoTo 0
         ' EndText must pair with the BeginText above before the document is closed.
         directcontent.EndText()
         ' Closing the document writes the PDF out to fs. The stream is closed only after that.
         doc.Close()
         fs.Close()
+        reader.Close()
     End Sub
 End Class

@@ -12,9 +12,6 @@ Partial Public Class Form1
     ''' before the call.
     ''' </summary>
     Sub LoadPage15()
-        ' Any failing statement is skipped and the next one runs. A missing XML element makes
-        ' InnerText throw, so that field is left blank and the rest of the page still prints.
-        On Error Resume Next
 
         ' For example, fileStr "Return" gives "Return15.pdf". FileMode.Create below overwrites any
         ' existing file with that name.
@@ -52,6 +49,9 @@ Partial Public Class Form1
 
 
         cb.BeginText()
+        ' Any failing statement is skipped and the next one runs. A missing XML element makes
+        ' InnerText throw, so that field is left blank and the rest of the page still prints.
+        On Error Resume Next
         ' Each path puts strITRForm before every element name, and nsmgr must resolve that prefix.
         ' The "//" matches CorpScheduleBP anywhere in the file, and the first match wins.
         ' InnerText is printed exactly as stored, with no number formatting.
@@ -173,9 +173,11 @@ Partial Public Class Form1
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, out, 550, 55, 0)
         out = ""
 
+        On Error GoTo 0
         cb.EndText()
         ' Close writes the remaining PDF structure into fs, so it has to come before fs.Close.
         document.Close()
         fs.Close()
+        reader.Close()
     End Sub
 End Class

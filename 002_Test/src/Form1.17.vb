@@ -13,11 +13,6 @@ Partial Public Class Form1
     ''' must be loaded before this is called.
     ''' </summary>
     Public Sub LoadPage16()
-        ' Any failing statement is skipped and the next one runs. A missing XML element makes
-        ' SelectSingleNode return Nothing, so reading InnerText fails and that one field is left
-        ' blank while the rest of the page is still written. The same applies to a missing
-        ' nodeList(0) or a failed file open, so this method never reports an error to its caller.
-        On Error Resume Next
         ' FileMode.Create below replaces any earlier file of this name, so running this again
         ' overwrites the previous page 16 output.
         newFile = fileStr + "16.pdf"
@@ -62,6 +57,11 @@ Partial Public Class Form1
         ' Every ShowTextAligned call below must stay between this BeginText and the EndText at the
         ' end.
         over.BeginText()
+        ' Any failing statement is skipped and the next one runs. A missing XML element makes
+        ' SelectSingleNode return Nothing, so reading InnerText fails and that one field is left
+        ' blank while the rest of the page is still written. The same applies to a missing
+        ' nodeList(0). A failed file open or write reaches the caller.
+        On Error Resume Next
 
         ds = New DataSet()
 
@@ -618,6 +618,7 @@ Partial Public Class Form1
 
         strTemp = ""
 
+        On Error GoTo 0
         ' Closes the text object opened before the first field. It must come before
         ' document.Close, so that the page content is complete when the page is written out.
         over.EndText()
@@ -627,6 +628,7 @@ Partial Public Class Form1
         ' document.Close writes the page and the PDF trailer through the writer into fs, so it
         ' must run before the stream is closed. Closing fs first would leave a truncated file.
         fs.Close()
+        reader.Close()
 
     End Sub
 End Class

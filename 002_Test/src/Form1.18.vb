@@ -12,12 +12,6 @@ Partial Public Class Form1
     ''' rest of the form.
     ''' </summary>
     Public Sub LoadPage17()
-        ' No error reaches the caller from here on: a failing statement is skipped and the next
-        ' one runs. When an XML element is missing, SelectSingleNode returns Nothing and the
-        ' .InnerText access throws, so the assignment to strText never happens. Clearing strText
-        ' to "" after each value is what leaves that slot blank instead of printing the previous
-        ' figure again.
-        On Error Resume Next
         ' FileMode.Create below replaces any file already at this path.
         newFile = fileStr + "17.pdf"
         ' fontSize is a form-level field. It is raised to 10 later and is still 10 when this
@@ -53,6 +47,11 @@ Partial Public Class Form1
         cb.AddTemplate(page1, 0, 0)
         ' Every ShowTextAligned call below sits between this BeginText and the EndText at the end.
         cb.BeginText()
+        ' From here to EndText a failing statement is skipped and the next one runs. When an XML element is missing, SelectSingleNode returns Nothing and the
+        ' .InnerText access throws, so the assignment to strText never happens. Clearing strText
+        ' to "" after each value is what leaves that slot blank instead of printing the previous
+        ' figure again.
+        On Error Resume Next
 
         ' strText is reused for every field. It is cleared after each use so a failed lookup
         ' cannot reprint the value before it.
@@ -523,6 +522,7 @@ Partial Public Class Form1
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strText, 550, 55, 0)
         strText = ""
 
+        On Error GoTo 0
         ' This must pair with the BeginText above, closing the text object that all the values
         ' were written in.
         cb.EndText()
@@ -531,6 +531,7 @@ Partial Public Class Form1
         doc.Close()
         ' This runs after doc.Close so the stream is not closed before the PDF is finished.
         fs.Close()
+        reader.Close()
     End Sub
 
 End Class

@@ -9,10 +9,6 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     Public Sub LoadPage18()
-        ' On Error Resume Next means any failure, such as a missing XML node throwing on
-        ' InnerText, skips only that statement and the page is still written with the field left
-        ' out.
-        On Error Resume Next
         newFile = fileStr + "18.pdf"
         fontSize = 10
         ' oldFile is the full return template; only its page 18 is copied into the new one-page
@@ -35,6 +31,10 @@ Partial Public Class Form1
         ' The template is drawn first so the values are painted on top of it.
         cb.AddTemplate(page, 0, 0)
         cb.BeginText()
+        ' On Error Resume Next means any failure, such as a missing XML node throwing on
+        ' InnerText, skips only that statement and the page is still written with the field left
+        ' out.
+        On Error Resume Next
 
         ' Positions are in PDF points from the bottom-left corner. With ALIGN_RIGHT, x is where
         ' each value ends, so amounts line up on their right edge.
@@ -135,6 +135,7 @@ Partial Public Class Form1
         Next
 
 
+        str = ""
         str = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCG/" & strITRForm & "ShortTermCapGain/" & strITRForm & "SaleofLandBuild/" & strITRForm & "FullConsideration", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 465, 170, 0)
 
@@ -166,11 +167,13 @@ Partial Public Class Form1
         str = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCG/" & strITRForm & "ShortTermCapGain/" & strITRForm & "SaleofLandBuild/" & strITRForm & "BalanceCG", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 465, 60, 0)
 
+        On Error GoTo 0
         cb.EndText()
         ' The document must be closed before the stream, because closing it writes out the rest of
         ' the PDF.
         document.Close()
         fs.Close()
+        reader.Close()
 
     End Sub
 

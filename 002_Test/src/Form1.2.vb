@@ -10,9 +10,6 @@ Partial Public Class Form1
     ''' and writes it to fileStr followed by "1.pdf".
     ''' </summary>
     Public Sub LoadPage1()
-        ' Any failing statement is skipped and the next one runs. A missing XML node or a string
-        ' shorter than its box loop leaves that spot blank and does not stop the page.
-        On Error Resume Next
         newFile = fileStr + "1.pdf"
         Dim pdfReader As PdfReader = New PdfReader(oldFile)
         ' The output page takes the template's size and rotation, so the fixed coordinates below
@@ -29,6 +26,9 @@ Partial Public Class Form1
         ' All coordinates are PDF points from the bottom-left corner. Smaller y values are lower
         ' on the page. Alignment 0 is left-aligned and 1 is centred on x.
         cb.BeginText()
+        ' Any failing statement is skipped and the next one runs. A missing XML node or a string
+        ' shorter than its box loop leaves that spot blank and does not stop the page.
+        On Error Resume Next
         Dim str As String
         str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "OrgFirmInfo/" & strITRForm & "AssesseeName/" & strITRForm & "SurNameOrOrgName", nsmgr).InnerText.ToString
         str = xmlDoc.SelectSingleNode("//" & strVar & "PartA_GEN1/" & strVar & "OrgFirmInfo/" & strVar & "AssesseeName/" & strVar & "SurNameOrOrgName", nsmgr).InnerText.ToString
@@ -229,7 +229,7 @@ Partial Public Class Form1
             doc.Add(img)
         End If
 
-        If str = "18" Or str = "13" Or str = "14" Or str = "15" Or CBool("16") Then
+        If str = "18" Or str = "13" Or str = "14" Or str = "15" Or str = "16" Then
             str = ""
             str = Format(CDate(xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "FilingStatus/" & strITRForm & "ReturnFileSec/" & strITRForm & "NoticeDate", nsmgr).InnerText), "dd")
             cb.ShowTextAligned(1, str, 500, 410, 0)
@@ -243,37 +243,37 @@ Partial Public Class Form1
         End If
 
         str = ""
-        ' Any value other than "RES" marks the second box.
-        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "FilingStatus/" & strITRForm & "ResidentialStatus", nsmgr).InnerText = "RES" Then
+        ' Any value other than "RES" marks the second box; a missing status marks neither.
+        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "FilingStatus/" & strITRForm & "ResidentialStatus", nsmgr)?.InnerText = "RES" Then
             img.SetAbsolutePosition(183, 352)
             doc.Add(img)
-        Else
+        ElseIf xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "FilingStatus/" & strITRForm & "ResidentialStatus", nsmgr) IsNot Nothing Then
             img.SetAbsolutePosition(270, 352)
             doc.Add(img)
         End If
 
         str = ""
         ' For Y/N flags, only "Y" or "N" mark a box. Any other value leaves both boxes empty.
-        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "FilingStatus/" & strITRForm & "NotifiedUs94AFlg", nsmgr).InnerText = "Y" Then
+        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "FilingStatus/" & strITRForm & "NotifiedUs94AFlg", nsmgr)?.InnerText = "Y" Then
             img.SetAbsolutePosition(482, 332)
             doc.Add(img)
-        ElseIf xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "FilingStatus/" & strITRForm & "NotifiedUs94AFlg", nsmgr).InnerText = "N" Then
+        ElseIf xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "FilingStatus/" & strITRForm & "NotifiedUs94AFlg", nsmgr)?.InnerText = "N" Then
             img.SetAbsolutePosition(517, 332)
             doc.Add(img)
         End If
 
         str = ""
-        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "FilingStatus/" & strITRForm & "NRI_PE", nsmgr).InnerText = "Y" Then
+        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "FilingStatus/" & strITRForm & "NRI_PE", nsmgr)?.InnerText = "Y" Then
             img.SetAbsolutePosition(406, 313)
             doc.Add(img)
-        ElseIf xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "FilingStatus/" & strITRForm & "NRI_PE", nsmgr).InnerText = "N" Then
+        ElseIf xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "FilingStatus/" & strITRForm & "NRI_PE", nsmgr)?.InnerText = "N" Then
             img.SetAbsolutePosition(512, 313)
             doc.Add(img)
         End If
 
         str = ""
         ' The representative's name, address and PAN are printed only when this flag is "Y".
-        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "FilingStatus/" & strITRForm & "AsseseeRepFlg", nsmgr).InnerText = "Y" Then
+        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "FilingStatus/" & strITRForm & "AsseseeRepFlg", nsmgr)?.InnerText = "Y" Then
             img.SetAbsolutePosition(356, 298)
             doc.Add(img)
             str = ""
@@ -285,31 +285,31 @@ Partial Public Class Form1
             str = ""
             str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "FilingStatus/" & strITRForm & "AssesseeRep/" & strITRForm & "RepPAN", nsmgr).InnerText
             cb.ShowTextAligned(0, str, 330, 225, 0)
-        ElseIf xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "FilingStatus/" & strITRForm & "AsseseeRepFlg", nsmgr).InnerText = "N" Then
+        ElseIf xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "FilingStatus/" & strITRForm & "AsseseeRepFlg", nsmgr)?.InnerText = "N" Then
             img.SetAbsolutePosition(460, 298)
             doc.Add(img)
         End If
 
         str = ""
-        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "LiableSec44AAflg", nsmgr).InnerText = "Y" Then
+        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "LiableSec44AAflg", nsmgr)?.InnerText = "Y" Then
             img.SetAbsolutePosition(350, 195)
             doc.Add(img)
-        ElseIf xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "LiableSec44AAflg", nsmgr).InnerText = "N" Then
+        ElseIf xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "LiableSec44AAflg", nsmgr)?.InnerText = "N" Then
             img.SetAbsolutePosition(415, 195)
             doc.Add(img)
         End If
 
         str = ""
-        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "LiableSec44ABflg", nsmgr).InnerText = "Y" Then
+        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "LiableSec44ABflg", nsmgr)?.InnerText = "Y" Then
             img.SetAbsolutePosition(310, 178)
             doc.Add(img)
-        ElseIf xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "LiableSec44ABflg", nsmgr).InnerText = "N" Then
+        ElseIf xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "LiableSec44ABflg", nsmgr)?.InnerText = "N" Then
             img.SetAbsolutePosition(370, 178)
             doc.Add(img)
         End If
 
         str = ""
-        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "AuditedByAccountantFlg", nsmgr).InnerText = "Y" Then
+        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "AuditedByAccountantFlg", nsmgr)?.InnerText = "Y" Then
             img.SetAbsolutePosition(393, 158)
             doc.Add(img)
 
@@ -318,9 +318,11 @@ Partial Public Class Form1
             str = Format(CDate(xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "AuditInfo/" & strITRForm & "AuditReportFurnishDate", nsmgr).InnerText), "dd")
             cb.ShowTextAligned(1, str, 330, 130, 0)
 
+            str = ""
             str = Format(CDate(xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "AuditInfo/" & strITRForm & "AuditReportFurnishDate", nsmgr).InnerText), "MM")
             cb.ShowTextAligned(1, str, 352, 130, 0)
 
+            str = ""
             str = Format(CDate(xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "AuditInfo/" & strITRForm & "AuditReportFurnishDate", nsmgr).InnerText), "yyyy")
             cb.ShowTextAligned(1, str, 385, 130, 0)
 
@@ -338,7 +340,7 @@ Partial Public Class Form1
             str = ""
             str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "AuditInfo/" & strITRForm & "AudFrmPAN", nsmgr).InnerText
             cb.ShowTextAligned(0, str, 430, 55, 0)
-        ElseIf xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "AuditedByAccountantFlg", nsmgr).InnerText = "N" Then
+        ElseIf xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "AuditedByAccountantFlg", nsmgr)?.InnerText = "N" Then
             img.SetAbsolutePosition(452, 158)
             doc.Add(img)
         End If
@@ -348,16 +350,18 @@ Partial Public Class Form1
         col1.Go()
         col2.Go()
         col3.Go()
+        On Error GoTo 0
         cb.EndText()
 
-        ' Page 1 of the blank form is added to the same content as a template at the origin, so
-        ' the output page carries both the form and the filled-in values.
+        ' Page 1 of the blank form is added under the content as a template at the origin, so
+        ' the output page carries both the form and the filled-in values on top of it.
         Dim importedPage As PdfImportedPage = writer.GetImportedPage(pdfReader, 1)
-        cb.AddTemplate(importedPage, 0, 0)
+        writer.DirectContentUnder.AddTemplate(importedPage, 0, 0)
         ' Closing the document writes the page and ends the PDF. The stream is closed only after
         ' that, so the file is complete.
         doc.Close()
         fs.Close()
+        pdfReader.Close()
     End Sub
 
 End Class

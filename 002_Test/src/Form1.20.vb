@@ -16,10 +16,6 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     Sub LoadPage19()
-        ' Any failing statement is skipped and the next one runs, so the method always runs to the
-        ' end. A node missing from the XML makes .InnerText fail on Nothing, and only that one
-        ' figure is skipped.
-        On Error Resume Next
         ' fileStr is a prefix, and the page number is added to it. A prefix of "Out" gives
         ' "Out19.pdf".
         newFile = fileStr + "19.pdf"
@@ -50,6 +46,9 @@ Partial Public Class Form1
         Dim xfaVal As String
         ' Every ShowTextAligned below must stay between this BeginText and the EndText at the end.
         cb.BeginText()
+        ' Until EndText any failing statement is skipped and the next one runs. A node missing from
+        ' the XML makes .InnerText fail on Nothing, and only that one figure is skipped.
+        On Error Resume Next
 
         '========================================================================================
         'For Short Term
@@ -210,11 +209,13 @@ Partial Public Class Form1
         xfaVal = ""
         xfaVal = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleCG/" + strITRForm + "LongTermCapGain/" + strITRForm + "SaleofLandBuild/" + strITRForm + "DeductSec48/" + strITRForm + "ImproveCost", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, xfaVal, 460, 50, 0)
+        On Error GoTo 0
         ' EndText must come before the document is closed.
         cb.EndText()
         ' Closing the document writes out the finished PDF. Until this runs, newFile is not a
         ' complete PDF.
         pdfDoc.Close()
         fs.Close()
+        reader.Close()
     End Sub
 End Class

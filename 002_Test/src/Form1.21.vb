@@ -11,10 +11,6 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     Sub LoadPage20()
-        ' Any failing statement is skipped and the next one runs. A missing XML element makes
-        ' SelectSingleNode return Nothing, so reading InnerText fails and that assignment never
-        ' happens. The figure is then left blank and the rest of the page is still drawn.
-        On Error Resume Next
         ' The output path is fileStr plus "20.pdf", so a fileStr of "C:\out\ITR" gives
         ' "C:\out\ITR20.pdf". FileMode.Create below overwrites any file already there.
         newFile = fileStr + "20.pdf"
@@ -44,6 +40,10 @@ Partial Public Class Form1
         ' of the form.
         cb.AddTemplate(page1, 0, 0)
         cb.BeginText()
+        ' Any failing statement is skipped and the next one runs. A missing XML element makes
+        ' SelectSingleNode return Nothing, so reading InnerText fails and that assignment never
+        ' happens. The figure is then left blank and the rest of the page is still drawn.
+        On Error Resume Next
 
         ' Every path step is prefixed with strITRForm, so it must be empty or a prefix ending in
         ' ':' that nsmgr maps. The leading "//" finds ScheduleCG at any depth, and the first match
@@ -218,6 +218,7 @@ Partial Public Class Form1
         text = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleCG/" + strITRForm + "LongTermCapGain/" + strITRForm + "SaleOnOtherAssets/" + strITRForm + "CapgainonAssets", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 575, 50, 0)
         text = ""
+        On Error GoTo 0
         ' EndText closes the text block opened by BeginText and must run before doc.Close writes
         ' the page.
         cb.EndText()
@@ -225,6 +226,7 @@ Partial Public Class Form1
         ' so that output is complete first.
         doc.Close()
         file.Close()
+        rdr.Close()
 
     End Sub
 

@@ -14,10 +14,6 @@ Partial Public Class Form1
 
     '******************************** Load Page 21***************************
     Public Sub LoadPage21()
-        ' With Resume Next, a missing XML node makes .InnerText throw and skips the assignment, so
-        ' str keeps its old value. The str = "" lines before each read stop one field's text from
-        ' being drawn again in the next field's cell.
-        On Error Resume Next
         newFile = fileStr + "21.pdf"
         fontSize = 10
         Dim reader As New PdfReader(oldFile)
@@ -40,6 +36,10 @@ Partial Public Class Form1
         cb.AddTemplate(page, 0, 0)
 
         cb.BeginText()
+        ' With Resume Next, a missing XML node makes .InnerText throw and skips the assignment, so
+        ' str keeps its old value. The str = "" lines before each read stop one field's text from
+        ' being drawn again in the next field's cell.
+        On Error Resume Next
         Dim no As Double
         Dim x As Double
         Dim y As Double
@@ -132,132 +132,170 @@ Partial Public Class Form1
         str = xnode.SelectSingleNode(strITRForm & "StclSetoff15Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 280, 500, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoff30Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 310, 500, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoffAppRate", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 365, 500, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "LtclSetOff10Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 415, 500, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "LtclSetOff20Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 480, 500, 0)
 
 
         xnode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCG/" & strITRForm & "CurrYrLosses/" & strITRForm & "InStcg15Per", nsmgr)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "CurrYearIncome", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 238, 480, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoff30Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 310, 480, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoffAppRate", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 365, 480, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "CurrYrCapGain", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 570, 480, 0)
 
         xnode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCG/" & strITRForm & "CurrYrLosses/" & strITRForm & "InStcg30Per", nsmgr)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "CurrYearIncome", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 238, 465, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoff15Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 280, 465, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoffAppRate", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 365, 465, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "CurrYrCapGain", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 570, 465, 0)
 
         xnode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCG/" & strITRForm & "CurrYrLosses/" & strITRForm & "InStcgAppRate", nsmgr)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "CurrYearIncome", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 238, 450, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoff15Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 280, 450, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoff30Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 310, 450, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "CurrYrCapGain", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 570, 450, 0)
 
         xnode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCG/" & strITRForm & "CurrYrLosses/" & strITRForm & "InLtcg10Per", nsmgr)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "CurrYearIncome", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 238, 430, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoff15Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 280, 430, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoff30Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 310, 430, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoffAppRate", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 365, 430, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "LtclSetOff20Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 480, 430, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "CurrYrCapGain", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 570, 430, 0)
 
         xnode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCG/" & strITRForm & "CurrYrLosses/" & strITRForm & "InLtcg20Per", nsmgr)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "CurrYearIncome", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 238, 415, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoff15Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 280, 415, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoff30Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 310, 415, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoffAppRate", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 365, 415, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "LtclSetOff10Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 415, 415, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "CurrYrCapGain", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 570, 415, 0)
 
         xnode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCG/" & strITRForm & "CurrYrLosses/" & strITRForm & "TotLossSetOff", nsmgr)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoff15Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 280, 395, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoff30Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 310, 395, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoffAppRate", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 365, 395, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "LtclSetOff10Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 415, 395, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "LtclSetOff20Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 480, 395, 0)
 
         xnode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCG/" & strITRForm & "CurrYrLosses/" & strITRForm & "LossRemainSetOff", nsmgr)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoff15Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 280, 380, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoff30Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 310, 380, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "StclSetoffAppRate", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 365, 380, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "LtclSetOff10Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 415, 380, 0)
 
+        str = ""
         str = xnode.SelectSingleNode(strITRForm & "LtclSetOff20Per", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 480, 380, 0)
 
@@ -271,6 +309,7 @@ Partial Public Class Form1
             For Each ynode In xnode
                 x = 410
                 For Each n As XmlNode In ynode
+                    str = ""
                     str = n.SelectSingleNode(strITRForm & "Upto15Of9", nsmgr).InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, x, y, 0)
                     str = ""
@@ -347,11 +386,13 @@ Partial Public Class Form1
         str = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleOS/" & strITRForm & "IncOthThanOwnRaceHorse/" & strITRForm & "TotalOSGross", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, str, 570, 65, 0)
 
+        On Error GoTo 0
         cb.EndText()
         ' Closing the document writes the PDF into fs, so EndText has to come first to close the
         ' text block.
         document.Close()
         fs.Close()
+        reader.Close()
     End Sub
 
 

@@ -15,10 +15,6 @@ Partial Public Class Form1
     ''' this page.
     ''' </summary>
     Sub LoadPage22()
-        ' With this in effect, any statement that raises an error is skipped and the routine goes
-        ' on to the next line, so no error reaches the caller. A missing XML element therefore
-        ' gives a blank field rather than an exception.
-        On Error Resume Next
         ' For example, fileStr "Return" gives "Return22.pdf". FileMode.Create below replaces any
         ' file of that name.
         newFile = fileStr + "22.pdf"
@@ -53,6 +49,9 @@ Partial Public Class Form1
         ' XObject. Drawing it first also puts the figures on top of the blank form.
         cb.AddTemplate(newPage, 0, 0)
         cb.BeginText()
+        ' Until EndText any statement that raises an error is skipped and the routine goes on to
+        ' the next line, so a missing XML element gives a blank field rather than an exception.
+        On Error Resume Next
 
         ' The leading "//" searches the whole document, and SelectSingleNode takes the first match
         ' in document order. strITRForm is put in front of every element name, and nsmgr resolves
@@ -336,7 +335,7 @@ Partial Public Class Form1
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, genString, 360, 260, 0)
         genString = ""
         genString = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCYLA/" & strITRForm & "ProfitFrmRaceHorse/" & strITRForm & "IncCYLA/" & strITRForm & "BusLossSetoff", nsmgr).InnerText
-        cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, genString, 420, 260, 0)
+        cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, genString, 430, 260, 0)
         genString = ""
         genString = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCYLA/" & strITRForm & "ProfitFrmRaceHorse/" & strITRForm & "IncCYLA/" & strITRForm & "OthSrcLossNoRaceHorseSetoff", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, genString, 520, 260, 0)
@@ -486,12 +485,14 @@ Partial Public Class Form1
         ' Only the four heads shown here are placed on this page.
         genString = ""
 
+        On Error GoTo 0
         ' The text block must be closed before the document is closed. Otherwise the content
         ' stream has an unbalanced text object.
         cb.EndText()
         ' Closing the document finishes the page and writes the PDF through the writer to pfs2.
         pdfDoc.Close()
         pfs2.Close()
+        reader.Close()
 
     End Sub
 #End Region

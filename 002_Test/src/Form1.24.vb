@@ -13,11 +13,6 @@ Partial Public Class Form1
     ''' from the bottom-left corner of the page.
     ''' </summary>
     Public Sub LoadPage23()
-        ' With this in force any statement that throws is skipped and the method carries on, so no
-        ' error reaches the caller. A missing node makes .InnerText throw, which skips the
-        ' assignment to strTemp. The next ShowTextAligned then draws whatever strTemp already
-        ' held.
-        On Error Resume Next
         Dim pdfTmp As PdfContentByte
         Dim rdr As PdfReader
         Dim doc As Document
@@ -57,6 +52,10 @@ Partial Public Class Form1
         ' Every ShowTextAligned call must fall between this BeginText and the EndText at the end
         ' of the method.
         pdfTmp.BeginText()
+        ' Until EndText any statement that throws is skipped and the method carries on. A missing
+        ' node makes .InnerText throw, which skips the assignment to strTemp, so strTemp is
+        ' cleared before each read and the cell stays blank.
+        On Error Resume Next
         
         Dim currNode As XmlNode
         Dim strTemp As String
@@ -182,11 +181,14 @@ Partial Public Class Form1
         ' goes on its own line at y 635.
         strTemp = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleBFLA/" + strITRForm + "TotalBFLossSetOff/" + strITRForm + "TotBFLossSetoff", nsmgr).InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 365, 650, 0)
+        strTemp = ""
         strTemp = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleBFLA/" + strITRForm + "TotalBFLossSetOff/" + strITRForm + "TotUnabsorbedDeprSetoff", nsmgr).InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 430, 650, 0)
+        strTemp = ""
         strTemp = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleBFLA/" + strITRForm + "TotalBFLossSetOff/" + strITRForm + "TotAllUs35cl4Setoff", nsmgr).InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 500, 650, 0)
 
+        strTemp = ""
         strTemp = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleBFLA/" + strITRForm + "IncomeOfCurrYrAftCYLABFLA", nsmgr).InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 570, 635, 0)
 
@@ -206,12 +208,16 @@ Partial Public Class Form1
         ' reset above.
         strTemp = Format(CDate(currNode.Item(strITRForm & "DateOfFiling").InnerText), "dd/MM/yyyy")
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 200, 510, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "HPLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 260, 510, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "BusLossOthThanSpecLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 318, 510, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "STCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 465, 510, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LTCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 515, 510, 0)
 
@@ -219,12 +225,16 @@ Partial Public Class Form1
         currNode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCFL/" + strITRForm + "LossCFFromPrev7thYearFromAY/" + strITRForm + "CarryFwdLossDetail", nsmgr)
         strTemp = Format(CDate(currNode.Item(strITRForm & "DateOfFiling").InnerText), "dd/MM/yyyy")
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 200, 490, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "HPLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 260, 490, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "BusLossOthThanSpecLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 318, 490, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "STCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 465, 490, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LTCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 515, 490, 0)
 
@@ -232,12 +242,16 @@ Partial Public Class Form1
         currNode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCFL/" + strITRForm + "LossCFFromPrev6thYearFromAY/" + strITRForm + "CarryFwdLossDetail", nsmgr)
         strTemp = Format(CDate(currNode.Item(strITRForm & "DateOfFiling").InnerText), "dd/MM/yyyy")
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 200, 475, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "HPLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 260, 475, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "BusLossOthThanSpecLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 318, 475, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "STCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 465, 475, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LTCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 515, 475, 0)
 
@@ -245,12 +259,16 @@ Partial Public Class Form1
         currNode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCFL/" + strITRForm + "LossCFFromPrev5thYearFromAY/" + strITRForm + "CarryFwdLossDetail", nsmgr)
         strTemp = Format(CDate(currNode.Item(strITRForm & "DateOfFiling").InnerText), "dd/MM/yyyy")
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 200, 460, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "HPLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 260, 460, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "BusLossOthThanSpecLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 318, 460, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "STCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 465, 460, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LTCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 515, 460, 0)
 
@@ -259,14 +277,19 @@ Partial Public Class Form1
         currNode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCFL/" + strITRForm + "LossCFFromPrev4thYearFromAY/" + strITRForm + "CarryFwdLossDetail", nsmgr)
         strTemp = Format(CDate(currNode.Item(strITRForm & "DateOfFiling").InnerText), "dd/MM/yyyy")
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 200, 447, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "HPLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 260, 447, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "BusLossOthThanSpecLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 318, 447, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LossFrmSpecBusCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 360, 447, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "STCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 465, 447, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LTCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 515, 447, 0)
 
@@ -274,14 +297,19 @@ Partial Public Class Form1
         currNode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCFL/" + strITRForm + "LossCFFromPrev3rdYearFromAY/" + strITRForm + "CarryFwdLossDetail", nsmgr)
         strTemp = Format(CDate(currNode.Item(strITRForm & "DateOfFiling").InnerText), "dd/MM/yyyy")
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 200, 433, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "HPLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 260, 433, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "BusLossOthThanSpecLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 318, 433, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LossFrmSpecBusCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 360, 433, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "STCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 465, 433, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LTCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 515, 433, 0)
 
@@ -290,18 +318,25 @@ Partial Public Class Form1
         currNode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCFL/" + strITRForm + "LossCFFromPrev2ndYearFromAY/" + strITRForm + "CarryFwdLossDetail", nsmgr)
         strTemp = Format(CDate(currNode.Item(strITRForm & "DateOfFiling").InnerText), "dd/MM/yyyy")
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 200, 417, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "HPLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 260, 417, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "BusLossOthThanSpecLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 318, 417, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LossFrmSpecBusCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 360, 417, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LossFrmSpecifiedBusCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 400, 417, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "STCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 465, 417, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LTCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 515, 417, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "OthSrcLossRaceHorseCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 570, 417, 0)
 
@@ -309,18 +344,25 @@ Partial Public Class Form1
         currNode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCFL/" + strITRForm + "LossCFFromPrevYrToAY/" + strITRForm + "CarryFwdLossDetail", nsmgr)
         strTemp = Format(CDate(currNode.Item(strITRForm & "DateOfFiling").InnerText), "dd/MM/yyyy")
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 200, 403, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "HPLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 260, 403, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "BusLossOthThanSpecLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 318, 403, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LossFrmSpecBusCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 360, 403, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LossFrmSpecifiedBusCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 400, 403, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "STCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 465, 403, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LTCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 515, 403, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "OthSrcLossRaceHorseCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 570, 403, 0)
 
@@ -329,16 +371,22 @@ Partial Public Class Form1
         currNode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCFL/" + strITRForm + "TotalOfBFLossesEarlierYrs/" + strITRForm + "LossSummaryDetail", nsmgr)
         strTemp = currNode.Item(strITRForm & "HPLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 260, 385, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "BusLossOthThanSpecLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 318, 385, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LossFrmSpecBusCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 360, 385, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LossFrmSpecifiedBusCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 400, 385, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "STCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 465, 385, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LTCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 515, 385, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "OthSrcLossRaceHorseCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 570, 385, 0)
 
@@ -346,16 +394,22 @@ Partial Public Class Form1
         currNode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCFL/" + strITRForm + "AdjTotBFLossInBFLA/" + strITRForm + "LossSummaryDetail", nsmgr)
         strTemp = currNode.Item(strITRForm & "HPLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 260, 370, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "BusLossOthThanSpecLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 318, 370, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LossFrmSpecBusCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 360, 370, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LossFrmSpecifiedBusCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 400, 370, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "STCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 465, 370, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LTCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 515, 370, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "OthSrcLossRaceHorseCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 570, 370, 0)
 
@@ -363,16 +417,22 @@ Partial Public Class Form1
         currNode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCFL/" + strITRForm + "CurrentAYloss/" + strITRForm + "LossSummaryDetail", nsmgr)
         strTemp = currNode.Item(strITRForm & "HPLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 260, 340, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "BusLossOthThanSpecLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 318, 340, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LossFrmSpecBusCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 360, 340, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LossFrmSpecifiedBusCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 400, 340, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "STCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 465, 340, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LTCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 515, 340, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "OthSrcLossRaceHorseCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 570, 340, 0)
 
@@ -380,16 +440,22 @@ Partial Public Class Form1
         currNode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCFL/" + strITRForm + "TotalLossCFSummary/" + strITRForm + "LossSummaryDetail", nsmgr)
         strTemp = currNode.Item(strITRForm & "HPLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 260, 315, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "BusLossOthThanSpecLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 318, 315, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LossFrmSpecBusCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 360, 315, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LossFrmSpecifiedBusCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 400, 315, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "STCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 465, 315, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "LTCGLossCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 515, 315, 0)
+        strTemp = ""
         strTemp = currNode.Item(strITRForm & "OthSrcLossRaceHorseCF").InnerText
         pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 570, 315, 0)
 
@@ -413,6 +479,7 @@ Partial Public Class Form1
             ' are drawn, or the note is written on the first pass and nothing else from this loop
             ' is.
             If currNode.ParentNode.ChildNodes.Count <= 14 Then
+                strTemp = ""
                 strTemp = currNode.Item(strITRForm & "AssYr").InnerText
                 pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, x, y, 0)
                 strTemp = ""
@@ -453,29 +520,38 @@ Partial Public Class Form1
             currNode = xmlDoc.SelectSingleNode("//" & strITRForm & "ITRScheduleUD", nsmgr)
             strTemp = currNode.Item(strITRForm & "TotBFUDepritAmt").InnerText
             pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 225, 95, 0)
-            strTemp = currNode.Item(strITRForm & "TotBFUDepritAmt").InnerText
+            strTemp = ""
+            strTemp = currNode.Item(strITRForm & "TotCurYrdepritSetoffInc").InnerText
             pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 310, 95, 0)
-            strTemp = currNode.Item(strITRForm & "TotBFUDepritAmt").InnerText
+            strTemp = ""
+            strTemp = currNode.Item(strITRForm & "TotDepritBalCFNY").InnerText
             pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 375, 95, 0)
-            strTemp = currNode.Item(strITRForm & "TotBFUDepritAmt").InnerText
+            strTemp = ""
+            strTemp = currNode.Item(strITRForm & "TotBFUAllowAmt").InnerText
             pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 445, 95, 0)
-            strTemp = currNode.Item(strITRForm & "TotBFUDepritAmt").InnerText
+            strTemp = ""
+            strTemp = currNode.Item(strITRForm & "TotCurYrAllowSetoffInc").InnerText
             pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 520, 95, 0)
-            strTemp = currNode.Item(strITRForm & "TotBFUDepritAmt").InnerText
+            strTemp = ""
+            strTemp = currNode.Item(strITRForm & "TotalBalCFNY").InnerText
             pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 575, 95, 0)
 
             ' y 190 lies above the first row at 170.
             currNode = xmlDoc.SelectSingleNode("//" & strITRForm & "ITRScheduleUD", nsmgr)
+            strTemp = ""
             strTemp = currNode.Item(strITRForm & "CurBalCFNY").InnerText
             pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 375, 190, 0)
+            strTemp = ""
             strTemp = currNode.Item(strITRForm & "CurAllowBalCFNY").InnerText
             pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, 575, 190, 0)
 
         Next
+        On Error GoTo 0
         pdfTmp.EndText()
         ' Closing the document writes out the PDF, so it has to happen before the stream is closed
         ' or the file is left incomplete.
         doc.Close()
         newFileStream.Close()
+        rdr.Close()
     End Sub
 End Class

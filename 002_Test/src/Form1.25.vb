@@ -21,10 +21,6 @@ Partial Public Class Form1
     ''' </summary>
     Public Sub LoadPage24()
 
-        ' Any failing statement is skipped and the next one runs, so a missing element leaves its
-        ' field blank instead of stopping the page. A failed read also leaves text holding its
-        ' earlier value, which is why text is cleared after each draw.
-        On Error Resume Next
         newFile = fileStr + "24.pdf"
         fontSize = 10
 
@@ -44,6 +40,10 @@ Partial Public Class Form1
         ' The blank form is laid down first so the text drawn afterwards sits on top of it.
         cb.AddTemplate(page, 0, 0)
         cb.BeginText()
+        ' Any failing statement is skipped and the next one runs, so a missing element leaves its
+        ' field blank instead of stopping the page. A failed read also leaves text holding its
+        ' earlier value, which is why text is cleared after each draw.
+        On Error Resume Next
 
         Dim text As String
         Dim xPos As Double
@@ -87,6 +87,7 @@ Partial Public Class Form1
         For Each xn In xmlDoc.SelectNodes("//" + strITRForm + "Schedule10AA/" + strITRForm + "DeductSEZ/" + strITRForm + "DedUs10Detail/" + strITRForm + "Undertaking/" + strITRForm + "DedFromUndertakingWithAy", nsmgr)
             xPos = 200
             If i < 4 Then
+                text = ""
                 text = xn(strITRForm + "AssmtYrUnit").InnerText
                 cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text, xPos, yPos, 0)
                 text = ""
@@ -116,6 +117,7 @@ Partial Public Class Form1
             ' elements present, four donees make 6 children and are drawn; a fifth makes 7 and the
             ' table gets "Details Attached" instead.
             If xn.ParentNode.ChildNodes.Count < 7 Then
+                text = ""
                 text = xn(strITRForm + "DoneeName").InnerText
                 cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text, xPos, yPos, 0)
                 text = ""
@@ -145,6 +147,7 @@ Partial Public Class Form1
             xn = xmlDoc.SelectSingleNode("//" + strITRForm + "Schedule80G/" + strITRForm + "Don100Percent", nsmgr)
             text = xn(strITRForm + "TotDon100Percent").InnerText
             cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 450, 340, 0)
+            text = ""
             text = xn(strITRForm + "TotElgDon100Percent").InnerText
             cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 570, 340, 0)
         Next
@@ -157,6 +160,7 @@ Partial Public Class Form1
         For Each xn In xmlDoc.SelectNodes("//" + strITRForm + "Schedule80G/" + strITRForm + "Don50PercentNoApprReqd/" + strITRForm + "DoneeDetail", nsmgr)
             xPos = 90
             If xn.ParentNode.ChildNodes.Count < 7 Then
+                text = ""
                 text = xn(strITRForm + "DoneeName").InnerText
                 cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text, xPos, yPos, 0)
                 text = ""
@@ -181,6 +185,7 @@ Partial Public Class Form1
             xn = xmlDoc.SelectSingleNode("//" + strITRForm + "Schedule80G/" + strITRForm + "Don50PercentNoApprReqd", nsmgr)
             text = xn(strITRForm + "TotDon50PercentNoApprReqd").InnerText
             cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 450, 210, 0)
+            text = ""
             text = xn(strITRForm + "TotElgDon50PercentNoApprReqd").InnerText
             cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 570, 210, 0)
         Next
@@ -192,6 +197,7 @@ Partial Public Class Form1
         For Each xn In xmlDoc.SelectNodes("//" + strITRForm + "Schedule80G/" + strITRForm + "Don100PercentApprReqd/" + strITRForm + "DoneeDetail", nsmgr)
             xPos = 90
             If xn.ParentNode.ChildNodes.Count < 7 Then
+                text = ""
                 text = xn(strITRForm + "DoneeName").InnerText
                 cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text, xPos, yPos, 0)
                 text = ""
@@ -214,17 +220,20 @@ Partial Public Class Form1
                 Exit For
             End If
             xn = xmlDoc.SelectSingleNode("//" + strITRForm + "Schedule80G/" + strITRForm + "Don100PercentApprReqd", nsmgr)
-            text = xn(strITRForm + "TotDon100Percent").InnerText
+            text = xn(strITRForm + "TotDon100PercentApprReqd").InnerText
             cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 450, 85, 0)
-            text = xn(strITRForm + "TotElgDon100Percent").InnerText
+            text = ""
+            text = xn(strITRForm + "TotElgDon100PercentApprReqd").InnerText
             cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 570, 85, 0)
         Next
 
+        On Error GoTo 0
         ' The text block is closed before the document, since closing the document writes out the
         ' finished page.
         cb.EndText()
         document.Close()
         fs.Close()
+        reader.Close()
     End Sub
 
 
@@ -234,7 +243,6 @@ Partial Public Class Form1
     ''' rules as LoadPage24.
     ''' </summary>
     Public Sub LoadPage25()
-        On Error Resume Next
         newFile = fileStr + "25.pdf"
         ' The whole page uses 8 points, since it holds a donee table.
         fontSize = 8
@@ -253,6 +261,7 @@ Partial Public Class Form1
         page = writer.GetImportedPage(reader, 25)
         cb.AddTemplate(page, 0, 0)
         cb.BeginText()
+        On Error Resume Next
 
         Dim text As String
         Dim xPos As Double
@@ -269,6 +278,7 @@ Partial Public Class Form1
         For Each xn In xmlDoc.SelectNodes("//" + strITRForm + "Schedule80G/" + strITRForm + "Don50PercentApprReqd/" + strITRForm + "DoneeDetail", nsmgr)
             xPos = 90
             If xn.ParentNode.ChildNodes.Count < 7 Then
+                text = ""
                 text = xn(strITRForm + "DoneeName").InnerText
                 cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text, xPos, yPos, 0)
                 text = ""
@@ -293,18 +303,22 @@ Partial Public Class Form1
             xn = xmlDoc.SelectSingleNode("//" + strITRForm + "Schedule80G/" + strITRForm + "Don50PercentApprReqd", nsmgr)
             text = xn(strITRForm + "TotDon50PercentApprReqd").InnerText
             cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 450, 710, 0)
+            text = ""
             text = xn(strITRForm + "TotElgDon50PercentApprReqd").InnerText
             cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 570, 710, 0)
         Next
 
         ' Grand totals are drawn whether or not the donee tables above drew any rows.
         xn = xmlDoc.SelectSingleNode("//" + strITRForm + "Schedule80G", nsmgr)
+        text = ""
         text = xn(strITRForm + "TotalDonationsUs80G").InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 450, 695, 0)
+        text = ""
         text = xn(strITRForm + "TotalEligibleDonationsUs80G").InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 570, 695, 0)
 
 
+        text = ""
         '************************************************** SCHEDULE 80-IA **************************************************
         text = xmlDoc.SelectSingleNode("//" + strITRForm + "Schedule80_IA/" + strITRForm + "DeductUs80_IA_4_ii/" + strITRForm + "Sch80DeductAmtDtls/" + strITRForm + "DeductAmountSec80", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 480, 650, 0)
@@ -339,7 +353,7 @@ Partial Public Class Form1
         text = xmlDoc.SelectSingleNode("//" + strITRForm + "Schedule80_IB/" + strITRForm + "DeductMultiplexUs80_IB_7A_Und/" + strITRForm + "Sch80DeductAmtDtls/" + strITRForm + "DeductAmountSec80", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 480, 330, 0)
         text = ""
-        text = xmlDoc.SelectSingleNode("//" + strITRForm + "Schedule80_IB/" + strITRForm + "DeductMultiplexUs80_IB_7A_Und/" + strITRForm + "Sch80DeductAmtDtls/" + strITRForm + "DeductAmountSec80", nsmgr).InnerText
+        text = xmlDoc.SelectSingleNode("//" + strITRForm + "Schedule80_IB/" + strITRForm + "DeductConvCentUs80_IB_7B_Und/" + strITRForm + "Sch80DeductAmtDtls/" + strITRForm + "DeductAmountSec80", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 480, 295, 0)
         text = ""
         text = xmlDoc.SelectSingleNode("//" + strITRForm + "Schedule80_IB/" + strITRForm + "DeductMinOilUs80_IB_9_Und/" + strITRForm + "Sch80DeductAmtDtls/" + strITRForm + "DeductAmountSec80", nsmgr).InnerText
@@ -360,9 +374,11 @@ Partial Public Class Form1
         text = xmlDoc.SelectSingleNode("//" + strITRForm + "Schedule80_IB/" + strITRForm + "DeductRurHospUs80_IB_11B_Und/" + strITRForm + "Sch80DeductAmtDtls/" + strITRForm + "DeductAmountSec80", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 480, 65, 0)
 
+        On Error GoTo 0
         cb.EndText()
         document.Close()
         fs.Close()
+        reader.Close()
     End Sub
 
 #End Region

@@ -11,10 +11,6 @@ Partial Public Class Form1
     ''' </summary>
     Sub LoadPage26()
         Dim strrslt As String
-        ' Any missing XML element makes SelectSingleNode return Nothing, and reading InnerText
-        ' then fails. Execution resumes at the next statement with strrslt still holding the ""
-        ' from the last reset, so that box is left blank and the rest of the page is still filled.
-        On Error Resume Next
 
         newFile = fileStr + "26.pdf"
         fontSize = 10
@@ -46,6 +42,10 @@ Partial Public Class Form1
         cb.AddTemplate(page1, 0, 0)
         ' Every ShowTextAligned call must stay between BeginText and EndText.
         cb.BeginText()
+        ' Any missing XML element makes SelectSingleNode return Nothing, and reading InnerText
+        ' then fails. Execution resumes at the next statement with strrslt still holding the ""
+        ' from the last reset, so that box is left blank and the rest of the page is still filled.
+        On Error Resume Next
 
         '*****************Schedule VIA************************************
         strrslt = xmlDoc.SelectSingleNode("//" & strITRForm & "Schedule80_IB/" & strITRForm & "DeductHospAnyAreaUs80IB_11C_Und/" & strITRForm & "Sch80DeductAmtDtls/" & strITRForm & "DeductAmountSec80", nsmgr).InnerText
@@ -175,11 +175,13 @@ Partial Public Class Form1
         strrslt = xmlDoc.SelectSingleNode("//" & strITRForm & "ITRScheduleAMT/" & strITRForm & "AdjustmentSec115JC/" & strITRForm & "DeductClaimSec6A", nsmgr).InnerText.ToString()
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strrslt, 440, 70, 0)
         strrslt = ""
+        On Error GoTo 0
         ' EndText has to come before doc.Close, because closing the document writes out the page
         ' content.
         cb.EndText()
         doc.Close()
         fs.Close()
+        reader.Close()
     End Sub
 
 End Class

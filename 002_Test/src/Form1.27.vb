@@ -10,11 +10,10 @@ Partial Public Class Form1
 
     ''' <summary>
     ''' Draws the values for page 27 of the template in oldFile over that page and writes the result
-    ''' to its own file. Any statement that throws is skipped and the next one runs, so a missing
-    ''' XML node leaves its field blank instead of stopping the page.
+    ''' to its own file. While the values are drawn, any statement that throws is skipped and the
+    ''' next one runs, so a missing XML node leaves its field blank instead of stopping the page.
     ''' </summary>
     Sub LoadPage27()
-        On Error Resume Next
 
         ' FileMode.Create below truncates an existing file of this name.
         newFile = fileStr + "27.pdf"
@@ -36,6 +35,7 @@ Partial Public Class Form1
         Dim strValue As String
         cb.AddTemplate(page, 0, 0)
         cb.BeginText()
+        On Error Resume Next
         ' strITRForm is put in front of every path step, so it must be a prefix ending in a colon
         ' that nsmgr has registered. With ALIGN_RIGHT, the x value is the right edge of the text.
         strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ITRScheduleAMT/" + strITRForm + "AdjustmentSec115JC/" + strITRForm + "DeductClaimSec10AA", nsmgr).InnerText.ToString()
@@ -89,13 +89,16 @@ Partial Public Class Form1
         strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ITRScheduleAMTC/" + strITRForm + "ScheduleAMTC/" + strITRForm + "BalAmtCreditCarryFwd", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, strValue, 520, 540, 0)
 
+        strValue = ""
         ' The current-year row fills only the first, third and fifth columns.
         strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ITRScheduleAMTC/" + strITRForm + "CurrYrAmtCreditFwd", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, strValue, 190, 520, 0)
 
+        strValue = ""
         strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ITRScheduleAMTC/" + strITRForm + "CurrYrCreditBalBF", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, strValue, 340, 520, 0)
 
+        strValue = ""
         strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ITRScheduleAMTC/" + strITRForm + "CurrYrCreditCarryFwd", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, strValue, 520, 520, 0)
 
@@ -143,6 +146,7 @@ Partial Public Class Form1
                     ' strITRForm.
                     strValue = node.Item(strITRForm + "SplRateInc").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 500, 382, 0)
+                    strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 382, 0)
                     Dim ct0 As ColumnText = New ColumnText(cb)
@@ -154,6 +158,7 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateInc").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 500, 372, 0)
+                    strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 372, 0)
                     Dim ct7 As ColumnText = New ColumnText(cb)
@@ -163,6 +168,7 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateInc").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 500, 360, 0)
+                    strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 360, 0)
                     Dim ct6 As ColumnText = New ColumnText(cb)
@@ -172,6 +178,7 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateInc").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 500, 347, 0)
+                    strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 347, 0)
                     Dim ct5 As ColumnText = New ColumnText(cb)
@@ -182,6 +189,7 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateInc").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 500, 333, 0)
+                    strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 333, 0)
                     Dim ct0 As ColumnText = New ColumnText(cb)
@@ -192,6 +200,7 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateInc").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 500, 320, 0)
+                    strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 320, 0)
                     Dim ct1 As ColumnText = New ColumnText(cb)
@@ -202,6 +211,7 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateInc").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 500, 310, 0)
+                    strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 310, 0)
                     Dim ct2 As ColumnText = New ColumnText(cb)
@@ -212,6 +222,7 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateInc").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 500, 295, 0)
+                    strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 295, 0)
                     Dim ct8 As ColumnText = New ColumnText(cb)
@@ -222,6 +233,7 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateInc").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 500, 280, 0)
+                    strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 280, 0)
                     Dim ct9 As ColumnText = New ColumnText(cb)
@@ -232,6 +244,7 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateInc").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 500, 262, 0)
+                    strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 262, 0)
                     Dim ct3 As ColumnText = New ColumnText(cb)
@@ -242,6 +255,7 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateInc").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 500, 248, 0)
+                    strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 248, 0)
                     Dim ct4 As ColumnText = New ColumnText(cb)
@@ -253,6 +267,7 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateInc").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 500, 238, 0)
+                    strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 238, 0)
                     Dim tb As ColumnText = New ColumnText(cb)
@@ -268,10 +283,13 @@ Partial Public Class Form1
                         strValue = ""
                         strValue = node.Item(strITRForm + "SecCode").InnerText
                         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 100, 220, 0)
+                        strValue = ""
                         strValue = node.Item(strITRForm + "SplRatePercent").InnerText
                         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 385, 220, 0)
+                        strValue = ""
                         strValue = node.Item(strITRForm + "SplRateInc").InnerText
                         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 500, 220, 0)
+                        strValue = ""
                         strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 220, 0)
                         Dim ct As ColumnText = New ColumnText(cb)
@@ -282,10 +300,13 @@ Partial Public Class Form1
                         strValue = ""
                         strValue = node.Item(strITRForm + "SecCode").InnerText
                         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 100, 207, 0)
+                        strValue = ""
                         strValue = node.Item(strITRForm + "SplRatePercent").InnerText
                         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 385, 207, 0)
+                        strValue = ""
                         strValue = node.Item(strITRForm + "SplRateInc").InnerText
                         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 500, 207, 0)
+                        strValue = ""
                         strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 207, 0)
                         Dim ct2 As ColumnText = New ColumnText(cb)
@@ -338,11 +359,13 @@ Partial Public Class Form1
             k -= 15
         Next
 
+        On Error GoTo 0
         cb.EndText()
         ' Closing the document finishes the PDF. The output file is complete only after this
         ' point.
         document.Close()
         fs.Close()
+        reader.Close()
     End Sub
 
 End Class

@@ -13,10 +13,6 @@ Partial Public Class Form1
     ''' called.
     ''' </summary>
     Sub LoadPage28()
-        ' Any failing statement is skipped and the next one runs. A missing XML node, an
-        ' unparsable date or a value shorter than its boxes therefore leaves that spot blank on
-        ' the page instead of stopping the method.
-        On Error Resume Next
         newFile = fileStr + "28.pdf"
         fontSize = 10
         Dim l As Integer
@@ -40,6 +36,10 @@ Partial Public Class Form1
         ' The template page is added first so the text drawn afterwards lies on top of it.
         cb.AddTemplate(page, 0, 0)
         cb.BeginText()
+        ' Any failing statement is skipped and the next one runs. A missing XML node, an
+        ' unparsable date or a value shorter than its boxes therefore leaves that spot blank on
+        ' the page instead of stopping the method.
+        On Error Resume Next
         ' strITRForm is placed directly before each element name, so it must carry the prefix and
         ' colon registered in nsmgr.
         text = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "TotalShareIncAOP", nsmgr).InnerText.ToString
@@ -60,10 +60,9 @@ Partial Public Class Form1
         ' The first payment row is drawn at y = 705, and each later row is 15 points lower.
         c2 = 705
         For Each childnode As XmlNode In xmlDoc.SelectNodes("//" + strITRForm + "ScheduleIT/" + strITRForm + "TaxPayment", nsmgr)
-            ' A TaxPayment element with more than three children ends the table. The note is
-            ' printed at a fixed spot and later payments are not drawn, but rows already drawn
-            ' stay.
-            If childnode.ChildNodes.Count <= 3 Then
+            ' More than three children under ScheduleIT end the table. The note is printed at a
+            ' fixed spot and later payments are not drawn, but rows already drawn stay.
+            If childnode.ParentNode.ChildNodes.Count <= 3 Then
                 text = ""
                 text = childnode.Item(strITRForm + "BSRCode").InnerText
                 c1 = 70
@@ -268,6 +267,7 @@ Partial Public Class Form1
                             ' block. Redrawing them on each pass puts them at the same spot.
                             text = childnodeFSI.ChildNodes(1).InnerText
                             cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text, 70, 210, 0)
+                            text = ""
                             text = childnodeFSI.ChildNodes(2).InnerText
                             cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text, 120, 210, 0)
                             text = ""
@@ -277,56 +277,79 @@ Partial Public Class Form1
                                 Case "IncFromHP"
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(0).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 315, 210, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(1).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 375, 210, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(2).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 435, 210, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(3).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 500, 210, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(4).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 570, 210, 0)
                                 Case "IncFromBusiness"
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(0).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 315, 190, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(1).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 375, 190, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(2).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 435, 190, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(3).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 500, 190, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(4).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 570, 190, 0)
                                 Case "IncCapGain"
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(0).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 315, 170, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(1).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 375, 170, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(2).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 435, 170, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(3).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 500, 170, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(4).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 570, 170, 0)
                                 Case "IncOthSrc"
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(0).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 315, 150, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(1).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 375, 150, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(2).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 435, 150, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(3).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 500, 150, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(4).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 570, 150, 0)
                                 Case "TotalCountryWise"
+                                    text = ""
                                     ' The country total row fills only four columns, so nothing is
                                     ' drawn at x = 570.
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(0).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 315, 135, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(1).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 375, 135, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(2).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 435, 135, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(l).ChildNodes(3).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 500, 135, 0)
                             End Select
@@ -339,6 +362,7 @@ Partial Public Class Form1
                             text = ""
                             text = childnodeFSI.ChildNodes(1).InnerText
                             cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text, 70, 120, 0)
+                            text = ""
                             text = childnodeFSI.ChildNodes(2).InnerText
                             cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text, 120, 120, 0)
                             text = ""
@@ -346,45 +370,64 @@ Partial Public Class Form1
                                 Case "IncFromHP"
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(0).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 315, 120, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(1).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 375, 120, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(2).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 435, 120, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(3).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 500, 120, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(4).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 570, 120, 0)
                                 Case "IncFromBusiness"
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(0).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 315, 100, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(1).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 375, 100, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(2).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 435, 100, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(3).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 500, 100, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(4).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 570, 100, 0)
                                 Case "IncCapGain"
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(0).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 315, 80, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(1).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 375, 80, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(2).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 435, 80, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(3).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 500, 80, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(4).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 570, 80, 0)
                                 Case "IncOthSrc"
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(0).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 315, 60, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(1).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 375, 60, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(2).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 435, 60, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(3).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 500, 60, 0)
+                                    text = ""
                                     text = childnodeFSI.ChildNodes.Item(r).ChildNodes(4).InnerText
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 570, 60, 0)
                                 Case "TotalCountryWise"
@@ -403,11 +446,13 @@ Partial Public Class Form1
                 Exit For
             End If
         Next
+        On Error GoTo 0
         ' The text block must be ended before the document is closed. Closing the document writes
         ' the page, and only then is the stream closed.
         cb.EndText()
         pdfDoc.Close()
         fileStream.Close()
+        pdfReader.Close()
     End Sub
 
 End Class

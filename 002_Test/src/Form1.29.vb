@@ -9,9 +9,6 @@ Partial Public Class Form1
     Inherits Form
 
     Sub LoadPage29()
-        ' Any failing statement is skipped and the next one runs. A missing XML element makes
-        ' InnerText throw, so that field is not drawn and the page is still written.
-        On Error Resume Next
         newFile = fileStr + "29.pdf"
 
         fontSize = 8
@@ -35,6 +32,9 @@ Partial Public Class Form1
         cb.AddTemplate(page, 0, 0)
 
         cb.BeginText()
+        ' Any failing statement is skipped and the next one runs. A missing XML element makes
+        ' InnerText throw, so that field is not drawn and the page is still written.
+        On Error Resume Next
         Dim strText As String = ""
         strText = a1
         ' Alignment 2 is right-aligned, so each value ends at its x. Alignment 0 is left-aligned
@@ -64,6 +64,7 @@ Partial Public Class Form1
             If node_j.ParentNode.ChildNodes.Count < 11 Then
 
 
+                strText = ""
                 strText = node_j.Item(strITRForm + "CountryCode").InnerText
                 cb.ShowTextAligned(0, strText, x, y, 0)
                 ' Clearing after each field means that if the next read throws, a blank string is
@@ -305,14 +306,15 @@ Partial Public Class Form1
             End If
         Next
 
+        On Error GoTo 0
         cb.EndText()
         ' Closing the document flushes the page into fs before the stream itself is closed.
         document.Close()
         fs.Close()
+        reader.Close()
     End Sub
 
     Sub LoadPage30()
-        On Error Resume Next
         newFile = fileStr + "30.pdf"
 
         fontSize = 8
@@ -335,6 +337,7 @@ Partial Public Class Form1
         cb.AddTemplate(page, 0, 0)
 
         cb.BeginText()
+        On Error Resume Next
         Dim x As Double
         Dim y As Double
         Dim page_no_j = 0
@@ -430,9 +433,11 @@ Partial Public Class Form1
             End If
         Next
 
+        On Error GoTo 0
         cb.EndText()
         document.Close()
         fs.Close()
+        reader.Close()
     End Sub
 
     Public Sub CombineMultiplePDFs(ByVal outFile As String)

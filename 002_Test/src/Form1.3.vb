@@ -8,9 +8,6 @@ Partial Public Class Form1
 
     Public Sub LoadPage2()
 
-        ' Any failing statement is skipped and drawing carries on, so a missing node leaves only
-        ' its own field blank.
-        On Error Resume Next
 
         newFile = fileStr + "2.pdf"
 
@@ -31,6 +28,9 @@ Partial Public Class Form1
         cb.AddTemplate(page1, 0, 0)
 
         cb.BeginText()
+        ' Any failing statement is skipped and drawing carries on, so a missing node leaves only
+        ' its own field blank.
+        On Error Resume Next
 
         Dim str As String
         ' This first date is drawn at whatever font size was set before this method ran.
@@ -41,6 +41,7 @@ Partial Public Class Form1
         cb.SetFontAndSize(bf, fontSize)
 
         Dim xPos As Double
+        str = ""
         str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "AuditDetails/" & strITRForm & "AuditedSection", nsmgr).InnerText
         ' The audit section decides where the date boxes start: 120 for 92E, 270 for 115JC,
         ' otherwise the section is printed and the boxes start at 420.
@@ -53,6 +54,7 @@ Partial Public Class Form1
             xPos = 420
         End If
 
+        str = ""
         str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "AuditDetails/" & strITRForm & "DateOfAudit", nsmgr).InnerText
         str = Format(CDate(str), "ddMMyy")
 
@@ -73,15 +75,16 @@ Partial Public Class Form1
 
         For Each node As XmlNode In xmlDoc.SelectNodes("//" & strITRForm & "PartA_GEN2/" & strITRForm & "PartnerOrMemberInfo", nsmgr)
 
-            ' If the parent holds more than ten child nodes, the list stops and "Details as
-            ' Attached" is printed instead.
-            If node.ParentNode.ChildNodes.Count <= 10 Then
+            ' If there are more than ten partners, the list stops and "Details as Attached" is
+            ' printed instead.
+            If node.ParentNode.SelectNodes(strITRForm & "PartnerOrMemberInfo", nsmgr).Count <= 10 Then
                 xPos = 80
                 recNum = recNum + 1
                 cb.ShowTextAligned(PdfContentByte.ALIGN_CENTER, recNum.ToString, xPos, height, 0)
 
                 fontSize = 6
                 cb.SetFontAndSize(bf, fontSize)
+                str = ""
                 str = node(strITRForm & "PartnerOrMemberName").InnerText
                 xPos = xPos + 20
                 cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, str, xPos, height, 0)
@@ -97,6 +100,7 @@ Partial Public Class Form1
                 fontSize = 10
                 cb.SetFontAndSize(bf, fontSize)
 
+                str = ""
                 ' Val drops trailing text and zeros, so "33.50" prints as 33.5.
                 str = Val(node(strITRForm & "SharePercentage").InnerText)
                 xPos = xPos + 140
@@ -214,17 +218,19 @@ Partial Public Class Form1
         str = ""
 
         ' Reads the flag from the first partner entry that has one; any value other than "YES"
-        ' ticks the second box.
-        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "PartnerOrMemberInfo/" & strITRForm & "PartnerForeignCompFlg", nsmgr).InnerText = "YES" Then
+        ' ticks the second box, and no flag ticks neither.
+        If xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "PartnerOrMemberInfo/" & strITRForm & "PartnerForeignCompFlg", nsmgr)?.InnerText = "YES" Then
             img.SetAbsolutePosition(322, 715)
             document.Add(img)
-        Else
+        ElseIf xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN2/" & strITRForm & "PartnerOrMemberInfo/" & strITRForm & "PartnerForeignCompFlg", nsmgr) IsNot Nothing Then
             img.SetAbsolutePosition(368, 715)
             document.Add(img)
         End If
+        On Error GoTo 0
         cb.EndText()
         document.Close()
         fs.Close()
+        reader.Close()
     End Sub
 
 End Class

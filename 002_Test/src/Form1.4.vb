@@ -18,11 +18,6 @@ Partial Public Class Form1
     ''' </summary>
     Sub LoadPage3()
 
-        ' Any failing statement is skipped and the next one runs. A missing XML element makes
-        ' SelectSingleNode return Nothing, so reading InnerText throws, the assignment is skipped,
-        ' and text keeps whatever it held before. Errors opening files are also passed over
-        ' silently.
-        On Error Resume Next
 
         ' For example, "C:\out\ITR" becomes "C:\out\ITR3.pdf". FileMode.Create below overwrites
         ' any file already at that path.
@@ -45,6 +40,11 @@ Partial Public Class Form1
         fontSize = 10
         cb.SetFontAndSize(bf, fontSize)
         cb.BeginText()
+        ' Any failing statement is skipped and the next one runs. A missing XML element makes
+        ' SelectSingleNode return Nothing, so reading InnerText throws, the assignment is skipped,
+        ' and text keeps whatever it held before. Errors opening or writing the files reach the
+        ' caller.
+        On Error Resume Next
 
         ' text is reset to "" before each lookup. If a lookup fails, the empty string is drawn
         ' instead of repeating the previous field's value. Keep the reset when adding fields.
@@ -230,19 +230,20 @@ Partial Public Class Form1
         text = ""
 
 
+        On Error GoTo 0
         ' EndText must close the text block opened by BeginText before other content is added to
         ' the same stream.
         cb.EndText()
         ' Page numbers in PdfReader start at 1, so this imports the third page of oldFile.
         Dim page As PdfImportedPage = writer1.GetImportedPage(reader, 3)
-        ' The form page is drawn after the text, so it lies on top of it. The numbers show only
-        ' where that page leaves the area unpainted.
-        cb.AddTemplate(page, 0, 0)
+        ' The form page is drawn after the text but under it, so the numbers lie on top of it.
+        writer1.DirectContentUnder.AddTemplate(page, 0, 0)
 
         ' Closing the Document finishes the PDF. It has to happen before the file stream is
         ' closed, or the output will be incomplete.
         doc1.Close()
         str5.Close()
+        reader.Close()
 
     End Sub
 

@@ -14,10 +14,6 @@ Partial Public Class Form1
     ''' nsmgr and bf must all be set before the call, because none of them is assigned here.
     ''' </summary>
     Public Sub LoadPage4()
-        ' Any failing statement is skipped and execution moves on. If a node is missing,
-        ' SelectSingleNode returns Nothing and reading InnerText throws, so that assignment is
-        ' skipped and the field is left blank.
-        On Error Resume Next
         ' For example, a fileStr of "C:\Out\Return" gives "C:\Out\Return4.pdf".
         newFile = fileStr + "4.pdf"
         Dim reader As New PdfReader(oldFile)
@@ -40,6 +36,10 @@ Partial Public Class Form1
         cb.SetFontAndSize(bf, fontSize)
 
         cb.BeginText()
+        ' Any failing statement is skipped and execution moves on. If a node is missing,
+        ' SelectSingleNode returns Nothing and reading InnerText throws, so that assignment is
+        ' skipped and the field is left blank.
+        On Error Resume Next
 
         ' Resetting text before each lookup matters under Resume Next. Without it, a skipped
         ' assignment would redraw the previous field's value in the next slot.
@@ -251,17 +251,18 @@ Partial Public Class Form1
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 440, 60, 0)
 
 
+        On Error GoTo 0
         cb.EndText()
         ' Page 4 of the blank form is the one copied. Every coordinate in this method is laid out
         ' for that page.
         Dim page As PdfImportedPage = writer.GetImportedPage(reader, 4)
-        ' Content drawn later paints over earlier content, so the form page lies above the values.
-        ' The values show through only where the form page is unfilled.
-        cb.AddTemplate(page, 0, 0)
+        ' The form page goes under the content, so the values lie above it.
+        writer.DirectContentUnder.AddTemplate(page, 0, 0)
         ' Close writes the finished PDF. It has to run before the stream is closed, or the file is
         ' left incomplete.
         document.Close()
         fs.Close()
+        reader.Close()
     End Sub
 
 End Class

@@ -15,9 +15,6 @@ Partial Public Class Form1
     ''' on the form.
     ''' </summary>
     Sub LoadPage5()
-        ' Any failed lookup or write is skipped silently and the next line runs, so one missing
-        ' XML element leaves its spot blank without stopping the page.
-        On Error Resume Next
         ' FileMode.Create below overwrites an existing file of this name.
         newFile = fileStr + "5.pdf"
         fontSize = 10
@@ -38,6 +35,9 @@ Partial Public Class Form1
         Dim page As PdfImportedPage = writer.GetImportedPage(reader, 5)
         cb.AddTemplate(page, 0, 0)
         cb.BeginText()
+        ' Until EndText any failed lookup is skipped and the next line runs, so one missing XML
+        ' element leaves its spot blank without stopping the page.
+        On Error Resume Next
         ' PDF coordinates are in points from the bottom-left corner, so rows step down the page as
         ' y falls by 15. With ALIGN_RIGHT the text ends at x: 440 is the column for item amounts
         ' and 550 the column for totals.
@@ -207,17 +207,20 @@ Partial Public Class Form1
                 cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 440, 105, 0)
             End If
         Next
+        text = ""
         text = xmlDoc.SelectSingleNode("//" + strITRForm + "PARTA_PL/" + strITRForm + "CreditsToPL/" + strITRForm + "OthIncome/" + strITRForm + "MiscOthIncome", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 440, 90, 0)
         text = ""
         ' Putting in total OTHER INCOME
         text = xmlDoc.SelectSingleNode("//" + strITRForm + "PARTA_PL/" + strITRForm + "CreditsToPL/" + strITRForm + "OthIncome/" + strITRForm + "TotOthIncome", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 550, 75, 0)
+        On Error GoTo 0
         ' EndText must close the BeginText block before the document is closed.
         cb.EndText()
         ' Closing the document finishes and flushes the PDF into fs, so it has to come before the
         ' stream is closed.
         document.Close()
         fs.Close()
+        reader.Close()
     End Sub
 End Class

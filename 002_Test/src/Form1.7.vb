@@ -3,17 +3,12 @@ Partial Public Class Form1
 
     ''' <summary>
     ''' Writes page 6 of the return. Before calling it, oldFile, fileStr, bf, xmlDoc, nsmgr and
-    ''' strITRForm must all be set, because any of them being unset fails silently here. Coordinates
-    ''' are PDF points from the bottom-left corner. Rows step down by 15 points; for example, 800,
-    ''' 785 and 770 are three consecutive lines. With ALIGN_RIGHT, x is where the text ends. Item
-    ''' figures end at x 440 and section totals end at x 550.
+    ''' strITRForm must all be set. Coordinates are PDF points from the bottom-left corner. Rows
+    ''' step down by 15 points; for example, 800, 785 and 770 are three consecutive lines. With
+    ''' ALIGN_RIGHT, x is where the text ends. Item figures end at x 440 and section totals end at
+    ''' x 550.
     ''' </summary>
     Public Sub LoadPage6()
-        ' Any failing statement is skipped and execution continues with the next one. A missing
-        ' XML node makes SelectSingleNode return Nothing, so reading InnerText fails, the
-        ' assignment is skipped and that field is left unprinted rather than stopping the page.
-        ' Errors opening the template or output file are also skipped silently.
-        On Error Resume Next
         Dim document As iTextSharp.text.Document
         Dim reader As iTextSharp.text.pdf.PdfReader
         Dim writer As iTextSharp.text.pdf.PdfWriter
@@ -39,6 +34,11 @@ Partial Public Class Form1
         ' Every figure on this page uses this one font and the 10-point size set above.
         contentByte.SetFontAndSize(bf, fontSize)
         contentByte.BeginText()
+        ' Any failing statement is skipped and execution continues with the next one. A missing
+        ' XML node makes SelectSingleNode return Nothing, so reading InnerText fails, the
+        ' assignment is skipped and that field is left unprinted rather than stopping the page.
+        ' Errors opening the template or output file reach the caller.
+        On Error Resume Next
         ' strITRForm is placed directly before every element name with no ":" added, so it must
         ' carry its own separator. For example, "p:" yields "//p:PARTA_PL/p:CreditsToPL/...". That
         ' prefix must be registered in nsmgr for the query to match. The leading "//" matches
@@ -196,15 +196,16 @@ Partial Public Class Form1
         nodeText = ""
         nodeText = xmlDoc.SelectSingleNode("//" + strITRForm + "PARTA_PL/" + strITRForm + "DebitsToPL/" + strITRForm + "DebitPlAcnt/" + strITRForm + "Hospitality", nsmgr).InnerText
         contentByte.ShowTextAligned(iTextSharp.text.pdf.PdfContentByte.ALIGN_RIGHT, nodeText, 550, 60, 0)
+        On Error GoTo 0
         ' Every ShowTextAligned call must stay between BeginText and EndText.
         contentByte.EndText()
-        ' The template page is added after the text, so in the content stream it paints over the
-        ' figures. Opaque areas on page 6 of the template would hide text placed beneath them.
+        ' The template page is added after the text but under it, so the figures lie on top of it.
         pdfpage = writer.GetImportedPage(reader, 6)
-        contentByte.AddTemplate(pdfpage, 0, 0)
+        writer.DirectContentUnder.AddTemplate(pdfpage, 0, 0)
         ' Closing the document finishes the PDF. The stream is closed after it, so the file is
         ' complete only once both calls have run.
         document.Close()
         fileStream.Close()
+        reader.Close()
     End Sub
 End Class

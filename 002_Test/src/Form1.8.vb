@@ -23,10 +23,6 @@ Partial Public Class Form1
     ''' </summary>
     Public Sub LoadPage7()
 
-        ' Any failing statement is skipped and the next one runs. A missing XML element makes
-        ' SelectSingleNode return Nothing, so reading InnerText fails, the assignment never
-        ' happens, and that field is printed blank.
-        On Error Resume Next
 
         newFile = fileStr + "7.pdf"
         fontSize = 10
@@ -63,6 +59,10 @@ Partial Public Class Form1
         ' that this method does not assign.
         cb.SetFontAndSize(bf, fontSize)
         cb.BeginText()
+        ' Any failing statement is skipped and the next one runs. A missing XML element makes
+        ' SelectSingleNode return Nothing, so reading InnerText fails, the assignment never
+        ' happens, and that field is printed blank.
+        On Error Resume Next
 
 
         ' Every path step is strITRForm followed by the element name, so strITRForm must hold the
@@ -423,18 +423,20 @@ Partial Public Class Form1
 
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strElementText, 550, 70, 0)
 
+        On Error GoTo 0
         ' The text object must be closed before the imported page is placed, since PDF does not
         ' allow drawing a form XObject inside a text object.
         cb.EndText()
 
         ' Page numbers in PdfReader start at 1, so 7 is the seventh page of oldFile.
         Dim page7 As PdfImportedPage = writer.GetImportedPage(reader, 7)
-        cb.AddTemplate(page7, 0, 0)
+        writer.DirectContentUnder.AddTemplate(page7, 0, 0)
 
 
         ' doc.Close finishes the PDF and must come before the stream is closed.
         doc.Close()
         fs.Close()
+        reader.Close()
 
     End Sub
 

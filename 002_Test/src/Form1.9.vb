@@ -10,10 +10,6 @@ Partial Public Class Form1
 
 
     Sub LoadPage8()
-        ' Any statement that fails is skipped and the run goes on. A missing XML element makes its
-        ' lookup return Nothing, so .InnerText throws and that field stays blank instead of ending
-        ' the page. A failure to open the template or the output file is skipped the same way.
-        On Error Resume Next
         ' Each page goes to its own file, and the 8 matches the template page imported below.
         newFile = fileStr + "8.pdf"
         fontSize = 10
@@ -36,6 +32,10 @@ Partial Public Class Form1
         cb.AddTemplate(page, 0, 0)
         Dim strText As String
         cb.BeginText()
+        ' Any statement that fails is skipped and the run goes on. A missing XML element makes its
+        ' lookup return Nothing, so .InnerText throws and that field stays blank instead of ending
+        ' the page. A failure to open the template or the output file reaches the caller.
+        On Error Resume Next
 
         '2(a)Debits in profit and loss account (i) Interest, if any, paid outside India on which tax is not deductible at source under the Act
         strText = xmlDoc.SelectSingleNode("//" & strITRForm & "PARTA_PL/" & strITRForm & "DebitsToPL/" & strITRForm & "DebitPlAcnt/" & strITRForm & "InterestExpdrtDtls/" & strITRForm & "NonResOtherCompany", nsmgr).InnerText
@@ -123,6 +123,7 @@ Partial Public Class Form1
         strText = xmlDoc.SelectSingleNode("//" & strITRForm & "PARTA_OI/" & strITRForm & "ProfDeviatDueAcctMeth", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strText, 550, 455, 0)
         strText = ""
+        cb.EndText()
         cb.BeginText()
         '25
         '25
@@ -244,12 +245,14 @@ Partial Public Class Form1
         strText = xmlDoc.SelectSingleNode("//" & strITRForm & "PARTA_OI/" & strITRForm & "AmtDisallUs36/" & strITRForm & "AppSuperAnnFundAmt", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strText, 435, 75, 0)
         strText = ""
+        On Error GoTo 0
         ' This closes the text block opened before the first amount.
         cb.EndText()
         ' Closing the document writes the page and the PDF trailer to newFile. Until then the file
         ' is incomplete.
         document.Close()
         fs.Close()
+        reader.Close()
 
     End Sub
 
