@@ -151,9 +151,9 @@ Public Class ItrPreviewTests
     <InlineData(22)>
     <InlineData(23)>
     <InlineData(26)>
-    Public Sub AFormWithoutTheReturnsPageGivesNoMergedFile(page As Integer)
+    Public Sub APageThatCannotBeWrittenGivesNoMergedFile(page As Integer)
         Dim merged = Preview(X("PartA_GEN1/OrgFirmInfo/AssesseeName/SurNameOrOrgName", "SHAH TRADERS"),
-                             Sub(form) WriteForm(form, page - 1))
+                             Sub(form) Directory.CreateDirectory(Path.Combine(Path.GetDirectoryName(form), "new" & page & ".pdf")))
         Assert.False(File.Exists(merged))
         Assert.True(page = 1 OrElse File.Exists(Path.Combine(Path.GetDirectoryName(merged), "new" & page - 1 & ".pdf")))
     End Sub
