@@ -5,7 +5,6 @@
 Public Class ReminderTests
     Implements IDisposable
 
-    Private ReadOnly T As Integer = Date.Today.Day
     Private ReadOnly Db As (Home As String, Db As String) = NewDatabase()
     Private Program As Process
     Private Window As String
@@ -15,12 +14,18 @@ Public Class ReminderTests
         Sql(Db.Db, "INSERT INTO AssesseeInfo (AssesseeNo, PAN, Assessee_Name) VALUES (101, 'ABCDE1234F', 'Alpha Traders'), (102, 'BCDEF2345G', 'Beta Textiles'), (103, 'CDEFG3456H', 'Gamma Sons')")
     End Sub
 
-    ''' <summary>A reminder for client 102 on a January day (Nothing: no date), shown that many days before.</summary>
-    Private Sub Remind(message As String, day As Integer?, before As Integer)
-        If day < 1 OrElse day > 31 Then Return   ' no such day in January: the case is left out
-        Sql(Db.Db, "INSERT INTO ReminderDetails (AssesseeNo, AssesseeName, ReminderMessage, ReminderDate, DaysBeforToRemind) VALUES (102, 'Beta Textiles', '" &
-            message & "', " & If(day Is Nothing, "NULL", "'2030-01-" & day.Value.ToString("00") & "'") & ", " & before & ")")
+    ''' <summary>A reminder for client 102 (Nothing: no message) dated that many days from today
+    ''' (Nothing: no date), shown that many days before.</summary>
+    Private Sub Remind(message As String, days As Integer?, before As Integer)
+        Sql(Db.Db, "INSERT INTO ReminderDetails (AssesseeNo, AssesseeName, ReminderMessage, ReminderDate, DaysBeforToRemind) VALUES (102, 'Beta Textiles', " &
+            If(message Is Nothing, "NULL", "'" & message & "'") & ", " &
+            If(days Is Nothing, "NULL", "'" & Date.Today.AddDays(days.Value).ToString("yyyy-MM-dd") & "'") & ", " & before & ")")
     End Sub
+
+    ''' <summary>Days from today to a date.</summary>
+    Private Shared Function DaysTo(day As Date) As Integer
+        Return day.Subtract(Date.Today).Days
+    End Function
 
     ''' <summary>Starts TPReminder.exe and waits for its first window.</summary>
     Private Sub Start(arg As String, Optional title As String = "GalreRen Reminder")
@@ -55,9 +60,9 @@ Public Class ReminderTests
 
     <Fact>
     Public Sub ReminderViewShowsTodaysRemindersOnlyAndReadOnly()
-        Remind("Pay advance tax", T, 0)
+        Remind("Pay advance tax", 0, 0)
         Remind("Call the bank", Nothing, 2)
-        Remind("Renew licence", T Mod 28 + 1, 0)
+        Remind("Renew licence", 1, 0)
         Start("0")
         Dim shown = Screen()
         Assert.Contains("Pay advance tax", shown)
@@ -65,7 +70,7 @@ Public Class ReminderTests
         Assert.DoesNotContain("Renew licence", shown)
         Assert.Contains("Message", shown)
         Assert.DoesNotContain("befor days", shown)
-        Assert.DoesNotContain("2030", shown)
+        Assert.DoesNotContain(Date.Today.Year.ToString(), shown)
         ClickCell(0, 320)
         Keys("F2 X Y Z Return")
         Assert.DoesNotContain("XYZ", Screen())
@@ -73,21 +78,34 @@ Public Class ReminderTests
 
     <Fact>
     Public Sub DueDayRuleHoldsAtItsEdges()
-        Remind("Upper edge", T, 3)
-        Remind("Already past", T - 1, 3)
-        Remind("Lower edge", T + 3, 3)
-        Remind("Not yet due", T + 4, 3)
+        Remind("Upper edge", 0, 3)
+        Remind("Already past", -1, 3)
+        Remind("Lower edge", 3, 3)
+        Remind("Not yet due", 4, 3)
         Start("0")
         Dim shown = Screen()
         Assert.Contains("Upper edge", shown)
         Assert.DoesNotContain("Already past", shown)
-        If T + 3 <= 31 Then Assert.Contains("Lower edge", shown)
+        Assert.Contains("Lower edge", shown)
         Assert.DoesNotContain("Not yet due", shown)
     End Sub
 
     <Fact>
+    Public Sub DueRuleTakesWholeDatesAcrossMonthsAndYears()
+        Dim monthStart = New Date(Date.Today.Year, Date.Today.Month, 1).AddMonths(1)
+        Remind("Next year", DaysTo(Date.Today.AddYears(1)), 0)
+        Remind("Last month", DaysTo(Date.Today.AddMonths(-1)), 0)
+        Remind("Month start", DaysTo(monthStart), DaysTo(monthStart))
+        Start("0")
+        Dim shown = Screen()
+        Assert.DoesNotContain("Next year", shown)
+        Assert.DoesNotContain("Last month", shown)
+        Assert.Contains("Month start", shown)
+    End Sub
+
+    <Fact>
     Public Sub DetailsSaveInsertsPickedClientAndUpdatesChangedRow()
-        Remind("Pay advance tax", T, 0)
+        Remind("Pay advance tax", 0, 0)
         Start("1")
         Assert.Contains("Message to Disply", Screen())
         ClickCell(1, 150)               ' the new row's client name: a list of the clients
@@ -108,8 +126,8 @@ Public Class ReminderTests
 
     <Fact>
     Public Sub ViewAllShowsEveryReminder()
-        Remind("Pay advance tax", T, 0)
-        Remind("Renew licence", T Mod 28 + 1, 0)
+        Remind("Pay advance tax", 0, 0)
+        Remind("Renew licence", 1, 0)
         Start("1")
         Assert.DoesNotContain("Renew licence", Screen())
         Click(Window, 45, 21, 837, 480)                   ' View All

@@ -61,11 +61,11 @@ Public Class frmReminderDetails
                         If Not IsDBNull(readerReminder("DaysBeforToRemind")) Then
                             Reminderdate = CDate(readerReminder("ReminderDate"))
 
-                            ' Only day-of-month numbers are compared; month and year are ignored.
-                            ' With a reminder date on day 20 and 5 days before, the start day is
-                            ' 15, so the row shows on days 15 to 20.
-                            DaysBeforReminder = Reminderdate.Day - readerReminder("DaysBeforToRemind")
-                            If System.DateTime.Now.Day - DaysBeforReminder <= readerReminder("DaysBeforToRemind") And System.DateTime.Now.Day - DaysBeforReminder >= 0 Then
+                            ' Whole dates are compared, so month and year ends count: with a
+                            ' reminder date of 3 January and 5 days before, the row shows from
+                            ' 29 December to 3 January.
+                            DaysBeforReminder = Reminderdate.Date.Subtract(System.DateTime.Now.Date).Days
+                            If DaysBeforReminder <= readerReminder("DaysBeforToRemind") And DaysBeforReminder >= 0 Then
                                 ' The first matching row switches name and message columns to
                                 ' wrapping text cells, once per load, when the argument is 0.
                                 If intRowCount = 0 Then
