@@ -47,6 +47,18 @@ Public Class ReminderTests
         Thread.Sleep(500)
     End Sub
 
+    Private Sub Type(text As String)
+        Tool("xdotool", "type --delay 50 """ & text & """")
+    End Sub
+
+    ''' <summary>Clicks Save Details; returns what the message box then says, and closes it.</summary>
+    Private Function Save() As String
+        Click(Window, 140, 21, 837, 480)
+        Dim said = Screen(WaitFor("TPReminder"))
+        Keys("Return")
+        Return said
+    End Function
+
     ''' <summary>What the screen shows, as tesseract reads it.</summary>
     Private Function Screen(Optional window As String = "root") As String
         Dim png = Path.Combine(Db.Home, "screen.png")
@@ -111,17 +123,29 @@ Public Class ReminderTests
         ClickCell(1, 150)               ' the new row's client name: a list of the clients
         Keys("alt+Down Down Down Down Return")
         ClickCell(1, 450)
-        Tool("xdotool", "type --delay 50 ""Renew licence""")
+        Type("Renew licence")
         Keys("Return")
         ClickCell(0, 450)
         Keys("ctrl+a BackSpace")
-        Tool("xdotool", "type --delay 50 ""Pay tax now""")
+        Type("Pay tax now")
         Keys("Return")
-        Click(Window, 140, 21, 837, 480)                  ' Save Details
-        Assert.Contains("Saved", Screen(WaitFor("TPReminder")))
-        Keys("Return")
+        Assert.Contains("Saved", Save())
         Assert.Equal({"1|102|Beta Textiles|Pay tax now", "2|103|Gamma Sons|Renew licence"},
                      Sql(Db.Db, "SELECT ReminderID, AssesseeNo, AssesseeName, ReminderMessage FROM ReminderDetails ORDER BY ReminderID"))
+    End Sub
+
+    <Fact>
+    Public Sub SavingANewRowTwiceKeepsOneReminder()
+        Start("1")
+        ClickCell(0, 150)
+        Keys("alt+Down Down Down Down Return")
+        ClickCell(0, 450)
+        Type("Renew licence")
+        Keys("Return")
+        Assert.Contains("Saved", Save())
+        Assert.Contains("Saved", Save())
+        Assert.Equal({"1|103|Gamma Sons|Renew licence"},
+                     Sql(Db.Db, "SELECT ReminderID, AssesseeNo, AssesseeName, ReminderMessage FROM ReminderDetails"))
     End Sub
 
     <Fact>

@@ -169,6 +169,14 @@ err1:
             workCRJB = New OleDb.OleDbCommandBuilder(daReminder)
 
             daReminder.Update(dsReminder.Tables("ReminderDetails"))
+            If newEnt Then
+                ' The new record's ID goes into the hidden cell, so a later save updates it.
+                dbcmdReminder = New OleDb.OleDbCommand("SELECT MAX(ReminderID) AS NewID FROM ReminderDetails", CnTPReminder)
+                readerReminder = dbcmdReminder.ExecuteReader()
+                readerReminder.Read()
+                sprReminder_Sheet1.Cells(i, 0).Text = readerReminder("NewID")
+                readerReminder.Close()
+            End If
         Next
         MsgBox("Saved")
         CnTPReminder.Close()
