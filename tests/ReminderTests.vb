@@ -149,6 +149,17 @@ Public Class ReminderTests
     End Sub
 
     <Fact>
+    Public Sub SaveErrorIsShown()
+        Start("1")
+        ClickCell(0, 450)               ' a message, and no client picked
+        Type("Renew licence")
+        Keys("Return")
+        Dim said = Save()
+        Assert.DoesNotContain("Saved", said)
+        Assert.Contains("AssesseeNo", said)
+    End Sub
+
+    <Fact>
     Public Sub ViewAllShowsEveryReminder()
         Remind("Pay advance tax", 0, 0)
         Remind("Renew licence", 1, 0)

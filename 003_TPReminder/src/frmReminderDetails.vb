@@ -183,7 +183,7 @@ err1:
 
         Exit Sub
 err1:
-
+        MsgBox(Err.Description)
 
         CnTPReminder.Close()
 
