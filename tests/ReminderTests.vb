@@ -116,6 +116,13 @@ Public Class ReminderTests
     End Sub
 
     <Fact>
+    Public Sub LoadErrorIsShown()
+        Remind(Nothing, 0, 0)
+        Start("0", "TPReminder")
+        Assert.Contains("DBNull", Screen(Window))
+    End Sub
+
+    <Fact>
     Public Sub DetailsSaveInsertsPickedClientAndUpdatesChangedRow()
         Remind("Pay advance tax", 0, 0)
         Start("1")

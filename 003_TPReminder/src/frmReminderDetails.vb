@@ -114,6 +114,7 @@ nextRec:
         CnTPReminder.Close()
         Exit Sub
 err1:
+        MsgBox(Err.Description)
         readerReminder.Close()
         CnTPReminder.Close()
     End Sub
