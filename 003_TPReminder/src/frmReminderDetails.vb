@@ -69,7 +69,7 @@ Public Class frmReminderDetails
                                 ' The first matching row switches name and message columns to
                                 ' wrapping text cells, once per load, when the argument is 0.
                                 If intRowCount = 0 Then
-                                    If My.Application.CommandLineArgs(0) = 0 Then
+                                    If My.Application.CommandLineArgs.Count > 0 AndAlso My.Application.CommandLineArgs(0) = 0 Then
                                         Dim cT As New FarPoint.Win.Spread.CellType.TextCellType
                                         cT.WordWrap = True
                                         cT.Multiline = True
@@ -100,7 +100,7 @@ Public Class frmReminderDetails
                 sprReminder_Sheet1.Cells(intRowCount, 4).Text = IIf(IsDBNull(readerReminder("ReminderDate")), Date.Now.Date, readerReminder("ReminderDate"))
                 sprReminder_Sheet1.Cells(intRowCount, 5).Text = readerReminder("DaysBeforToRemind")
 
-                If My.Application.CommandLineArgs(0) = 0 Then
+                If My.Application.CommandLineArgs.Count > 0 AndAlso My.Application.CommandLineArgs(0) = 0 Then
                     ' Rows grow to fit the wrapped message text in reminder view.
                     sprReminder_Sheet1.RowHeader.Rows(intRowCount).Height = sprReminder_Sheet1.RowHeader.Rows(intRowCount).GetPreferredHeight()
                 End If
