@@ -5,7 +5,6 @@
 Public Class ReminderTests
     Implements IDisposable
 
-    Private ReadOnly T As Integer = Date.Today.Day
     Private ReadOnly Db As (Home As String, Db As String) = NewDatabase()
     Private Program As Process
     Private Window As String
@@ -15,12 +14,18 @@ Public Class ReminderTests
         Sql(Db.Db, "INSERT INTO AssesseeInfo (AssesseeNo, PAN, Assessee_Name) VALUES (101, 'ABCDE1234F', 'Alpha Traders'), (102, 'BCDEF2345G', 'Beta Textiles'), (103, 'CDEFG3456H', 'Gamma Sons')")
     End Sub
 
-    ''' <summary>A reminder for client 102 on a January day (Nothing: no date), shown that many days before.</summary>
-    Private Sub Remind(message As String, day As Integer?, before As Integer)
-        If day < 1 OrElse day > 31 Then Return   ' no such day in January: the case is left out
-        Sql(Db.Db, "INSERT INTO ReminderDetails (AssesseeNo, AssesseeName, ReminderMessage, ReminderDate, DaysBeforToRemind) VALUES (102, 'Beta Textiles', '" &
-            message & "', " & If(day Is Nothing, "NULL", "'2030-01-" & day.Value.ToString("00") & "'") & ", " & before & ")")
+    ''' <summary>A reminder for client 102 (Nothing: no message) dated that many days from today
+    ''' (Nothing: no date), shown that many days before.</summary>
+    Private Sub Remind(message As String, days As Integer?, before As Integer)
+        Sql(Db.Db, "INSERT INTO ReminderDetails (AssesseeNo, AssesseeName, ReminderMessage, ReminderDate, DaysBeforToRemind) VALUES (102, 'Beta Textiles', " &
+            If(message Is Nothing, "NULL", "'" & message & "'") & ", " &
+            If(days Is Nothing, "NULL", "'" & Date.Today.AddDays(days.Value).ToString("yyyy-MM-dd") & "'") & ", " & before & ")")
     End Sub
+
+    ''' <summary>Days from today to a date.</summary>
+    Private Shared Function DaysTo(day As Date) As Integer
+        Return day.Subtract(Date.Today).Days
+    End Function
 
     ''' <summary>Starts TPReminder.exe and waits for its first window.</summary>
     Private Sub Start(arg As String, Optional title As String = "GalreRen Reminder")
@@ -42,6 +47,18 @@ Public Class ReminderTests
         Thread.Sleep(500)
     End Sub
 
+    Private Sub Type(text As String)
+        Tool("xdotool", "type --delay 50 """ & text & """")
+    End Sub
+
+    ''' <summary>Clicks Save Details; returns what the message box then says, and closes it.</summary>
+    Private Function Save() As String
+        Click(Window, 140, 21, 837, 480)
+        Dim said = Screen(WaitFor("TPReminder"))
+        Keys("Return")
+        Return said
+    End Function
+
     ''' <summary>What the screen shows, as tesseract reads it.</summary>
     Private Function Screen(Optional window As String = "root") As String
         Dim png = Path.Combine(Db.Home, "screen.png")
@@ -55,9 +72,9 @@ Public Class ReminderTests
 
     <Fact>
     Public Sub ReminderViewShowsTodaysRemindersOnlyAndReadOnly()
-        Remind("Pay advance tax", T, 0)
+        Remind("Pay advance tax", 0, 0)
         Remind("Call the bank", Nothing, 2)
-        Remind("Renew licence", T Mod 28 + 1, 0)
+        Remind("Renew licence", 1, 0)
         Start("0")
         Dim shown = Screen()
         Assert.Contains("Pay advance tax", shown)
@@ -65,7 +82,7 @@ Public Class ReminderTests
         Assert.DoesNotContain("Renew licence", shown)
         Assert.Contains("Message", shown)
         Assert.DoesNotContain("befor days", shown)
-        Assert.DoesNotContain("2030", shown)
+        Assert.DoesNotContain(Date.Today.Year.ToString(), shown)
         ClickCell(0, 320)
         Keys("F2 X Y Z Return")
         Assert.DoesNotContain("XYZ", Screen())
@@ -73,43 +90,86 @@ Public Class ReminderTests
 
     <Fact>
     Public Sub DueDayRuleHoldsAtItsEdges()
-        Remind("Upper edge", T, 3)
-        Remind("Already past", T - 1, 3)
-        Remind("Lower edge", T + 3, 3)
-        Remind("Not yet due", T + 4, 3)
+        Remind("Upper edge", 0, 3)
+        Remind("Already past", -1, 3)
+        Remind("Lower edge", 3, 3)
+        Remind("Not yet due", 4, 3)
         Start("0")
         Dim shown = Screen()
         Assert.Contains("Upper edge", shown)
         Assert.DoesNotContain("Already past", shown)
-        If T + 3 <= 31 Then Assert.Contains("Lower edge", shown)
+        Assert.Contains("Lower edge", shown)
         Assert.DoesNotContain("Not yet due", shown)
     End Sub
 
     <Fact>
+    Public Sub DueRuleTakesWholeDatesAcrossMonthsAndYears()
+        Dim monthStart = New Date(Date.Today.Year, Date.Today.Month, 1).AddMonths(1)
+        Remind("Next year", DaysTo(Date.Today.AddYears(1)), 0)
+        Remind("Last month", DaysTo(Date.Today.AddMonths(-1)), 0)
+        Remind("Month start", DaysTo(monthStart), DaysTo(monthStart))
+        Start("0")
+        Dim shown = Screen()
+        Assert.DoesNotContain("Next year", shown)
+        Assert.DoesNotContain("Last month", shown)
+        Assert.Contains("Month start", shown)
+    End Sub
+
+    <Fact>
+    Public Sub LoadErrorIsShown()
+        Remind(Nothing, 0, 0)
+        Start("0", "TPReminder")
+        Assert.Contains("DBNull", Screen(Window))
+    End Sub
+
+    <Fact>
     Public Sub DetailsSaveInsertsPickedClientAndUpdatesChangedRow()
-        Remind("Pay advance tax", T, 0)
+        Remind("Pay advance tax", 0, 0)
         Start("1")
         Assert.Contains("Message to Disply", Screen())
         ClickCell(1, 150)               ' the new row's client name: a list of the clients
         Keys("alt+Down Down Down Down Return")
         ClickCell(1, 450)
-        Tool("xdotool", "type --delay 50 ""Renew licence""")
+        Type("Renew licence")
         Keys("Return")
         ClickCell(0, 450)
         Keys("ctrl+a BackSpace")
-        Tool("xdotool", "type --delay 50 ""Pay tax now""")
+        Type("Pay tax now")
         Keys("Return")
-        Click(Window, 140, 21, 837, 480)                  ' Save Details
-        Assert.Contains("Saved", Screen(WaitFor("TPReminder")))
-        Keys("Return")
+        Assert.Contains("Saved", Save())
         Assert.Equal({"1|102|Beta Textiles|Pay tax now", "2|103|Gamma Sons|Renew licence"},
                      Sql(Db.Db, "SELECT ReminderID, AssesseeNo, AssesseeName, ReminderMessage FROM ReminderDetails ORDER BY ReminderID"))
     End Sub
 
     <Fact>
+    Public Sub SavingANewRowTwiceKeepsOneReminder()
+        Start("1")
+        ClickCell(0, 150)
+        Keys("alt+Down Down Down Down Return")
+        ClickCell(0, 450)
+        Type("Renew licence")
+        Keys("Return")
+        Assert.Contains("Saved", Save())
+        Assert.Contains("Saved", Save())
+        Assert.Equal({"1|103|Gamma Sons|Renew licence"},
+                     Sql(Db.Db, "SELECT ReminderID, AssesseeNo, AssesseeName, ReminderMessage FROM ReminderDetails"))
+    End Sub
+
+    <Fact>
+    Public Sub SaveErrorIsShown()
+        Start("1")
+        ClickCell(0, 450)               ' a message, and no client picked
+        Type("Renew licence")
+        Keys("Return")
+        Dim said = Save()
+        Assert.DoesNotContain("Saved", said)
+        Assert.Contains("AssesseeNo", said)
+    End Sub
+
+    <Fact>
     Public Sub ViewAllShowsEveryReminder()
-        Remind("Pay advance tax", T, 0)
-        Remind("Renew licence", T Mod 28 + 1, 0)
+        Remind("Pay advance tax", 0, 0)
+        Remind("Renew licence", 1, 0)
         Start("1")
         Assert.DoesNotContain("Renew licence", Screen())
         Click(Window, 45, 21, 837, 480)                   ' View All

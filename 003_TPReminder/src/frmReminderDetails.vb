@@ -61,15 +61,15 @@ Public Class frmReminderDetails
                         If Not IsDBNull(readerReminder("DaysBeforToRemind")) Then
                             Reminderdate = CDate(readerReminder("ReminderDate"))
 
-                            ' Only day-of-month numbers are compared; month and year are ignored.
-                            ' With a reminder date on day 20 and 5 days before, the start day is
-                            ' 15, so the row shows on days 15 to 20.
-                            DaysBeforReminder = Reminderdate.Day - readerReminder("DaysBeforToRemind")
-                            If System.DateTime.Now.Day - DaysBeforReminder <= readerReminder("DaysBeforToRemind") And System.DateTime.Now.Day - DaysBeforReminder >= 0 Then
+                            ' Whole dates are compared, so month and year ends count: with a
+                            ' reminder date of 3 January and 5 days before, the row shows from
+                            ' 29 December to 3 January.
+                            DaysBeforReminder = Reminderdate.Date.Subtract(System.DateTime.Now.Date).Days
+                            If DaysBeforReminder <= readerReminder("DaysBeforToRemind") And DaysBeforReminder >= 0 Then
                                 ' The first matching row switches name and message columns to
                                 ' wrapping text cells, once per load, when the argument is 0.
                                 If intRowCount = 0 Then
-                                    If My.Application.CommandLineArgs(0) = 0 Then
+                                    If My.Application.CommandLineArgs.Count > 0 AndAlso My.Application.CommandLineArgs(0) = 0 Then
                                         Dim cT As New FarPoint.Win.Spread.CellType.TextCellType
                                         cT.WordWrap = True
                                         cT.Multiline = True
@@ -100,7 +100,7 @@ Public Class frmReminderDetails
                 sprReminder_Sheet1.Cells(intRowCount, 4).Text = IIf(IsDBNull(readerReminder("ReminderDate")), Date.Now.Date, readerReminder("ReminderDate"))
                 sprReminder_Sheet1.Cells(intRowCount, 5).Text = readerReminder("DaysBeforToRemind")
 
-                If My.Application.CommandLineArgs(0) = 0 Then
+                If My.Application.CommandLineArgs.Count > 0 AndAlso My.Application.CommandLineArgs(0) = 0 Then
                     ' Rows grow to fit the wrapped message text in reminder view.
                     sprReminder_Sheet1.RowHeader.Rows(intRowCount).Height = sprReminder_Sheet1.RowHeader.Rows(intRowCount).GetPreferredHeight()
                 End If
@@ -114,6 +114,7 @@ nextRec:
         CnTPReminder.Close()
         Exit Sub
 err1:
+        MsgBox(Err.Description)
         readerReminder.Close()
         CnTPReminder.Close()
     End Sub
@@ -169,13 +170,21 @@ err1:
             workCRJB = New OleDb.OleDbCommandBuilder(daReminder)
 
             daReminder.Update(dsReminder.Tables("ReminderDetails"))
+            If newEnt Then
+                ' The new record's ID goes into the hidden cell, so a later save updates it.
+                dbcmdReminder = New OleDb.OleDbCommand("SELECT MAX(ReminderID) AS NewID FROM ReminderDetails", CnTPReminder)
+                readerReminder = dbcmdReminder.ExecuteReader()
+                readerReminder.Read()
+                sprReminder_Sheet1.Cells(i, 0).Text = readerReminder("NewID")
+                readerReminder.Close()
+            End If
         Next
         MsgBox("Saved")
         CnTPReminder.Close()
 
         Exit Sub
 err1:
-
+        MsgBox(Err.Description)
 
         CnTPReminder.Close()
 
