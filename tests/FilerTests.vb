@@ -166,6 +166,20 @@ Public Class FilerTests
         Next
     End Sub
 
+    ''' <summary>An intimation whose subject names the return's date where the PAN stands: client
+    ''' -1, its document in the year's folder with the slashes made part of its name.</summary>
+    <Fact>
+    Public Sub SubjectTokenWithSlashesIsFiledInsideItsFolderByEveryReader()
+        For Each way In {Reader.Pop3S, Reader.Imap, Reader.Outlook}
+            Dim office As New FilerOffice(way)
+            office.Deliver(MailText(FilerOffice.Cpc, "Intimation U/S 143(1) for return 02/01/2013 for AY 2012-13",
+                                    "Dear Taxpayer, intimation enclosed", "intimation.pdf", PdfBytes("dated")))
+            office.Check()
+            Assert.Equal({"-1|Unknown - Not Present In Master|Intimation U/S 143(1)|2012|02_01_2013"}, office.Rows())
+            Assert.True(File.Exists(office.Doc("Document Manager\Intimation\AY-2012\-1-Intimation-02_01_2013-" & FilerOffice.Received & ".pdf")), way.ToString())
+        Next
+    End Sub
+
     <Fact>
     Public Sub ZipEntryThatWouldLeaveItsFolderIsRefused()
         Dim office As New FilerOffice(Reader.Pop3S)

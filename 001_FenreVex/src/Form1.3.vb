@@ -1850,16 +1850,17 @@ ErrHandler:
     End Sub
 
     ''' <summary>
-    ''' Replaces every character listed by Path.GetInvalidFileNameChars, including '\' and ':', with
-    ''' '_'. A value taken from a mail therefore cannot add folders or break a path: "AB:CD" gives
-    ''' "AB_CD". Nothing is returned unchanged, and an empty string stays empty.
+    ''' Replaces every character listed by Path.GetInvalidFileNameChars, and '\' (which Mono's list
+    ''' leaves out though MONO_IOMAP reads it as a separator), with '_'. A value taken from a mail
+    ''' therefore cannot add folders or break a path: "AB/CD" gives "AB_CD". Nothing is returned
+    ''' unchanged, and an empty string stays empty.
     ''' </summary>
     Private Shared Function ToFileNamePart(ByVal strName As String) As String
         If strName Is Nothing Then Return strName
         For Each c As Char In System.IO.Path.GetInvalidFileNameChars()
             strName = strName.Replace(c, "_"c)
         Next
-        Return strName
+        Return strName.Replace("\"c, "_"c)
     End Function
 
 End Class

@@ -204,7 +204,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = Space(5)
+                    PANNumber = ToFileNamePart(Space(5))
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
@@ -412,7 +412,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = PAN
+                    PANNumber = ToFileNamePart(PAN)
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
@@ -578,7 +578,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = PANExplit(12)
+                    PANNumber = ToFileNamePart(PANExplit(12))
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
@@ -773,7 +773,7 @@ Partial Public Class Form1
 
                     Else
                         AssesseeNoNew = -1
-                        PANNumber = PANExplit(2)
+                        PANNumber = ToFileNamePart(PANExplit(2))
                         DateOfBirth = ""
                         AssessName = "Unknown - Not Present In Master"
                         If AY <> "" Then
@@ -975,7 +975,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = Space(5)
+                    PANNumber = ToFileNamePart(Space(5))
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
@@ -1184,7 +1184,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = MailSubject.Substring(AckNoIndex, 10).ToUpper
+                    PANNumber = ToFileNamePart(MailSubject.Substring(AckNoIndex, 10).ToUpper)
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
@@ -1357,7 +1357,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = MailSubject.Substring(InStr(MailSubject, "PAN") + 2, 11).Trim
+                    PANNumber = ToFileNamePart(MailSubject.Substring(InStr(MailSubject, "PAN") + 2, 11).Trim)
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
