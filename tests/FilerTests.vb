@@ -28,6 +28,19 @@ Public Class FilerTests
         FilesCpcAndAdditionalMail(Reader.Pop3)
     End Sub
 
+    ''' <summary>With no Additional Email set, only the CPC senders' mail is filed.</summary>
+    <Fact>
+    Public Sub WithoutAdditionalEmailAStrangersMailIsLeftByEveryReader()
+        For Each way In {Reader.Pop3S, Reader.Imap, Reader.Outlook}
+            Dim office As New FilerOffice(way)
+            Sql(office.Db, "UPDATE DocumentSetting SET AdditionalEmail = NULL")
+            office.Deliver(KindMail(MailKind.Intimation143, Client.A, "pdf"))
+            office.Deliver(KindMail(MailKind.Intimation143, Client.C, "pdf", "stranger@example.com"))
+            office.Check()
+            Assert.Equal({RowOf(MailKind.Intimation143, Client.A)}, office.Rows())
+        Next
+    End Sub
+
     <Fact>
     Public Sub ImapCheckFilesCpcAndAdditionalMailOfEveryFolder()
         Dim office = FilesCpcAndAdditionalMail(Reader.Imap)

@@ -254,7 +254,7 @@ err_Handler:
                         ' form.
                         If TheMessage.AddressFrom(0).Mailbox.ToLower = "<intimations@cpc.gov.in>" Or TheMessage.AddressFrom(0).Mailbox.ToLower = "<donotreply@incometaxindiaefiling.gov.in>" Or TheMessage.AddressFrom(0).Mailbox.ToLower = "<donotreply@incometaxindia.gov.in>" Or TheMessage.AddressFrom(0).Mailbox.Contains("incometax") Then
                             CheckIntimationAndAcknowledgementPop3(TheMessage)
-                        Else
+                        ElseIf Not IsNothing(strAdditionalEmail) Then
                             For k = 0 To strAdditionalEmail.Length - 1
                                 If TheMessage.AddressFrom(0).Mailbox.ToLower = "<" & strAdditionalEmail(k).ToLower & ">" And Not strAdditionalEmail(k).Trim = "" Then
                                     CheckIntimationAndAcknowledgementPop3(TheMessage)
@@ -459,7 +459,7 @@ err_Handler:
                 ' older reader, this path has no "incometax" substring match.
                 If strMessage.Headers.From.Address.ToLower = "intimations@cpc.gov.in" Or strMessage.Headers.From.Address.ToLower = "donotreply@incometaxindiaefiling.gov.in" Or strMessage.Headers.From.Address.ToLower = "donotreply@incometaxindia.gov.in" Then
                     CheckIntimationAndAcknowledgementPop3SSL(pop3Client.GetMessage(i))
-                Else
+                ElseIf Not IsNothing(strAdditionalEmail) Then
                     For j = 0 To strAdditionalEmail.Length - 1
                         ' Additional senders are split on commas only and compared as written,
                         ' apart from case. A space after a comma therefore stays part of the
