@@ -45,6 +45,21 @@ Public Class FilerKindTests
                            (MailKind.ItrV, Client.Unknown, "zip"), (MailKind.Confirmation, Client.Unlisted, "zip"))
     End Sub
 
+    ''' <summary>Both acknowledgements with the PAN masked in its middle (ABCXXXXX4K) are filed for
+    ''' their clients.</summary>
+    <Fact>
+    Public Sub AcknowledgementMaskedInTheMiddleIsFiledByEveryReader()
+        For Each way In Readers
+            Dim office As New FilerOffice(way)
+            office.Deliver(KindMail(MailKind.ItrV, Client.A, "zip").Replace(Client.A.XMasked, Client.A.Masked.ToUpper()))
+            office.Deliver(KindMail(MailKind.Confirmation, Client.B, "pdf").Replace(Client.B.XMasked, Client.B.Masked.ToUpper()))
+            office.Check()
+            Assert.Equal({RowOf(MailKind.ItrV, Client.A), RowOf(MailKind.Confirmation, Client.B)}, office.Rows())
+            office.AssertProtected(CopyName(MailKind.ItrV, Client.A), Client.A, DocText(MailKind.ItrV, Client.A))
+            office.AssertProtected(CopyName(MailKind.Confirmation, Client.B), Client.B, DocText(MailKind.Confirmation, Client.B))
+        Next
+    End Sub
+
     <Fact>
     Public Sub EReceiptOfItrVIsFiledByEveryReader()
         FiledByEveryReader((MailKind.EReceipt, Client.A, "pdf"), (MailKind.EReceipt, Client.B, "zip"),

@@ -800,7 +800,8 @@ Partial Public Class Form1
                 strReturnDate = strURNT.Substring(0, 2) + "/" + strURNT.Substring(2, 2) + "/20" + strURNT.Substring(4, 2)
 
                 ' Each "XXX" run becomes '%', then any single X left becomes '%' too: "ABCXXXXX9Z"
-                ' gives "ABC%%%9Z". The whole pattern is used as a single LIKE, unlike the
+                ' gives "ABC%%%9Z". A LIKE filter takes wildcards only at its ends, so the text
+                ' before the first '%' and after the last one are matched apart, as in the
                 ' two-part filter of the intimation branches.
                 strPAN = Microsoft.VisualBasic.Replace(Microsoft.VisualBasic.Replace(parts(12).ToUpper, "XXX", "%"), "X", "%")
 
@@ -810,7 +811,7 @@ Partial Public Class Form1
                 varTemp = msg.Body
 
                 strReceiptDate = CDate(strInfo).ToString("dd-MM-yyyy")
-                strSearchString = "PAN Like '" + strPAN + "'"
+                strSearchString = "PAN Like '" + Split(strPAN, "%")(0) + "%' And PAN Like '%" + Mid(strPAN, InStrRev(strPAN, "%") + 1) + "'"
                 If dtAssessee.Select(strSearchString).Length > 0 Then
                     For RK = 0 To (dtAssessee.Select(strSearchString).Length - 1)
                         lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(RK)("AssesseeNo"))
@@ -1001,7 +1002,7 @@ Partial Public Class Form1
                     strAY = varTemp.ToString.Substring(varTemp.ToString.IndexOf("has been") - 5, 4)
                     strAY = ToFileNamePart(strAY)
                     strReceiptDate = CDate(strInfo).ToString("dd-MM-yyyy")
-                    strSearchString = "PAN Like '" + strPAN + "'"
+                    strSearchString = "PAN Like '" + Split(strPAN, "%")(0) + "%' And PAN Like '%" + Mid(strPAN, InStrRev(strPAN, "%") + 1) + "'"
                     If dtAssessee.Select(strSearchString).Length > 0 Then
                         For intLoop = 0 To (dtAssessee.Select(strSearchString).Length - 1)
                             lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(intLoop)("AssesseeNo"))

@@ -493,13 +493,13 @@ Partial Public Class Form1
                 DOB = msg.MessagePart.Body
                 ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
-                If dtAssessee.Select("PAN Like '" & PAN & "'").Length > 0 Then
-                    For i As Short = 0 To (dtAssessee.Select("PAN Like '" & PAN & "'").Length - 1)
+                If dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'").Length > 0 Then
+                    For i As Short = 0 To (dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'").Length - 1)
 
-                        AssesseeNoNew = Val(dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("AssesseeNo"))
-                        PANNumber = CStr(dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("PAN"))
-                        DateOfBirth = CStr(IIf(IsDBNull(dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("Date_of_Birth")), "", dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("Date_of_Birth")))
-                        AssessName = CStr(dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("Assessee_Name"))
+                        AssesseeNoNew = Val(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("AssesseeNo"))
+                        PANNumber = CStr(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("PAN"))
+                        DateOfBirth = CStr(IIf(IsDBNull(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("Date_of_Birth")), "", dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("Date_of_Birth")))
+                        AssessName = CStr(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("Assessee_Name"))
                         If DateOfBirth = "" Then Continue For
 
                         If AY <> "" Then
@@ -662,13 +662,13 @@ Partial Public Class Form1
 
                     ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
-                    If dtAssessee.Select("PAN Like '" & PAN & "'").Length > 0 Then
-                        For i As Short = 0 To (dtAssessee.Select("PAN Like '" & PAN & "'").Length - 1)
+                    If dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'").Length > 0 Then
+                        For i As Short = 0 To (dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'").Length - 1)
 
-                            AssesseeNoNew = Val(dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("AssesseeNo"))
-                            PANNumber = CStr(dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("PAN"))
-                            DateOfBirth = CStr(IIf(IsDBNull(dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("Date_of_Birth")), "", dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("Date_of_Birth")))
-                            AssessName = CStr(dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("Assessee_Name"))
+                            AssesseeNoNew = Val(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("AssesseeNo"))
+                            PANNumber = CStr(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("PAN"))
+                            DateOfBirth = CStr(IIf(IsDBNull(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("Date_of_Birth")), "", dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("Date_of_Birth")))
+                            AssessName = CStr(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("Assessee_Name"))
                             If DateOfBirth = "" Then Continue For
 
                             If AY <> "" Then

@@ -379,7 +379,7 @@ Partial Public Class Form1
                 AY = ToFileNamePart((Microsoft.VisualBasic.Right(email_sub, 9)).Substring(0, 4))
                 strData = pr_MsgBody
                 ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                Pan_Number = "PAN Like '" + PAN_No_Pos + "'"
+                Pan_Number = "PAN Like '" + Split(PAN_No_Pos, "%")(0) + "%' And PAN Like '%" + Mid(PAN_No_Pos, InStrRev(PAN_No_Pos, "%") + 1) + "'"
                 Dim dr As DataRow
                 If dtAssessee.Select(Pan_Number).Length > 0 Then
                     For Each dr In dtAssessee.Select(Pan_Number)
@@ -491,7 +491,7 @@ Partial Public Class Form1
                     AY = ToFileNamePart(strData.ToString.Substring(txtposition - 5, 4))
 
                     ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                    Pan_Number = "PAN Like '" + PAN_No_Pos + "'"
+                    Pan_Number = "PAN Like '" + Split(PAN_No_Pos, "%")(0) + "%' And PAN Like '%" + Mid(PAN_No_Pos, InStrRev(PAN_No_Pos, "%") + 1) + "'"
                     Dim dr As DataRow
                     If dtAssessee.Select(Pan_Number).Length > 0 Then
                         For Each dr In dtAssessee.Select(Pan_Number)
