@@ -83,6 +83,31 @@ Public Class FilerKindTests
         FiledByEveryReader((MailKind.Others, Client.A, "pdf"), (MailKind.Others, Client.B, "pdf"), (MailKind.Others, Client.Unknown, "pdf"))
     End Sub
 
+    ''' <summary>A later intimation and acknowledgement for the same client and year, their PDFs
+    ''' smaller than the first ones, are filed beside them: each protected copy shows its own
+    ''' mail's text.</summary>
+    <Fact>
+    Public Sub LaterMailForTheSameClientAndYearIsFiledBesideTheFirstByEveryReader()
+        Dim kinds = {MailKind.Intimation143, MailKind.Confirmation}
+        For Each way In Readers
+            Dim office As New FilerOffice(way)
+            For Each kind In kinds
+                office.Deliver(KindMail(kind, Client.D, "pdf", document:=PdfBytes("first", 3000)))
+            Next
+            office.Check()
+            Sql(office.Db, "UPDATE DocumentSetting SET SearchDate = '01/01/2021'")
+            For Each kind In kinds
+                office.Deliver(KindMail(kind, Client.D, "pdf", sent:="Tue, 03 Jan 2023 12:00:00 +0000", document:=PdfBytes("second")))
+            Next
+            office.Check()
+            Assert.True(office.Rows().Length = 4, way.ToString() & ": " & String.Join("; ", office.Rows()))
+            For Each kind In kinds
+                office.AssertProtected(CopyName(kind, Client.D), Client.D, "first")
+                office.AssertProtected(CopyName(kind, Client.D).Replace(FilerOffice.Received, "03-01-2023"), Client.D, "second")
+            Next
+        Next
+    End Sub
+
     <Fact>
     Public Sub SameMailTwiceIsFiledOnceByEveryReader()
         For Each way In Readers

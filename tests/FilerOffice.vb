@@ -176,14 +176,15 @@ End Class
 
 ''' <summary>Mails and their attachments, made as the tax department sends them.</summary>
 Public Module FilerMail
-    ''' <summary>A one-page PDF that shows text.</summary>
-    Public Function PdfBytes(text As String) As Byte()
+    ''' <summary>A one-page PDF that shows text; a comment of pad characters after its header moves
+    ''' its objects further in.</summary>
+    Public Function PdfBytes(text As String, Optional pad As Integer = 0) As Byte()
         Dim content = "BT /F1 12 Tf 10 50 Td (" & text & ") Tj ET"
         Dim objects = {"<< /Type /Catalog /Pages 2 0 R >>", "<< /Type /Pages /Kids [3 0 R] /Count 1 >>",
             "<< /Type /Page /Parent 2 0 R /MediaBox [0 0 300 100] /Contents 4 0 R /Resources << /Font << /F1 5 0 R >> >> >>",
             "<< /Length " & content.Length & " >>" & vbLf & "stream" & vbLf & content & vbLf & "endstream",
             "<< /Type /Font /Subtype /Type1 /BaseFont /Helvetica >>"}
-        Dim pdf As New StringBuilder("%PDF-1.4" & vbLf), offsets As New List(Of Integer)
+        Dim pdf As New StringBuilder("%PDF-1.4" & vbLf & If(pad > 0, "%" & New String("-"c, pad) & vbLf, "")), offsets As New List(Of Integer)
         For i = 0 To objects.Length - 1
             offsets.Add(pdf.Length)
             pdf.Append(i + 1 & " 0 obj" & vbLf & objects(i) & vbLf & "endobj" & vbLf)
@@ -222,11 +223,13 @@ Public Module FilerMail
         Return kind.ToString() & " " & who.Pan
     End Function
 
-    ''' <summary>A mail of a kind for a client, its PDF attached as pdf, zip or dat (a zip so named).
-    ''' A zip holds the PDF as entry (kind.pdf when not given).</summary>
+    ''' <summary>A mail of a kind for a client, its PDF (document, or one showing DocText) attached
+    ''' as pdf, zip or dat (a zip so named). A zip holds the PDF as entry (kind.pdf when not
+    ''' given).</summary>
     Public Function KindMail(kind As MailKind, who As Client, ext As String, Optional from As String = Nothing,
-                             Optional sent As String = FilerOffice.Sent, Optional entry As String = Nothing) As String
-        Dim pdf = PdfBytes(DocText(kind, who))
+                             Optional sent As String = FilerOffice.Sent, Optional entry As String = Nothing,
+                             Optional document As Byte() = Nothing) As String
+        Dim pdf = If(document, PdfBytes(DocText(kind, who)))
         Dim content = If(ext = "pdf", pdf, ZipBytes(If(entry, kind.ToString() & ".pdf"), pdf))
         Dim m = who.Masked, x = who.XMasked
         Select Case kind

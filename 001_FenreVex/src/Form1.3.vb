@@ -312,10 +312,10 @@ Partial Public Class Form1
                                 ' "17-Intimation-<PAN>-<dd-MM-yyyy>.pdf".
                                 strFilePath = DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Intimation-" + strPAN + "-" + strAY + ".pdf"
                                 strFilePathTemp = DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Intimation-" + strPAN + "-" + strReceiptDate + ".pdf"
-                                ' Dir returns "" when the file is absent. An existing plain copy
-                                ' for this assessee and AY therefore stops the attachment from
-                                ' being written again, though the row above is still inserted.
-                                If Dir(strFilePath) = "" Then
+                                ' Dir returns "" when the file is absent. Only an existing
+                                ' protected copy for this receipt date stops the attachment from
+                                ' being written; a plain copy of an earlier mail is written over.
+                                If Dir(strFilePathTemp) = "" Then
                                     ' EndsWith is case-sensitive, so ".PDF", ".ZIP" or ".DAT"
                                     ' match none of the three branches, and the row stays without
                                     ' a file.
@@ -329,7 +329,7 @@ Partial Public Class Form1
                                         binFw = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
-                                        fs = System.IO.File.OpenWrite(strFilePath)
+                                        fs = System.IO.File.Create(strFilePath)
                                         ' Both streams are closed before AddPassword, so the PDF
                                         ' is complete on disk when it is read.
                                         myStream.WriteTo(fs) 'write the stream to file
@@ -609,7 +609,7 @@ Partial Public Class Form1
                                 ' other intimation files in the same AY folder.
                                 strFilePath = DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Intimation245-" + strPAN + "-" + strAY + ".pdf"
                                 strFilePathTemp = DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Intimation245-" + strPAN + "-" + strReceiptDate + ".pdf"
-                                If Dir(strFilePath) = "" Then
+                                If Dir(strFilePathTemp) = "" Then
                                     If (msg.Attachments(1)).Filename.EndsWith(".pdf") Then
 
                                         BL = msg.Attachments(1) 'get the first attachment
@@ -618,7 +618,7 @@ Partial Public Class Form1
                                         binBS = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
-                                        BFS = System.IO.File.OpenWrite(strFilePath)
+                                        BFS = System.IO.File.Create(strFilePath)
                                         BS.WriteTo(BFS) 'write the stream to file
                                         BS.Close()
                                         BFS.Close()
@@ -1089,7 +1089,7 @@ Partial Public Class Form1
                                             binCPW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                             'open the file at location specified
-                                            CPFS = System.IO.File.OpenWrite(strFilePath)
+                                            CPFS = System.IO.File.Create(strFilePath)
                                             CPS.WriteTo(CPFS) 'write the stream to file
                                             CPS.Close()
                                             CPFS.Close()
@@ -1255,7 +1255,7 @@ Partial Public Class Form1
                                         binRPW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
-                                        RPFS = System.IO.File.OpenWrite(strFilePath)
+                                        RPFS = System.IO.File.Create(strFilePath)
                                         RPS.WriteTo(RPFS) 'write the stream to file
                                         RPS.Close()
                                         RPFS.Close()
@@ -1492,7 +1492,7 @@ Partial Public Class Form1
                                         binRCW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
-                                        RCFS = System.IO.File.OpenWrite(strFilePath)
+                                        RCFS = System.IO.File.Create(strFilePath)
                                         RCS.WriteTo(RCFS) 'write the stream to file
                                         RCS.Close()
                                         RCFS.Close()
@@ -1631,18 +1631,18 @@ Partial Public Class Form1
                             If Not System.IO.Directory.Exists(DBPath + "Document Manager\Intimation\AY-" + strAY) Then
                                 System.IO.Directory.CreateDirectory(DBPath + "Document Manager\Intimation\AY-" + strAY)
                             End If
-                            ' Both names are built, but only strFilePath is written, and it is
-                            ' left unprotected.
+                            ' Both names are built, but only strFilePathTemp, named by receipt
+                            ' date, is written, and it is left unprotected.
                             strFilePath = DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Intimation154-" + ToFileNamePart(strPAN) + "-" + strAY + ".pdf"
                             strFilePathTemp = DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Intimation154-" + ToFileNamePart(strPAN) + "-" + strReceiptDate + ".pdf"
-                            If Dir(strFilePath) = "" Then
+                            If Dir(strFilePathTemp) = "" Then
                                 RCEP = msg.Attachments(1) 'get the first attachment
 
                                 RCES = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
                                 binRCEW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                 'open the file at location specified
-                                RCEFS = System.IO.File.OpenWrite(strFilePath)
+                                RCEFS = System.IO.File.OpenWrite(strFilePathTemp)
                                 RCES.WriteTo(RCEFS) 'write the stream to file
                                 RCES.Close()
                                 RCEFS.Close()
@@ -1748,7 +1748,7 @@ Partial Public Class Form1
                                     binOTW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                     'open the file at location specified
-                                    OTFS = System.IO.File.OpenWrite(strFilePath)
+                                    OTFS = System.IO.File.Create(strFilePath)
                                     OTS.WriteTo(OTFS) 'write the stream to file
                                     OTS.Close()
                                     OTFS.Close()

@@ -126,9 +126,9 @@ Partial Public Class Form1
                                 End If
                                 PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation-" & PANNumber & "-" & AY & ".pdf"
                                 Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation-" & PANNumber & "-" & ReceiptNo & ".pdf"
-                                If Dir(PDFFilePath, FileAttribute.Normal) = "" Then
+                                If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     If msg.FindAllAttachments.Item(0).FileName.EndsWith(".pdf") = True Then
-                                        Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
+                                        Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
                                         msg.FindAllAttachments.Item(0).Save(PDFFileStream)
                                         PDFFileStream.Close()
                                         If IsDate(DateOfBirth) Then
@@ -335,9 +335,9 @@ Partial Public Class Form1
                                 End If
                                 PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation245-" & PANNumber & "-" & AY & ".pdf"
                                 Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation245-" & PANNumber & "-" & ReceiptNo & ".pdf"
-                                If Dir(PDFFilePath, FileAttribute.Normal) = "" Then
+                                If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     If msg.FindAllAttachments.Item(0).FileName.EndsWith(".pdf") = True Then
-                                        Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
+                                        Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
                                         msg.FindAllAttachments.Item(0).Save(PDFFileStream)
                                         PDFFileStream.Close()
                                         If IsDate(DateOfBirth) Then
@@ -738,7 +738,7 @@ Partial Public Class Form1
                                                 File.Delete(PDFFilePathTemp)
                                             End If
                                         ElseIf msg.FindAllAttachments.Item(0).FileName.EndsWith(".pdf") Then
-                                            Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
+                                            Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
 
                                             msg.FindAllAttachments.Item(0).Save(PDFFileStream)
                                             PDFFileStream.Close()
@@ -896,7 +896,7 @@ Partial Public Class Form1
                                 Dim PDFFilePathTemp As String = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Receipt-" & PANNumber & "-" & ReceiptNo & ".pdf"
                                 If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     If msg.FindAllAttachments.Item(0).FileName.EndsWith(".pdf") = True Then
-                                        Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
+                                        Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
                                         msg.FindAllAttachments.Item(0).Save(PDFFileStream)
                                         PDFFileStream.Close()
                                         Do
@@ -1105,7 +1105,7 @@ Partial Public Class Form1
                                 Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation154-" & PANNumber & "-" & ReceiptNo & ".pdf"
                                 If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     If msg.FindAllAttachments.Item(0).FileName.EndsWith(".pdf") = True Then
-                                        Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
+                                        Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
                                         msg.FindAllAttachments.Item(0).Save(PDFFileStream)
                                         PDFFileStream.Close()
                                         Do
@@ -1228,8 +1228,8 @@ Partial Public Class Form1
                             End If
                             PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation154-" & PANNumber & "-" & AY & ".pdf"
                             Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation154-" & PANNumber & "-" & ReceiptNo & ".pdf"
-                            If Dir(PDFFilePath, FileAttribute.Normal) = "" Then
-                                Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
+                            If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
+                                Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePathTemp)
                                 msg.FindAllAttachments.Item(0).Save(PDFFileStream)
                                 PDFFileStream.Close()
                             End If
@@ -1326,7 +1326,7 @@ Partial Public Class Form1
                                 PDFFilePath = DBPath & "Document Manager\Others\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Others-" & PANNumber & ".pdf"
                                 Dim PDFFilePathTemp As String = DBPath & "Document Manager\Others\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Others-" & PANNumber & "-" & ReceiptNo & ".pdf"
                                 If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
-                                    Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
+                                    Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
                                     msg.FindAllAttachments.Item(0).Save(PDFFileStream)
                                     PDFFileStream.Close()
                                     If IsDate(DateOfBirth) Then

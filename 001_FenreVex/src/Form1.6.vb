@@ -87,7 +87,7 @@ Partial Public Class Form1
                                 End If
                                 FN = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNo.ToString & "-Intimation-" + PAN_No + "-" + AY + ".pdf"
                                 IM = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNo.ToString & "-Intimation-" + PAN_No + "-" + ReceipDate + ".pdf"
-                                If Dir(FN) = "" Then
+                                If Dir(IM) = "" Then
                                     If msg.Attachments.Count > 0 Then
                                         If msg.Attachments(1).FileName.EndsWith(".pdf") Then
                                             For Each olAttachmentItem In msg.Attachments
@@ -249,7 +249,7 @@ Partial Public Class Form1
                                 End If
                                 FN = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNo.ToString & "-Intimation245-" + PAN_No + "-" + AY + ".pdf"
                                 IM = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNo.ToString & "-Intimation245-" + PAN_No + "-" + ReceipDate + ".pdf"
-                                If Dir(FN) = "" Then
+                                If Dir(IM) = "" Then
                                     If msg.Attachments.Count > 0 Then
                                         If msg.Attachments(1).FileName.EndsWith(".pdf") Then
                                             For Each olAttachmentItem In msg.Attachments
@@ -911,10 +911,10 @@ Partial Public Class Form1
                         End If
                         FN = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNo.ToString & "-Intimation154-" + PAN_No + "-" + AY + ".pdf"
                         IM = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNo.ToString & "-Intimation154-" + PAN_No + "-" + ReceipDate + ".pdf"
-                        If Dir(FN) = "" Then
+                        If Dir(IM) = "" Then
                             If msg.Attachments.Count > 0 Then
                                 For Each olAttachmentItem In msg.Attachments
-                                    olAttachmentItem.SaveToFile(FN)
+                                    olAttachmentItem.SaveToFile(IM)
                                 Next
                             End If
                         End If
