@@ -108,6 +108,37 @@ Public Class FilerKindTests
         Next
     End Sub
 
+    ''' <summary>A mail whose document cannot be written (a folder stands in its way) is left
+    ''' unfiled, the reason shown in a manual run, and a later run files it once the way is clear.</summary>
+    <Fact>
+    Public Sub MailWhoseDocumentCannotBeWrittenIsFiledByALaterRunOfEveryReader()
+        For Each way In Readers
+            Dim office As New FilerOffice(way)
+            Dim blocker = office.Doc("Document Manager\Intimation\AY-2012\1-Intimation-ABCDE1234K-2012.pdf")
+            Directory.CreateDirectory(blocker)
+            office.Deliver(KindMail(MailKind.Intimation143, Client.A, "pdf"))
+            If way = Reader.Pop3S Then
+                Try
+                    office.Start("user 1")
+                    FilerOffice.Answer("Mail checking startted")
+                    Assert.Contains(Path.GetFileName(blocker), FilerOffice.Answer(Path.GetFileName(blocker)))
+                    FilerOffice.Answer("Checking Mail Completed Successfully")
+                    office.WaitForEnd()
+                Finally
+                    office.StopProgram()
+                End Try
+            Else
+                office.Check()
+            End If
+            Assert.Empty(office.Rows())
+            Directory.Delete(blocker)
+            Sql(office.Db, "UPDATE DocumentSetting SET SearchDate = '01/01/2021'")
+            office.Check()
+            Assert.Equal({RowOf(MailKind.Intimation143, Client.A)}, office.Rows())
+            office.AssertProtected(CopyName(MailKind.Intimation143, Client.A), Client.A, DocText(MailKind.Intimation143, Client.A))
+        Next
+    End Sub
+
     <Fact>
     Public Sub SameMailTwiceIsFiledOnceByEveryReader()
         For Each way In Readers

@@ -24,8 +24,8 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub CheckIntimationAndAcknowledgementPop3(ByVal msg As SmtPop.MimeMessage)
         ' Any runtime error in any branch jumps to ErrHandler: a short subject, a missing marker
-        ' in the body or a date CDate cannot read. Rows inserted and files written before the
-        ' error stay as they are; nothing is rolled back.
+        ' in the body or a date CDate cannot read. A row inserted before the error is taken back;
+        ' files written stay as they are.
         On Error GoTo ErrHandler
         Dim lngAssesseeNo As Long
         Dim varTemp As Object
@@ -1844,9 +1844,18 @@ Partial Public Class Form1
         Exit Sub
 
 ErrHandler:
-        ' The error is only shown. The sub then ends with this mail possibly half filed, and the
-        ' caller gets no exception.
+        ' The error is shown, the search closed and a row already inserted for this mail taken
+        ' back, so that a later run files the mail again. The caller gets no exception.
         MsgBox(Err.Description)
+        If Not IsNothing(drSearch) Then drSearch.Close()
+        If cmd.CommandText <> "" Then
+            cmd = New OleDbCommand("Delete From [Assessee Document Manager] Where PAN =? And ReceiptDate =? And MailSubject =? And AY =?", cnAssessee)
+            cmd.Parameters.AddWithValue("@PAN", strPAN)
+            cmd.Parameters.AddWithValue("@ReceiptDate", strReceiptDate)
+            cmd.Parameters.AddWithValue("@MailSubject", strMailSubject)
+            cmd.Parameters.AddWithValue("@AY", strAY)
+            cmd.ExecuteNonQuery()
+        End If
 
     End Sub
 

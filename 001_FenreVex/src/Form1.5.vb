@@ -1419,6 +1419,18 @@ Partial Public Class Form1
         End If
         Exit Sub
 L1:
+        ' The mail is not filed: a manual run says why, the search is closed and a row already
+        ' inserted for this mail is taken back, so that a later run files the mail again.
+        If blnManualRun = True Then MsgBox(Err.Description)
+        If Not IsNothing(readerAssesseeSearch) Then readerAssesseeSearch.Close()
+        If cmdAssessee.CommandText <> "" Then
+            cmdAssessee = New OleDb.OleDbCommand("Delete From [Assessee Document Manager] Where PAN =? And ReceiptDate =? And MailSubject =? And AY =?", cnAssessee)
+            cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
+            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+            cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject)
+            cmdAssessee.Parameters.AddWithValue("@AY", AY)
+            cmdAssessee.ExecuteNonQuery()
+        End If
     End Sub
 
     Private Shared Function AttachmentFileName(ByVal msg As OpenPop.Mime.Message) As String

@@ -1047,6 +1047,18 @@ Partial Public Class Form1
         End If
         Exit Sub
 L1:
+        ' The mail is not filed: a manual run says why, the search is closed and a row already
+        ' inserted for this mail is taken back, so that a later run files the mail again.
+        If blnManualRun = True Then MsgBox(Err.Description)
+        If Not IsNothing(objReader) Then objReader.Close()
+        If objCmd.CommandText <> "" Then
+            objCmd = New OleDb.OleDbCommand("Delete From [Assessee Document Manager] Where PAN =? And ReceiptDate =? And MailSubject =? And AY =?", cnAssessee)
+            objCmd.Parameters.AddWithValue("@PAN", PAN_No)
+            objCmd.Parameters.AddWithValue("@ReceiptDate", ReceipDate)
+            objCmd.Parameters.AddWithValue("@MailSubject", email_sub)
+            objCmd.Parameters.AddWithValue("@AY", AY)
+            objCmd.ExecuteNonQuery()
+        End If
     End Sub
 
 End Class
