@@ -81,6 +81,37 @@ Public Class FilerTests
         Assert.Equal({RowOf(MailKind.Intimation143, Client.A)}, office.Rows())
     End Sub
 
+    ''' <summary>A meeting request (an item that is not a mail) is passed over: the mail after it
+    ''' in the folder's scan, in a folder and in the Inbox, is still filed.</summary>
+    <Fact>
+    Public Sub OutlookPassesOverAMeetingRequest()
+        Dim office As New FilerOffice(Reader.Outlook)
+        office.Deliver(KindMail(MailKind.Intimation143, Client.A, "pdf"))
+        office.Deliver(KindMail(MailKind.Intimation143, Client.B, "pdf"), "CPC")
+        For Each folder In {"Inbox", "CPC"}
+            File.WriteAllText(Path.Combine(office.Store, "Personal", folder, "zz-meeting.ics"), "BEGIN:VCALENDAR" & vbCrLf & "METHOD:REQUEST" & vbCrLf & "END:VCALENDAR" & vbCrLf)
+        Next
+        office.Check()
+        Assert.Equal({RowOf(MailKind.Intimation143, Client.A), RowOf(MailKind.Intimation143, Client.B)}, office.Rows())
+    End Sub
+
+    ''' <summary>A search date that reads as no date stops the Outlook check with a message:
+    ''' nothing is filed and the date stays for the office to put right.</summary>
+    <Fact>
+    Public Sub OutlookCheckWithAnUnreadableSearchDateSaysSoAndFilesNothing()
+        Dim office As New FilerOffice(Reader.Outlook, searchDate:="31/02/2023")
+        office.Deliver(KindMail(MailKind.Intimation143, Client.A, "pdf"))
+        Try
+            office.Start()
+            Assert.Contains("31-02-2023", FilerOffice.Answer("31-02-2023"))     ' the date as the masked box shows it
+            WaitFor("GalreRen Document Manager")
+            Assert.Empty(office.Rows())
+            Assert.Equal({"31/02/2023"}, Sql(office.Db, "SELECT SearchDate FROM DocumentSetting"))
+        Finally
+            office.StopProgram()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub SettingsChooseTheCheckOrEndTheRun()
         ' No DocumentSetting row: the process ends at once.

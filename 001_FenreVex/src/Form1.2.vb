@@ -25,8 +25,8 @@ Partial Public Class Form1
     ''' descended into, so its own items are never read here.
     ''' </summary>
     Private Sub RecursiveCheckMail(ByVal oFld As Microsoft.Office.Interop.Outlook.Folder)
-        ' Any error, such as an item that is not a MailItem, ends the scan of this folder and
-        ' returns silently to the caller.
+        ' An item that is not a MailItem, such as a meeting request, is passed over. Any error ends
+        ' the scan of this folder and returns silently to the caller.
         On Error GoTo Err_trap
         Dim c As Long
         Dim ichk As Int16
@@ -45,10 +45,10 @@ Partial Public Class Form1
                 c = oitms.Count
                 ' Outlook collections are 1-based, so indices run from Count down to 1.
                 While c >= 1
-                    Dim mail As Outlook.MailItem = oitms(c)
+                    Dim mail As Outlook.MailItem = TryCast(oitms(c), Outlook.MailItem)
                     ' The search date is inclusive here; CDate parses the masked text using the
                     ' current culture.
-                    If mail.ReceivedTime >= CDate(mskSearchDate.Text) Then
+                    If Not IsNothing(mail) AndAlso mail.ReceivedTime >= CDate(mskSearchDate.Text) Then
                         If mail.SenderEmailAddress.ToLower = "intimations@cpc.gov.in" Or mail.SenderEmailAddress.ToLower = "donotreply@incometaxindiaefiling.gov.in" Or mail.SenderEmailAddress.ToLower = "donotreply@incometaxindia.gov.in" Then
                             CheckIntimationAndAcknowledgement(mail)
                         Else
@@ -130,15 +130,16 @@ Err_trap:
         End If
         oItms = oFld.Items
         lblStatus.Text = "Checking Mails in Folder " & oFld.Name
-        ' From here on, a failing statement is skipped and the loop continues instead of reaching
-        ' Err_trap.
-        On Error Resume Next
+        ' An item that is not a mail is passed over; any failing statement, a search date that
+        ' reads as no date or a failed update, goes to Err_trap, which says so, and the search
+        ' date stays.
+        On Error GoTo Err_trap
         c = oItms.Count
         While c >= 1
-            Dim mail As Outlook.MailItem = oItms(c)
+            Dim mail As Outlook.MailItem = TryCast(oItms(c), Outlook.MailItem)
             ' Strictly later than the search date, unlike the inclusive check in the recursive
             ' scan.
-            If mail.ReceivedTime > CDate(mskSearchDate.Text) Then
+            If Not IsNothing(mail) AndAlso mail.ReceivedTime > CDate(mskSearchDate.Text) Then
                 If mail.SenderEmailAddress.ToLower = "intimations@cpc.gov.in" Or mail.SenderEmailAddress.ToLower = "donotreply@incometaxindiaefiling.gov.in" Or mail.SenderEmailAddress.ToLower = "donotreply@incometaxindia.gov.in" Then
                     CheckIntimationAndAcknowledgement(mail)
                 Else
@@ -173,7 +174,7 @@ Err_trap:
         Exit Sub
 Err_trap:
         MsgBox(Err.Description)
-        oNs.Logoff()
+        If Not IsNothing(oNs) Then oNs.Logoff()
     End Sub
     Private Sub btnCheckMail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCheckMail.Click
         CheckMail2()

@@ -1,9 +1,9 @@
 ' Stand-in for the host program Outlook, reached through Microsoft.Office.Interop.Outlook. It is a
 ' plain mail store on disk, not Outlook: the folder named by the environment variable OUTLOOK_STORE
 ' holds one subfolder per store (a top-level folder); each subfolder of a store is a mail folder,
-' nested to any depth; each .eml file in a mail folder is one mail item, read with MimeKit. A
-' store's "Inbox" subfolder is its Inbox; the first store's (by name, ignoring case) is the
-' default Inbox.
+' nested to any depth; each .eml file in a mail folder is one mail item, read with MimeKit, and
+' each .ics file a meeting request (an item that is not a mail). A store's "Inbox" subfolder is
+' its Inbox; the first store's (by name, ignoring case) is the default Inbox.
 ' Only the members that 001_FenreVex calls (Form1.2.vb's CheckMail2 and RecursiveCheckMail), and
 ' MailItem.Body and SaveAs for handing a mail on to the CDO-based filing.
 Imports System.IO
@@ -129,19 +129,20 @@ Namespace Microsoft.Office.Interop.Outlook
         End Property
     End Class
 
-    ' The mail items of a folder (its .eml files), 1-based, ordered by file name (ignoring case).
+    ' The items of a folder (its .eml and .ics files), 1-based, ordered by file name (ignoring
+    ' case); as in Outlook, an item is an Object, a MailItem or not.
     Public Class Items
 
-        Private ReadOnly _list As New List(Of MailItem)
+        Private ReadOnly _list As New List(Of Object)
 
         Friend Sub New(ByVal folderPath As String)
             Dim paths As New List(Of String)
             For Each p As String In Directory.GetFiles(folderPath)
-                If p.EndsWith(".eml", StringComparison.OrdinalIgnoreCase) Then paths.Add(p)
+                If p.EndsWith(".eml", StringComparison.OrdinalIgnoreCase) Or p.EndsWith(".ics", StringComparison.OrdinalIgnoreCase) Then paths.Add(p)
             Next
             paths.Sort(StringComparer.OrdinalIgnoreCase)
             For Each p As String In paths
-                _list.Add(New MailItem(p))
+                _list.Add(If(p.EndsWith(".ics", StringComparison.OrdinalIgnoreCase), CObj(New MeetingItem()), New MailItem(p)))
             Next
         End Sub
 
@@ -151,13 +152,17 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Default Public ReadOnly Property Item(ByVal Index As Object) As MailItem
+        Default Public ReadOnly Property Item(ByVal Index As Object) As Object
             Get
                 Dim i As Integer = CInt(Index)
                 If i < 1 OrElse i > _list.Count Then Throw New IndexOutOfRangeException("Item index out of range: " & i)
                 Return _list(i - 1)
             End Get
         End Property
+    End Class
+
+    ' A meeting request: an item of a mail folder that is not a MailItem.
+    Public Class MeetingItem
     End Class
 
     ' One .eml file; it is read when a member is first asked for.
