@@ -39,8 +39,9 @@ Module RegistryAccess
         Dim strKeyVal As String
         Try
             ' These read and write under Registry.LocalMachine, so the values are shared by every
-            ' user of the machine.
-            rkRegKey = Registry.LocalMachine.CreateSubKey(KeyName)
+            ' user of the machine. The key is opened read-only, so a user who may not write there
+            ' can still read; a missing key gives "".
+            rkRegKey = Registry.LocalMachine.OpenSubKey(KeyName)
             strKeyVal = rkRegKey.GetValue(SubKeyEntry, "").ToString
             Return strKeyVal
         Catch ex As NullReferenceException
