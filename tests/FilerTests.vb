@@ -28,6 +28,19 @@ Public Class FilerTests
         FilesCpcAndAdditionalMail(Reader.Pop3)
     End Sub
 
+    ''' <summary>With no Additional Email set, only the CPC senders' mail is filed.</summary>
+    <Fact>
+    Public Sub WithoutAdditionalEmailAStrangersMailIsLeftByEveryReader()
+        For Each way In {Reader.Pop3S, Reader.Imap, Reader.Outlook}
+            Dim office As New FilerOffice(way)
+            Sql(office.Db, "UPDATE DocumentSetting SET AdditionalEmail = NULL")
+            office.Deliver(KindMail(MailKind.Intimation143, Client.A, "pdf"))
+            office.Deliver(KindMail(MailKind.Intimation143, Client.C, "pdf", "stranger@example.com"))
+            office.Check()
+            Assert.Equal({RowOf(MailKind.Intimation143, Client.A)}, office.Rows())
+        Next
+    End Sub
+
     <Fact>
     Public Sub ImapCheckFilesCpcAndAdditionalMailOfEveryFolder()
         Dim office = FilesCpcAndAdditionalMail(Reader.Imap)
@@ -66,6 +79,37 @@ Public Class FilerTests
         office.Deliver(KindMail(MailKind.Intimation143, Client.C, "pdf", sent:="Fri, 30 Dec 2022 12:00:00 +0000"), "CPC")
         office.Check()
         Assert.Equal({RowOf(MailKind.Intimation143, Client.A)}, office.Rows())
+    End Sub
+
+    ''' <summary>A meeting request (an item that is not a mail) is passed over: the mail after it
+    ''' in the folder's scan, in a folder and in the Inbox, is still filed.</summary>
+    <Fact>
+    Public Sub OutlookPassesOverAMeetingRequest()
+        Dim office As New FilerOffice(Reader.Outlook)
+        office.Deliver(KindMail(MailKind.Intimation143, Client.A, "pdf"))
+        office.Deliver(KindMail(MailKind.Intimation143, Client.B, "pdf"), "CPC")
+        For Each folder In {"Inbox", "CPC"}
+            File.WriteAllText(Path.Combine(office.Store, "Personal", folder, "zz-meeting.ics"), "BEGIN:VCALENDAR" & vbCrLf & "METHOD:REQUEST" & vbCrLf & "END:VCALENDAR" & vbCrLf)
+        Next
+        office.Check()
+        Assert.Equal({RowOf(MailKind.Intimation143, Client.A), RowOf(MailKind.Intimation143, Client.B)}, office.Rows())
+    End Sub
+
+    ''' <summary>A search date that reads as no date stops the Outlook check with a message:
+    ''' nothing is filed and the date stays for the office to put right.</summary>
+    <Fact>
+    Public Sub OutlookCheckWithAnUnreadableSearchDateSaysSoAndFilesNothing()
+        Dim office As New FilerOffice(Reader.Outlook, searchDate:="31/02/2023")
+        office.Deliver(KindMail(MailKind.Intimation143, Client.A, "pdf"))
+        Try
+            office.Start()
+            Assert.Contains("31-02-2023", FilerOffice.Answer("31-02-2023"))     ' the date as the masked box shows it
+            WaitFor("GalreRen Document Manager")
+            Assert.Empty(office.Rows())
+            Assert.Equal({"31/02/2023"}, Sql(office.Db, "SELECT SearchDate FROM DocumentSetting"))
+        Finally
+            office.StopProgram()
+        End Try
     End Sub
 
     <Fact>
@@ -163,6 +207,20 @@ Public Class FilerTests
         office.Check()
         For Each folder In folders
             Assert.Equal({"empty.txt", "full.pdf"}, Directory.GetFiles(folder).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(n) n))
+        Next
+    End Sub
+
+    ''' <summary>An intimation whose subject names the return's date where the PAN stands: client
+    ''' -1, its document in the year's folder with the slashes made part of its name.</summary>
+    <Fact>
+    Public Sub SubjectTokenWithSlashesIsFiledInsideItsFolderByEveryReader()
+        For Each way In {Reader.Pop3S, Reader.Imap, Reader.Outlook}
+            Dim office As New FilerOffice(way)
+            office.Deliver(MailText(FilerOffice.Cpc, "Intimation U/S 143(1) for return 02/01/2013 for AY 2012-13",
+                                    "Dear Taxpayer, intimation enclosed", "intimation.pdf", PdfBytes("dated")))
+            office.Check()
+            Assert.Equal({"-1|Unknown - Not Present In Master|Intimation U/S 143(1)|2012|02_01_2013"}, office.Rows())
+            Assert.True(File.Exists(office.Doc("Document Manager\Intimation\AY-2012\-1-Intimation-02_01_2013-" & FilerOffice.Received & ".pdf")), way.ToString())
         Next
     End Sub
 

@@ -24,8 +24,8 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub CheckIntimationAndAcknowledgementPop3(ByVal msg As SmtPop.MimeMessage)
         ' Any runtime error in any branch jumps to ErrHandler: a short subject, a missing marker
-        ' in the body or a date CDate cannot read. Rows inserted and files written before the
-        ' error stay as they are; nothing is rolled back.
+        ' in the body or a date CDate cannot read. A row inserted before the error is taken back;
+        ' files written stay as they are.
         On Error GoTo ErrHandler
         Dim lngAssesseeNo As Long
         Dim varTemp As Object
@@ -312,10 +312,10 @@ Partial Public Class Form1
                                 ' "17-Intimation-<PAN>-<dd-MM-yyyy>.pdf".
                                 strFilePath = DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Intimation-" + strPAN + "-" + strAY + ".pdf"
                                 strFilePathTemp = DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Intimation-" + strPAN + "-" + strReceiptDate + ".pdf"
-                                ' Dir returns "" when the file is absent. An existing plain copy
-                                ' for this assessee and AY therefore stops the attachment from
-                                ' being written again, though the row above is still inserted.
-                                If Dir(strFilePath) = "" Then
+                                ' Dir returns "" when the file is absent. Only an existing
+                                ' protected copy for this receipt date stops the attachment from
+                                ' being written; a plain copy of an earlier mail is written over.
+                                If Dir(strFilePathTemp) = "" Then
                                     ' EndsWith is case-sensitive, so ".PDF", ".ZIP" or ".DAT"
                                     ' match none of the three branches, and the row stays without
                                     ' a file.
@@ -329,7 +329,7 @@ Partial Public Class Form1
                                         binFw = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
-                                        fs = System.IO.File.OpenWrite(strFilePath)
+                                        fs = System.IO.File.Create(strFilePath)
                                         ' Both streams are closed before AddPassword, so the PDF
                                         ' is complete on disk when it is read.
                                         myStream.WriteTo(fs) 'write the stream to file
@@ -609,7 +609,7 @@ Partial Public Class Form1
                                 ' other intimation files in the same AY folder.
                                 strFilePath = DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Intimation245-" + strPAN + "-" + strAY + ".pdf"
                                 strFilePathTemp = DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Intimation245-" + strPAN + "-" + strReceiptDate + ".pdf"
-                                If Dir(strFilePath) = "" Then
+                                If Dir(strFilePathTemp) = "" Then
                                     If (msg.Attachments(1)).Filename.EndsWith(".pdf") Then
 
                                         BL = msg.Attachments(1) 'get the first attachment
@@ -618,7 +618,7 @@ Partial Public Class Form1
                                         binBS = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
-                                        BFS = System.IO.File.OpenWrite(strFilePath)
+                                        BFS = System.IO.File.Create(strFilePath)
                                         BS.WriteTo(BFS) 'write the stream to file
                                         BS.Close()
                                         BFS.Close()
@@ -800,7 +800,8 @@ Partial Public Class Form1
                 strReturnDate = strURNT.Substring(0, 2) + "/" + strURNT.Substring(2, 2) + "/20" + strURNT.Substring(4, 2)
 
                 ' Each "XXX" run becomes '%', then any single X left becomes '%' too: "ABCXXXXX9Z"
-                ' gives "ABC%%%9Z". The whole pattern is used as a single LIKE, unlike the
+                ' gives "ABC%%%9Z". A LIKE filter takes wildcards only at its ends, so the text
+                ' before the first '%' and after the last one are matched apart, as in the
                 ' two-part filter of the intimation branches.
                 strPAN = Microsoft.VisualBasic.Replace(Microsoft.VisualBasic.Replace(parts(12).ToUpper, "XXX", "%"), "X", "%")
 
@@ -810,7 +811,7 @@ Partial Public Class Form1
                 varTemp = msg.Body
 
                 strReceiptDate = CDate(strInfo).ToString("dd-MM-yyyy")
-                strSearchString = "PAN Like '" + strPAN + "'"
+                strSearchString = "PAN Like '" + Split(strPAN, "%")(0) + "%' And PAN Like '%" + Mid(strPAN, InStrRev(strPAN, "%") + 1) + "'"
                 If dtAssessee.Select(strSearchString).Length > 0 Then
                     For RK = 0 To (dtAssessee.Select(strSearchString).Length - 1)
                         lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(RK)("AssesseeNo"))
@@ -1001,7 +1002,7 @@ Partial Public Class Form1
                     strAY = varTemp.ToString.Substring(varTemp.ToString.IndexOf("has been") - 5, 4)
                     strAY = ToFileNamePart(strAY)
                     strReceiptDate = CDate(strInfo).ToString("dd-MM-yyyy")
-                    strSearchString = "PAN Like '" + strPAN + "'"
+                    strSearchString = "PAN Like '" + Split(strPAN, "%")(0) + "%' And PAN Like '%" + Mid(strPAN, InStrRev(strPAN, "%") + 1) + "'"
                     If dtAssessee.Select(strSearchString).Length > 0 Then
                         For intLoop = 0 To (dtAssessee.Select(strSearchString).Length - 1)
                             lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(intLoop)("AssesseeNo"))
@@ -1088,7 +1089,7 @@ Partial Public Class Form1
                                             binCPW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                             'open the file at location specified
-                                            CPFS = System.IO.File.OpenWrite(strFilePath)
+                                            CPFS = System.IO.File.Create(strFilePath)
                                             CPS.WriteTo(CPFS) 'write the stream to file
                                             CPS.Close()
                                             CPFS.Close()
@@ -1254,7 +1255,7 @@ Partial Public Class Form1
                                         binRPW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
-                                        RPFS = System.IO.File.OpenWrite(strFilePath)
+                                        RPFS = System.IO.File.Create(strFilePath)
                                         RPS.WriteTo(RPFS) 'write the stream to file
                                         RPS.Close()
                                         RPFS.Close()
@@ -1491,7 +1492,7 @@ Partial Public Class Form1
                                         binRCW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
-                                        RCFS = System.IO.File.OpenWrite(strFilePath)
+                                        RCFS = System.IO.File.Create(strFilePath)
                                         RCS.WriteTo(RCFS) 'write the stream to file
                                         RCS.Close()
                                         RCFS.Close()
@@ -1630,18 +1631,18 @@ Partial Public Class Form1
                             If Not System.IO.Directory.Exists(DBPath + "Document Manager\Intimation\AY-" + strAY) Then
                                 System.IO.Directory.CreateDirectory(DBPath + "Document Manager\Intimation\AY-" + strAY)
                             End If
-                            ' Both names are built, but only strFilePath is written, and it is
-                            ' left unprotected.
+                            ' Both names are built, but only strFilePathTemp, named by receipt
+                            ' date, is written, and it is left unprotected.
                             strFilePath = DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Intimation154-" + ToFileNamePart(strPAN) + "-" + strAY + ".pdf"
                             strFilePathTemp = DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Intimation154-" + ToFileNamePart(strPAN) + "-" + strReceiptDate + ".pdf"
-                            If Dir(strFilePath) = "" Then
+                            If Dir(strFilePathTemp) = "" Then
                                 RCEP = msg.Attachments(1) 'get the first attachment
 
                                 RCES = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
                                 binRCEW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                 'open the file at location specified
-                                RCEFS = System.IO.File.OpenWrite(strFilePath)
+                                RCEFS = System.IO.File.OpenWrite(strFilePathTemp)
                                 RCES.WriteTo(RCEFS) 'write the stream to file
                                 RCES.Close()
                                 RCEFS.Close()
@@ -1747,7 +1748,7 @@ Partial Public Class Form1
                                     binOTW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                     'open the file at location specified
-                                    OTFS = System.IO.File.OpenWrite(strFilePath)
+                                    OTFS = System.IO.File.Create(strFilePath)
                                     OTS.WriteTo(OTFS) 'write the stream to file
                                     OTS.Close()
                                     OTFS.Close()
@@ -1843,23 +1844,33 @@ Partial Public Class Form1
         Exit Sub
 
 ErrHandler:
-        ' The error is only shown. The sub then ends with this mail possibly half filed, and the
-        ' caller gets no exception.
+        ' The error is shown, the search closed and a row already inserted for this mail taken
+        ' back, so that a later run files the mail again. The caller gets no exception.
         MsgBox(Err.Description)
+        If Not IsNothing(drSearch) Then drSearch.Close()
+        If cmd.CommandText <> "" Then
+            cmd = New OleDbCommand("Delete From [Assessee Document Manager] Where PAN =? And ReceiptDate =? And MailSubject =? And AY =?", cnAssessee)
+            cmd.Parameters.AddWithValue("@PAN", strPAN)
+            cmd.Parameters.AddWithValue("@ReceiptDate", strReceiptDate)
+            cmd.Parameters.AddWithValue("@MailSubject", strMailSubject)
+            cmd.Parameters.AddWithValue("@AY", strAY)
+            cmd.ExecuteNonQuery()
+        End If
 
     End Sub
 
     ''' <summary>
-    ''' Replaces every character listed by Path.GetInvalidFileNameChars, including '\' and ':', with
-    ''' '_'. A value taken from a mail therefore cannot add folders or break a path: "AB:CD" gives
-    ''' "AB_CD". Nothing is returned unchanged, and an empty string stays empty.
+    ''' Replaces every character listed by Path.GetInvalidFileNameChars, and '\' (which Mono's list
+    ''' leaves out though MONO_IOMAP reads it as a separator), with '_'. A value taken from a mail
+    ''' therefore cannot add folders or break a path: "AB/CD" gives "AB_CD". Nothing is returned
+    ''' unchanged, and an empty string stays empty.
     ''' </summary>
     Private Shared Function ToFileNamePart(ByVal strName As String) As String
         If strName Is Nothing Then Return strName
         For Each c As Char In System.IO.Path.GetInvalidFileNameChars()
             strName = strName.Replace(c, "_"c)
         Next
-        Return strName
+        Return strName.Replace("\"c, "_"c)
     End Function
 
 End Class

@@ -126,9 +126,9 @@ Partial Public Class Form1
                                 End If
                                 PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation-" & PANNumber & "-" & AY & ".pdf"
                                 Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation-" & PANNumber & "-" & ReceiptNo & ".pdf"
-                                If Dir(PDFFilePath, FileAttribute.Normal) = "" Then
+                                If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     If msg.FindAllAttachments.Item(0).FileName.EndsWith(".pdf") = True Then
-                                        Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
+                                        Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
                                         msg.FindAllAttachments.Item(0).Save(PDFFileStream)
                                         PDFFileStream.Close()
                                         If IsDate(DateOfBirth) Then
@@ -204,7 +204,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = Space(5)
+                    PANNumber = ToFileNamePart(Space(5))
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
@@ -335,9 +335,9 @@ Partial Public Class Form1
                                 End If
                                 PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation245-" & PANNumber & "-" & AY & ".pdf"
                                 Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation245-" & PANNumber & "-" & ReceiptNo & ".pdf"
-                                If Dir(PDFFilePath, FileAttribute.Normal) = "" Then
+                                If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     If msg.FindAllAttachments.Item(0).FileName.EndsWith(".pdf") = True Then
-                                        Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
+                                        Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
                                         msg.FindAllAttachments.Item(0).Save(PDFFileStream)
                                         PDFFileStream.Close()
                                         If IsDate(DateOfBirth) Then
@@ -412,7 +412,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = PAN
+                    PANNumber = ToFileNamePart(PAN)
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
@@ -493,13 +493,13 @@ Partial Public Class Form1
                 DOB = msg.MessagePart.Body
                 ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
-                If dtAssessee.Select("PAN Like '" & PAN & "'").Length > 0 Then
-                    For i As Short = 0 To (dtAssessee.Select("PAN Like '" & PAN & "'").Length - 1)
+                If dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'").Length > 0 Then
+                    For i As Short = 0 To (dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'").Length - 1)
 
-                        AssesseeNoNew = Val(dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("AssesseeNo"))
-                        PANNumber = CStr(dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("PAN"))
-                        DateOfBirth = CStr(IIf(IsDBNull(dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("Date_of_Birth")), "", dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("Date_of_Birth")))
-                        AssessName = CStr(dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("Assessee_Name"))
+                        AssesseeNoNew = Val(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("AssesseeNo"))
+                        PANNumber = CStr(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("PAN"))
+                        DateOfBirth = CStr(IIf(IsDBNull(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("Date_of_Birth")), "", dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("Date_of_Birth")))
+                        AssessName = CStr(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("Assessee_Name"))
                         If DateOfBirth = "" Then Continue For
 
                         If AY <> "" Then
@@ -578,7 +578,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = PANExplit(12)
+                    PANNumber = ToFileNamePart(PANExplit(12))
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
@@ -662,13 +662,13 @@ Partial Public Class Form1
 
                     ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
-                    If dtAssessee.Select("PAN Like '" & PAN & "'").Length > 0 Then
-                        For i As Short = 0 To (dtAssessee.Select("PAN Like '" & PAN & "'").Length - 1)
+                    If dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'").Length > 0 Then
+                        For i As Short = 0 To (dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'").Length - 1)
 
-                            AssesseeNoNew = Val(dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("AssesseeNo"))
-                            PANNumber = CStr(dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("PAN"))
-                            DateOfBirth = CStr(IIf(IsDBNull(dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("Date_of_Birth")), "", dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("Date_of_Birth")))
-                            AssessName = CStr(dtAssessee.Select("PAN Like '" & PAN & "'")(i).Item("Assessee_Name"))
+                            AssesseeNoNew = Val(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("AssesseeNo"))
+                            PANNumber = CStr(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("PAN"))
+                            DateOfBirth = CStr(IIf(IsDBNull(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("Date_of_Birth")), "", dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("Date_of_Birth")))
+                            AssessName = CStr(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("Assessee_Name"))
                             If DateOfBirth = "" Then Continue For
 
                             If AY <> "" Then
@@ -738,7 +738,7 @@ Partial Public Class Form1
                                                 File.Delete(PDFFilePathTemp)
                                             End If
                                         ElseIf msg.FindAllAttachments.Item(0).FileName.EndsWith(".pdf") Then
-                                            Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
+                                            Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
 
                                             msg.FindAllAttachments.Item(0).Save(PDFFileStream)
                                             PDFFileStream.Close()
@@ -773,7 +773,7 @@ Partial Public Class Form1
 
                     Else
                         AssesseeNoNew = -1
-                        PANNumber = PANExplit(2)
+                        PANNumber = ToFileNamePart(PANExplit(2))
                         DateOfBirth = ""
                         AssessName = "Unknown - Not Present In Master"
                         If AY <> "" Then
@@ -896,7 +896,7 @@ Partial Public Class Form1
                                 Dim PDFFilePathTemp As String = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Receipt-" & PANNumber & "-" & ReceiptNo & ".pdf"
                                 If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     If msg.FindAllAttachments.Item(0).FileName.EndsWith(".pdf") = True Then
-                                        Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
+                                        Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
                                         msg.FindAllAttachments.Item(0).Save(PDFFileStream)
                                         PDFFileStream.Close()
                                         Do
@@ -975,7 +975,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = Space(5)
+                    PANNumber = ToFileNamePart(Space(5))
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
@@ -1105,7 +1105,7 @@ Partial Public Class Form1
                                 Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation154-" & PANNumber & "-" & ReceiptNo & ".pdf"
                                 If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     If msg.FindAllAttachments.Item(0).FileName.EndsWith(".pdf") = True Then
-                                        Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
+                                        Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
                                         msg.FindAllAttachments.Item(0).Save(PDFFileStream)
                                         PDFFileStream.Close()
                                         Do
@@ -1184,7 +1184,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = MailSubject.Substring(AckNoIndex, 10).ToUpper
+                    PANNumber = ToFileNamePart(MailSubject.Substring(AckNoIndex, 10).ToUpper)
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
@@ -1228,8 +1228,8 @@ Partial Public Class Form1
                             End If
                             PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation154-" & PANNumber & "-" & AY & ".pdf"
                             Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation154-" & PANNumber & "-" & ReceiptNo & ".pdf"
-                            If Dir(PDFFilePath, FileAttribute.Normal) = "" Then
-                                Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
+                            If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
+                                Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePathTemp)
                                 msg.FindAllAttachments.Item(0).Save(PDFFileStream)
                                 PDFFileStream.Close()
                             End If
@@ -1326,7 +1326,7 @@ Partial Public Class Form1
                                 PDFFilePath = DBPath & "Document Manager\Others\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Others-" & PANNumber & ".pdf"
                                 Dim PDFFilePathTemp As String = DBPath & "Document Manager\Others\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Others-" & PANNumber & "-" & ReceiptNo & ".pdf"
                                 If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
-                                    Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
+                                    Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
                                     msg.FindAllAttachments.Item(0).Save(PDFFileStream)
                                     PDFFileStream.Close()
                                     If IsDate(DateOfBirth) Then
@@ -1357,7 +1357,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = MailSubject.Substring(InStr(MailSubject, "PAN") + 2, 11).Trim
+                    PANNumber = ToFileNamePart(MailSubject.Substring(InStr(MailSubject, "PAN") + 2, 11).Trim)
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
@@ -1419,6 +1419,18 @@ Partial Public Class Form1
         End If
         Exit Sub
 L1:
+        ' The mail is not filed: a manual run says why, the search is closed and a row already
+        ' inserted for this mail is taken back, so that a later run files the mail again.
+        If blnManualRun = True Then MsgBox(Err.Description)
+        If Not IsNothing(readerAssesseeSearch) Then readerAssesseeSearch.Close()
+        If cmdAssessee.CommandText <> "" Then
+            cmdAssessee = New OleDb.OleDbCommand("Delete From [Assessee Document Manager] Where PAN =? And ReceiptDate =? And MailSubject =? And AY =?", cnAssessee)
+            cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
+            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+            cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject)
+            cmdAssessee.Parameters.AddWithValue("@AY", AY)
+            cmdAssessee.ExecuteNonQuery()
+        End If
     End Sub
 
     Private Shared Function AttachmentFileName(ByVal msg As OpenPop.Mime.Message) As String

@@ -87,7 +87,7 @@ Partial Public Class Form1
                                 End If
                                 FN = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNo.ToString & "-Intimation-" + PAN_No + "-" + AY + ".pdf"
                                 IM = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNo.ToString & "-Intimation-" + PAN_No + "-" + ReceipDate + ".pdf"
-                                If Dir(FN) = "" Then
+                                If Dir(IM) = "" Then
                                     If msg.Attachments.Count > 0 Then
                                         If msg.Attachments(1).FileName.EndsWith(".pdf") Then
                                             For Each olAttachmentItem In msg.Attachments
@@ -249,7 +249,7 @@ Partial Public Class Form1
                                 End If
                                 FN = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNo.ToString & "-Intimation245-" + PAN_No + "-" + AY + ".pdf"
                                 IM = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNo.ToString & "-Intimation245-" + PAN_No + "-" + ReceipDate + ".pdf"
-                                If Dir(FN) = "" Then
+                                If Dir(IM) = "" Then
                                     If msg.Attachments.Count > 0 Then
                                         If msg.Attachments(1).FileName.EndsWith(".pdf") Then
                                             For Each olAttachmentItem In msg.Attachments
@@ -379,7 +379,7 @@ Partial Public Class Form1
                 AY = ToFileNamePart((Microsoft.VisualBasic.Right(email_sub, 9)).Substring(0, 4))
                 strData = pr_MsgBody
                 ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                Pan_Number = "PAN Like '" + PAN_No_Pos + "'"
+                Pan_Number = "PAN Like '" + Split(PAN_No_Pos, "%")(0) + "%' And PAN Like '%" + Mid(PAN_No_Pos, InStrRev(PAN_No_Pos, "%") + 1) + "'"
                 Dim dr As DataRow
                 If dtAssessee.Select(Pan_Number).Length > 0 Then
                     For Each dr In dtAssessee.Select(Pan_Number)
@@ -491,7 +491,7 @@ Partial Public Class Form1
                     AY = ToFileNamePart(strData.ToString.Substring(txtposition - 5, 4))
 
                     ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                    Pan_Number = "PAN Like '" + PAN_No_Pos + "'"
+                    Pan_Number = "PAN Like '" + Split(PAN_No_Pos, "%")(0) + "%' And PAN Like '%" + Mid(PAN_No_Pos, InStrRev(PAN_No_Pos, "%") + 1) + "'"
                     Dim dr As DataRow
                     If dtAssessee.Select(Pan_Number).Length > 0 Then
                         For Each dr In dtAssessee.Select(Pan_Number)
@@ -911,10 +911,10 @@ Partial Public Class Form1
                         End If
                         FN = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNo.ToString & "-Intimation154-" + PAN_No + "-" + AY + ".pdf"
                         IM = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNo.ToString & "-Intimation154-" + PAN_No + "-" + ReceipDate + ".pdf"
-                        If Dir(FN) = "" Then
+                        If Dir(IM) = "" Then
                             If msg.Attachments.Count > 0 Then
                                 For Each olAttachmentItem In msg.Attachments
-                                    olAttachmentItem.SaveToFile(FN)
+                                    olAttachmentItem.SaveToFile(IM)
                                 Next
                             End If
                         End If
@@ -1047,6 +1047,18 @@ Partial Public Class Form1
         End If
         Exit Sub
 L1:
+        ' The mail is not filed: a manual run says why, the search is closed and a row already
+        ' inserted for this mail is taken back, so that a later run files the mail again.
+        If blnManualRun = True Then MsgBox(Err.Description)
+        If Not IsNothing(objReader) Then objReader.Close()
+        If objCmd.CommandText <> "" Then
+            objCmd = New OleDb.OleDbCommand("Delete From [Assessee Document Manager] Where PAN =? And ReceiptDate =? And MailSubject =? And AY =?", cnAssessee)
+            objCmd.Parameters.AddWithValue("@PAN", PAN_No)
+            objCmd.Parameters.AddWithValue("@ReceiptDate", ReceipDate)
+            objCmd.Parameters.AddWithValue("@MailSubject", email_sub)
+            objCmd.Parameters.AddWithValue("@AY", AY)
+            objCmd.ExecuteNonQuery()
+        End If
     End Sub
 
 End Class
