@@ -184,17 +184,23 @@ Public Module FilerMail
             "<< /Type /Page /Parent 2 0 R /MediaBox [0 0 300 100] /Contents 4 0 R /Resources << /Font << /F1 5 0 R >> >> >>",
             "<< /Length " & content.Length & " >>" & vbLf & "stream" & vbLf & content & vbLf & "endstream",
             "<< /Type /Font /Subtype /Type1 /BaseFont /Helvetica >>"}
+        Return PdfOf(objects, pad)
+    End Function
+
+    ''' <summary>A PDF of these objects, numbered from 1 (the first the catalog), with its cross
+    ''' reference table; pad as for PdfBytes.</summary>
+    Public Function PdfOf(objects As IList(Of String), Optional pad As Integer = 0) As Byte()
         Dim pdf As New StringBuilder("%PDF-1.4" & vbLf & If(pad > 0, "%" & New String("-"c, pad) & vbLf, "")), offsets As New List(Of Integer)
-        For i = 0 To objects.Length - 1
+        For i = 0 To objects.Count - 1
             offsets.Add(pdf.Length)
             pdf.Append(i + 1 & " 0 obj" & vbLf & objects(i) & vbLf & "endobj" & vbLf)
         Next
         Dim xref = pdf.Length
-        pdf.Append("xref" & vbLf & "0 6" & vbLf & "0000000000 65535 f " & vbLf)
+        pdf.Append("xref" & vbLf & "0 " & objects.Count + 1 & vbLf & "0000000000 65535 f " & vbLf)
         For Each offset In offsets
             pdf.Append(offset.ToString("D10") & " 00000 n " & vbLf)
         Next
-        pdf.Append("trailer" & vbLf & "<< /Size 6 /Root 1 0 R >>" & vbLf & "startxref" & vbLf & xref & vbLf & "%%EOF" & vbLf)
+        pdf.Append("trailer" & vbLf & "<< /Size " & objects.Count + 1 & " /Root 1 0 R >>" & vbLf & "startxref" & vbLf & xref & vbLf & "%%EOF" & vbLf)
         Return Encoding.ASCII.GetBytes(pdf.ToString())
     End Function
 

@@ -42,17 +42,7 @@ Public Class ItrPreviewTests
             "<< /Type /Pages /Kids [" & String.Join(" ", Enumerable.Range(4, pages).Select(Function(n) n & " 0 R")) & "] /Count " & pages & " >>",
             "<< /Length " & content.Length & " >>" & vbLf & "stream" & vbLf & content & vbLf & "endstream"}
         objects.AddRange(Enumerable.Repeat("<< /Type /Page /Parent 2 0 R /MediaBox [0 0 595 842] /Contents 3 0 R /Resources << >> >>", pages))
-        Dim pdf As New StringBuilder("%PDF-1.4" & vbLf)
-        Dim offsets As New List(Of Integer)
-        For i = 0 To objects.Count - 1
-            offsets.Add(pdf.Length)
-            pdf.Append(i + 1 & " 0 obj" & vbLf & objects(i) & vbLf & "endobj" & vbLf)
-        Next
-        Dim xref = pdf.Length
-        pdf.Append("xref" & vbLf & "0 " & objects.Count + 1 & vbLf & "0000000000 65535 f " & vbLf)
-        offsets.ForEach(Sub(o) pdf.Append(o.ToString("0000000000") & " 00000 n " & vbLf))
-        pdf.Append("trailer" & vbLf & "<< /Size " & objects.Count + 1 & " /Root 1 0 R >>" & vbLf & "startxref" & vbLf & xref & vbLf & "%%EOF")
-        File.WriteAllText(target, pdf.ToString(), Encoding.ASCII)
+        File.WriteAllBytes(target, PdfOf(objects))
     End Sub
 
     <Fact>
