@@ -811,7 +811,7 @@ Partial Public Class Form1
                 varTemp = msg.Body
 
                 strReceiptDate = CDate(strInfo).ToString("dd-MM-yyyy")
-                strSearchString = "PAN Like '" + Split(strPAN, "%")(0) + "%' And PAN Like '%" + Mid(strPAN, InStrRev(strPAN, "%") + 1) + "'"
+                strSearchString = MaskedPanFilter(strPAN)
                 If dtAssessee.Select(strSearchString).Length > 0 Then
                     For RK = 0 To (dtAssessee.Select(strSearchString).Length - 1)
                         lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(RK)("AssesseeNo"))
@@ -1002,7 +1002,7 @@ Partial Public Class Form1
                     strAY = varTemp.ToString.Substring(varTemp.ToString.IndexOf("has been") - 5, 4)
                     strAY = ToFileNamePart(strAY)
                     strReceiptDate = CDate(strInfo).ToString("dd-MM-yyyy")
-                    strSearchString = "PAN Like '" + Split(strPAN, "%")(0) + "%' And PAN Like '%" + Mid(strPAN, InStrRev(strPAN, "%") + 1) + "'"
+                    strSearchString = MaskedPanFilter(strPAN)
                     If dtAssessee.Select(strSearchString).Length > 0 Then
                         For intLoop = 0 To (dtAssessee.Select(strSearchString).Length - 1)
                             lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(intLoop)("AssesseeNo"))
@@ -1848,16 +1848,31 @@ ErrHandler:
         ' back, so that a later run files the mail again. The caller gets no exception.
         MsgBox(Err.Description)
         If Not IsNothing(drSearch) Then drSearch.Close()
-        If cmd.CommandText <> "" Then
-            cmd = New OleDbCommand("Delete From [Assessee Document Manager] Where PAN =? And ReceiptDate =? And MailSubject =? And AY =?", cnAssessee)
-            cmd.Parameters.AddWithValue("@PAN", strPAN)
-            cmd.Parameters.AddWithValue("@ReceiptDate", strReceiptDate)
-            cmd.Parameters.AddWithValue("@MailSubject", strMailSubject)
-            cmd.Parameters.AddWithValue("@AY", strAY)
-            cmd.ExecuteNonQuery()
-        End If
+        If cmd.CommandText <> "" Then TakeBackDocumentRow(strPAN, strReceiptDate, strMailSubject, strAY)
 
     End Sub
+
+    ''' <summary>
+    ''' Deletes the [Assessee Document Manager] row that a filing inserted before it failed, so that
+    ''' a later run files the mail again.
+    ''' </summary>
+    Private Sub TakeBackDocumentRow(ByVal strPAN As String, ByVal strReceiptDate As String, ByVal strMailSubject As String, ByVal strAY As String)
+        Dim cmd As New OleDbCommand("Delete From [Assessee Document Manager] Where PAN =? And ReceiptDate =? And MailSubject =? And AY =?", cnAssessee)
+        cmd.Parameters.AddWithValue("@PAN", strPAN)
+        cmd.Parameters.AddWithValue("@ReceiptDate", strReceiptDate)
+        cmd.Parameters.AddWithValue("@MailSubject", strMailSubject)
+        cmd.Parameters.AddWithValue("@AY", strAY)
+        cmd.ExecuteNonQuery()
+    End Sub
+
+    ''' <summary>
+    ''' The AssesseeInfo filter for a masked PAN such as "ABC%%%9Z". A LIKE filter takes wildcards
+    ''' only at its ends, so the text before the first '%' and the text after the last one are
+    ''' matched apart.
+    ''' </summary>
+    Private Shared Function MaskedPanFilter(ByVal strMask As String) As String
+        Return "PAN Like '" + Split(strMask, "%")(0) + "%' And PAN Like '%" + Mid(strMask, InStrRev(strMask, "%") + 1) + "'"
+    End Function
 
     ''' <summary>
     ''' Replaces every character listed by Path.GetInvalidFileNameChars, and '\' (which Mono's list

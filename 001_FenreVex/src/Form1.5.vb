@@ -493,13 +493,13 @@ Partial Public Class Form1
                 DOB = msg.MessagePart.Body
                 ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
-                If dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'").Length > 0 Then
-                    For i As Short = 0 To (dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'").Length - 1)
+                If dtAssessee.Select(MaskedPanFilter(PAN)).Length > 0 Then
+                    For i As Short = 0 To (dtAssessee.Select(MaskedPanFilter(PAN)).Length - 1)
 
-                        AssesseeNoNew = Val(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("AssesseeNo"))
-                        PANNumber = CStr(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("PAN"))
-                        DateOfBirth = CStr(IIf(IsDBNull(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("Date_of_Birth")), "", dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("Date_of_Birth")))
-                        AssessName = CStr(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("Assessee_Name"))
+                        AssesseeNoNew = Val(dtAssessee.Select(MaskedPanFilter(PAN))(i).Item("AssesseeNo"))
+                        PANNumber = CStr(dtAssessee.Select(MaskedPanFilter(PAN))(i).Item("PAN"))
+                        DateOfBirth = CStr(IIf(IsDBNull(dtAssessee.Select(MaskedPanFilter(PAN))(i).Item("Date_of_Birth")), "", dtAssessee.Select(MaskedPanFilter(PAN))(i).Item("Date_of_Birth")))
+                        AssessName = CStr(dtAssessee.Select(MaskedPanFilter(PAN))(i).Item("Assessee_Name"))
                         If DateOfBirth = "" Then Continue For
 
                         If AY <> "" Then
@@ -662,13 +662,13 @@ Partial Public Class Form1
 
                     ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
-                    If dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'").Length > 0 Then
-                        For i As Short = 0 To (dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'").Length - 1)
+                    If dtAssessee.Select(MaskedPanFilter(PAN)).Length > 0 Then
+                        For i As Short = 0 To (dtAssessee.Select(MaskedPanFilter(PAN)).Length - 1)
 
-                            AssesseeNoNew = Val(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("AssesseeNo"))
-                            PANNumber = CStr(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("PAN"))
-                            DateOfBirth = CStr(IIf(IsDBNull(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("Date_of_Birth")), "", dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("Date_of_Birth")))
-                            AssessName = CStr(dtAssessee.Select("PAN Like '" & Split(PAN, "%")(0) & "%' And PAN Like '%" & Mid(PAN, InStrRev(PAN, "%") + 1) & "'")(i).Item("Assessee_Name"))
+                            AssesseeNoNew = Val(dtAssessee.Select(MaskedPanFilter(PAN))(i).Item("AssesseeNo"))
+                            PANNumber = CStr(dtAssessee.Select(MaskedPanFilter(PAN))(i).Item("PAN"))
+                            DateOfBirth = CStr(IIf(IsDBNull(dtAssessee.Select(MaskedPanFilter(PAN))(i).Item("Date_of_Birth")), "", dtAssessee.Select(MaskedPanFilter(PAN))(i).Item("Date_of_Birth")))
+                            AssessName = CStr(dtAssessee.Select(MaskedPanFilter(PAN))(i).Item("Assessee_Name"))
                             If DateOfBirth = "" Then Continue For
 
                             If AY <> "" Then
@@ -1423,14 +1423,7 @@ L1:
         ' inserted for this mail is taken back, so that a later run files the mail again.
         If blnManualRun = True Then MsgBox(Err.Description)
         If Not IsNothing(readerAssesseeSearch) Then readerAssesseeSearch.Close()
-        If cmdAssessee.CommandText <> "" Then
-            cmdAssessee = New OleDb.OleDbCommand("Delete From [Assessee Document Manager] Where PAN =? And ReceiptDate =? And MailSubject =? And AY =?", cnAssessee)
-            cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
-            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
-            cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject)
-            cmdAssessee.Parameters.AddWithValue("@AY", AY)
-            cmdAssessee.ExecuteNonQuery()
-        End If
+        If cmdAssessee.CommandText <> "" Then TakeBackDocumentRow(PANNumber, ReceiptNo, MailSubject, AY)
     End Sub
 
     Private Shared Function AttachmentFileName(ByVal msg As OpenPop.Mime.Message) As String

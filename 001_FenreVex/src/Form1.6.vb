@@ -379,7 +379,7 @@ Partial Public Class Form1
                 AY = ToFileNamePart((Microsoft.VisualBasic.Right(email_sub, 9)).Substring(0, 4))
                 strData = pr_MsgBody
                 ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                Pan_Number = "PAN Like '" + Split(PAN_No_Pos, "%")(0) + "%' And PAN Like '%" + Mid(PAN_No_Pos, InStrRev(PAN_No_Pos, "%") + 1) + "'"
+                Pan_Number = MaskedPanFilter(PAN_No_Pos)
                 Dim dr As DataRow
                 If dtAssessee.Select(Pan_Number).Length > 0 Then
                     For Each dr In dtAssessee.Select(Pan_Number)
@@ -491,7 +491,7 @@ Partial Public Class Form1
                     AY = ToFileNamePart(strData.ToString.Substring(txtposition - 5, 4))
 
                     ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                    Pan_Number = "PAN Like '" + Split(PAN_No_Pos, "%")(0) + "%' And PAN Like '%" + Mid(PAN_No_Pos, InStrRev(PAN_No_Pos, "%") + 1) + "'"
+                    Pan_Number = MaskedPanFilter(PAN_No_Pos)
                     Dim dr As DataRow
                     If dtAssessee.Select(Pan_Number).Length > 0 Then
                         For Each dr In dtAssessee.Select(Pan_Number)
@@ -1051,14 +1051,7 @@ L1:
         ' inserted for this mail is taken back, so that a later run files the mail again.
         If blnManualRun = True Then MsgBox(Err.Description)
         If Not IsNothing(objReader) Then objReader.Close()
-        If objCmd.CommandText <> "" Then
-            objCmd = New OleDb.OleDbCommand("Delete From [Assessee Document Manager] Where PAN =? And ReceiptDate =? And MailSubject =? And AY =?", cnAssessee)
-            objCmd.Parameters.AddWithValue("@PAN", PAN_No)
-            objCmd.Parameters.AddWithValue("@ReceiptDate", ReceipDate)
-            objCmd.Parameters.AddWithValue("@MailSubject", email_sub)
-            objCmd.Parameters.AddWithValue("@AY", AY)
-            objCmd.ExecuteNonQuery()
-        End If
+        If objCmd.CommandText <> "" Then TakeBackDocumentRow(PAN_No, ReceipDate, email_sub, AY)
     End Sub
 
 End Class
