@@ -164,10 +164,9 @@ err1:
                 dsReminder.Tables("ReminderDetails").Rows.Add(drReminder)
             End If
 
-            Dim workCRJB As New OleDb.OleDbCommandBuilder
             ' The builder derives the insert and update commands from the select, so it must exist
             ' before Update.
-            workCRJB = New OleDb.OleDbCommandBuilder(daReminder)
+            Dim cbReminder As New OleDb.OleDbCommandBuilder(daReminder)
 
             daReminder.Update(dsReminder.Tables("ReminderDetails"))
             If newEnt Then

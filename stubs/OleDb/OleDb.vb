@@ -207,9 +207,6 @@ Namespace OleDb
     End Class
 
     Public Class OleDbCommandBuilder
-        Public Sub New()
-        End Sub
-
         Public Sub New(ByVal adapter As OleDbDataAdapter)
             adapter.Builder = Me
         End Sub
