@@ -9,9 +9,9 @@ Public Class frmReminderDetails
         FillAssessHashTable()
 
         ' This replaces the designer's empty combo with the current client names.
-        Dim ctmp As New FarPoint.Win.Spread.CellType.ComboBoxCellType
-        ctmp.Items = LoadAssesseeName()
-        sprReminder_Sheet1.Columns(2).CellType = ctmp
+        Dim ctAssesseeName As New FarPoint.Win.Spread.CellType.ComboBoxCellType
+        ctAssesseeName.Items = LoadAssesseeName()
+        sprReminder_Sheet1.Columns(2).CellType = ctAssesseeName
 
         LoadReminderDetails(False)
 
