@@ -19,7 +19,7 @@ Public Class frmReminderDetails
             ' Argument 0 opens the read-only reminder view; 1 opens the full editable grid.
             If My.Application.CommandLineArgs(0) = 0 Then
 
-                Me.Size = New Point(634, 314)
+                Me.Size = New Size(634, 314)
                 ' This must follow LoadReminderDetails so only the filled rows remain visible.
                 sprReminder_Sheet1.RowCount = sprReminder_Sheet1.NonEmptyRowCount
 
