@@ -30,14 +30,14 @@ Partial Public Class Form1
         ' shorter than its box loop leaves that spot blank and does not stop the page.
         On Error Resume Next
         Dim str As String
-        str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "OrgFirmInfo/" & strITRForm & "AssesseeName/" & strITRForm & "SurNameOrOrgName", nsmgr).InnerText.ToString
-        str = xmlDoc.SelectSingleNode("//" & strVar & "PartA_GEN1/" & strVar & "OrgFirmInfo/" & strVar & "AssesseeName/" & strVar & "SurNameOrOrgName", nsmgr).InnerText.ToString
+        str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "OrgFirmInfo/" & strITRForm & "AssesseeName/" & strITRForm & "SurNameOrOrgName", nsmgr).InnerText
+        str = xmlDoc.SelectSingleNode("//" & strVar & "PartA_GEN1/" & strVar & "OrgFirmInfo/" & strVar & "AssesseeName/" & strVar & "SurNameOrOrgName", nsmgr).InnerText
         cb.ShowTextAligned(0, str, 80, 695, 0)
 
         ' Clearing str before each read matters. If the read fails it is skipped, and the field
         ' then prints as empty instead of repeating the previous value.
         str = ""
-        str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "OrgFirmInfo/" & strITRForm & "PAN", nsmgr).InnerText.ToString
+        str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "OrgFirmInfo/" & strITRForm & "PAN", nsmgr).InnerText
         ' One character per form box: 10 boxes 13 points apart, centred at x = 442, 455, ... 559.
         Dim i As Integer = 0
         Dim wm As Integer = 442
@@ -56,12 +56,12 @@ Partial Public Class Form1
         cb.ShowTextAligned(0, str, 60, 615, 0)
 
         str = ""
-        str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "OrgFirmInfo/" & strITRForm & "Address/" & strITRForm & "ResidenceName", nsmgr).InnerText.ToString
+        str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "OrgFirmInfo/" & strITRForm & "Address/" & strITRForm & "ResidenceName", nsmgr).InnerText
         cb.ShowTextAligned(0, str, 200, 615, 0)
         str = ""
         ' The date becomes eight digits (day, month, year) spread over boxes 17 points apart, from
         ' x = 442 to 561.
-        str = Format(CDate(xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "OrgFirmInfo/" & strITRForm & "DateOFFormOrIncorp", nsmgr).InnerText.ToString), "ddMMyyyy")
+        str = Format(CDate(xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "OrgFirmInfo/" & strITRForm & "DateOFFormOrIncorp", nsmgr).InnerText), "ddMMyyyy")
         wm = 442
         i = 0
         While i <= 7
@@ -71,26 +71,26 @@ Partial Public Class Form1
         End While
 
         str = ""
-        str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "OrgFirmInfo/" & strITRForm & "StatusOrCompanyType", nsmgr).InnerText.ToString
+        str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "OrgFirmInfo/" & strITRForm & "StatusOrCompanyType", nsmgr).InnerText
         cb.ShowTextAligned(0, str, 555, 590, 0)
         str = ""
         ' SetSimpleColumn only queues the text, with 9-point type and 10-point leading, so longer
         ' address lines wrap inside the rectangle. Nothing is laid out until Go is called near the
         ' end.
         Dim col1 As New ColumnText(cb)
-        str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "OrgFirmInfo/" & strITRForm & "Address/" & strITRForm & "RoadOrStreet", nsmgr).InnerText.ToString
+        str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "OrgFirmInfo/" & strITRForm & "Address/" & strITRForm & "RoadOrStreet", nsmgr).InnerText
         para = New Paragraph(str)
         para.Font.Size = 9
         col1.SetSimpleColumn(para, 50, 595, 175, 250, 10, Element.ALIGN_LEFT)
         str = ""
         Dim col2 As New ColumnText(cb)
-        str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "OrgFirmInfo/" & strITRForm & "Address/" & strITRForm & "LocalityOrArea", nsmgr).InnerText.ToString
+        str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "OrgFirmInfo/" & strITRForm & "Address/" & strITRForm & "LocalityOrArea", nsmgr).InnerText
         para = New Paragraph(str)
         para.Font.Size = 9
         col2.SetSimpleColumn(para, 400, 595, 175, 200, 10, Element.ALIGN_LEFT)
         str = ""
         Dim col3 As New ColumnText(cb)
-        str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "OrgFirmInfo/" & strITRForm & "Address/" & strITRForm & "CityOrTownOrDistrict", nsmgr).InnerText.ToString
+        str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "OrgFirmInfo/" & strITRForm & "Address/" & strITRForm & "CityOrTownOrDistrict", nsmgr).InnerText
         para = New Paragraph(str)
         para.Font.Size = 9
         col3.SetSimpleColumn(para, 50, 535, 175, 200, 10, Element.ALIGN_LEFT)

@@ -168,11 +168,11 @@ Partial Public Class Form1
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strrslt, 560, 145, 0)
         strrslt = ""
 
-        strrslt = xmlDoc.SelectSingleNode("//" & strITRForm & "ITRScheduleAMT/" & strITRForm & "TotalIncItem11", nsmgr).InnerText.ToString()
+        strrslt = xmlDoc.SelectSingleNode("//" & strITRForm & "ITRScheduleAMT/" & strITRForm & "TotalIncItem11", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strrslt, 550, 100, 0)
         strrslt = ""
 
-        strrslt = xmlDoc.SelectSingleNode("//" & strITRForm & "ITRScheduleAMT/" & strITRForm & "AdjustmentSec115JC/" & strITRForm & "DeductClaimSec6A", nsmgr).InnerText.ToString()
+        strrslt = xmlDoc.SelectSingleNode("//" & strITRForm & "ITRScheduleAMT/" & strITRForm & "AdjustmentSec115JC/" & strITRForm & "DeductClaimSec6A", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strrslt, 440, 70, 0)
         strrslt = ""
         On Error GoTo 0

@@ -38,33 +38,33 @@ Partial Public Class Form1
         On Error Resume Next
         ' strITRForm is put in front of every path step, so it must be a prefix ending in a colon
         ' that nsmgr has registered. With ALIGN_RIGHT, the x value is the right edge of the text.
-        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ITRScheduleAMT/" + strITRForm + "AdjustmentSec115JC/" + strITRForm + "DeductClaimSec10AA", nsmgr).InnerText.ToString()
+        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ITRScheduleAMT/" + strITRForm + "AdjustmentSec115JC/" + strITRForm + "DeductClaimSec10AA", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 440, 800, 0)
 
         ' Clearing first matters because errors are skipped. If the lookup fails, the assignment
         ' never runs, and the blank is drawn instead of the previous field's value.
         strValue = ""
-        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ITRScheduleAMT/" + strITRForm + "AdjustmentSec115JC/" + strITRForm + "Total", nsmgr).InnerText.ToString()
+        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ITRScheduleAMT/" + strITRForm + "AdjustmentSec115JC/" + strITRForm + "Total", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 440, 785, 0)
 
         strValue = ""
-        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ITRScheduleAMT/" + strITRForm + "AdjustedUnderSec115JC", nsmgr).InnerText.ToString()
+        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ITRScheduleAMT/" + strITRForm + "AdjustedUnderSec115JC", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 550, 770, 0)
 
         strValue = ""
-        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ITRScheduleAMT/" + strITRForm + "TaxPayableUnderSec115JC", nsmgr).InnerText.ToString()
+        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ITRScheduleAMT/" + strITRForm + "TaxPayableUnderSec115JC", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 550, 755, 0)
 
         strValue = ""
-        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ITRScheduleAMTC/" + strITRForm + "TaxSection115JC", nsmgr).InnerText.ToString()
+        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ITRScheduleAMTC/" + strITRForm + "TaxSection115JC", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 550, 705, 0)
 
         strValue = ""
-        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ITRScheduleAMTC/" + strITRForm + "TaxOthProvisions", nsmgr).InnerText.ToString()
+        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ITRScheduleAMTC/" + strITRForm + "TaxOthProvisions", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 550, 690, 0)
 
         strValue = ""
-        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ITRScheduleAMTC/" + strITRForm + "AmtTaxCreditAvailable", nsmgr).InnerText.ToString()
+        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ITRScheduleAMTC/" + strITRForm + "AmtTaxCreditAvailable", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 550, 675, 0)
 
         strValue = ""
@@ -321,19 +321,19 @@ Partial Public Class Form1
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 195, 0)
 
         strValue = ""
-        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "InterestInc", nsmgr).InnerText.ToString()
+        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "InterestInc", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 550, 150, 0)
 
         strValue = ""
-        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "DividendInc", nsmgr).InnerText.ToString()
+        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "DividendInc", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 550, 135, 0)
 
         strValue = ""
-        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "LTCGWhereSTTPaid", nsmgr).InnerText.ToString()
+        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "LTCGWhereSTTPaid", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 550, 120, 0)
 
         strValue = ""
-        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "NetAgriIncOrOthrIncRule7", nsmgr).InnerText.ToString()
+        strValue = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "NetAgriIncOrOthrIncRule7", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 550, 105, 0)
 
 

@@ -42,18 +42,18 @@ Partial Public Class Form1
         On Error Resume Next
         ' strITRForm is placed directly before each element name, so it must carry the prefix and
         ' colon registered in nsmgr.
-        text = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "TotalShareIncAOP", nsmgr).InnerText.ToString
+        text = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "TotalShareIncAOP", nsmgr).InnerText
         ' Coordinates are PDF points from the bottom-left corner. With ALIGN_RIGHT the x value is
         ' the right edge, so the three exempt-income figures line up on x = 560, 15 points apart.
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 560, 800, 0)
         text = ""
-        text = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "Others", nsmgr).InnerText.ToString
+        text = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "Others", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 560, 785, 0)
 
         ' Under Resume Next a failed read leaves text unchanged, so clearing it first makes a
         ' missing field print blank rather than repeat the previous value.
         text = ""
-        text = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "TotalExemptInc", nsmgr).InnerText.ToString
+        text = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "TotalExemptInc", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 560, 770, 0)
 
         text = ""
