@@ -31,7 +31,6 @@ Partial Public Class Form1
         On Error Resume Next
         Dim str As String
         str = xmlDoc.SelectSingleNode("//" & strITRForm & "PartA_GEN1/" & strITRForm & "OrgFirmInfo/" & strITRForm & "AssesseeName/" & strITRForm & "SurNameOrOrgName", nsmgr).InnerText
-        str = xmlDoc.SelectSingleNode("//" & strVar & "PartA_GEN1/" & strVar & "OrgFirmInfo/" & strVar & "AssesseeName/" & strVar & "SurNameOrOrgName", nsmgr).InnerText
         cb.ShowTextAligned(0, str, 80, 695, 0)
 
         ' Clearing str before each read matters. If the read fails it is skipped, and the field

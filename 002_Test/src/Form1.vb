@@ -10,8 +10,6 @@ Partial Public Class Form1
     Dim xmlDoc As XmlDocument
     Dim imgPath = System.IO.Path.Combine(Application.StartupPath, "tick_mark.png")
 
-    Public strVar As String
-
     Dim strITRForm As String = "ITRForm:"
     Dim root As XmlNode
     Dim nodeList As XmlNodeList
@@ -107,7 +105,6 @@ Partial Public Class Form1
         ' ScaleToFit keeps the image's aspect ratio within an 8 by 8 point box.
         img.ScaleToFit(8.0F, 8.0F)
         img.Alignment = 1
-        strVar = "ITRForm:"
         If xmlDoc.DocumentElement Is Nothing Then
             MessageBox.Show("Invalid or Blank XML File, Could not Load File")
             Exit Sub
