@@ -11,7 +11,6 @@ Partial Public Class Form1
     Dim imgPath = System.IO.Path.Combine(Application.StartupPath, "tick_mark.png")
 
     Dim strITRForm As String = "ITRForm:"
-    Dim root As XmlNode
     Dim nodeList As XmlNodeList
     Dim fileName() As String = {"new1.pdf", "new2.pdf", "new3.pdf", "new4.pdf", "new5.pdf", "new6.pdf", "new7.pdf", "new8.pdf", "new9.pdf", "new10.pdf", _
                                 "new11.pdf", "new12.pdf", "new13.pdf", "new14.pdf", "new15.pdf", "new16.pdf", "new17.pdf", "new18.pdf", "new19.pdf", "new20.pdf", _
