@@ -103,7 +103,7 @@ Partial Public Class Form1
         img = Image.GetInstance(imgPath)
         ' ScaleToFit keeps the image's aspect ratio within an 8 by 8 point box.
         img.ScaleToFit(8.0F, 8.0F)
-        img.Alignment = 1
+        img.Alignment = Image.MIDDLE_ALIGN
         If xmlDoc.DocumentElement Is Nothing Then
             MessageBox.Show("Invalid or Blank XML File, Could not Load File")
             Exit Sub
