@@ -432,11 +432,12 @@ Partial Public Class Form1
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 570, 60, 0)
                                 Case "TotalCountryWise"
                                     ' For the second country block the totals are kept in the
-                                    ' class fields a1–a4 and not drawn on this page.
-                                    a1 = childnodeFSI.ChildNodes.Item(r).ChildNodes(0).InnerText
-                                    a2 = childnodeFSI.ChildNodes.Item(r).ChildNodes(1).InnerText
-                                    a3 = childnodeFSI.ChildNodes.Item(r).ChildNodes(2).InnerText
-                                    a4 = childnodeFSI.ChildNodes.Item(r).ChildNodes(3).InnerText
+                                    ' class fields countryTotal1–countryTotal4 and not drawn on
+                                    ' this page.
+                                    countryTotal1 = childnodeFSI.ChildNodes.Item(r).ChildNodes(0).InnerText
+                                    countryTotal2 = childnodeFSI.ChildNodes.Item(r).ChildNodes(1).InnerText
+                                    countryTotal3 = childnodeFSI.ChildNodes.Item(r).ChildNodes(2).InnerText
+                                    countryTotal4 = childnodeFSI.ChildNodes.Item(r).ChildNodes(3).InnerText
                             End Select
                         Next
                     End If

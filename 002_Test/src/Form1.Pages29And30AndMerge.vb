@@ -36,15 +36,15 @@ Partial Public Class Form1
         ' InnerText throw, so that field is not drawn and the page is still written.
         On Error Resume Next
         Dim strText As String = ""
-        strText = a1
+        strText = countryTotal1
         ' Alignment 2 is right-aligned, so each value ends at its x. Alignment 0 is left-aligned
         ' and starts at x.
         cb.ShowTextAligned(2, strText, 315, 800, 0)
-        strText = a2
+        strText = countryTotal2
         cb.ShowTextAligned(2, strText, 375, 800, 0)
-        strText = a3
+        strText = countryTotal3
         cb.ShowTextAligned(2, strText, 435, 800, 0)
-        strText = a4
+        strText = countryTotal4
         cb.ShowTextAligned(2, strText, 500, 800, 0)
 
         Dim x As Double

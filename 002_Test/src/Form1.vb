@@ -25,7 +25,7 @@ Partial Public Class Form1
 
     Dim img As iTextSharp.text.Image
     Dim text As String
-    Dim a1, a2, a3, a4 As String
+    Dim countryTotal1, countryTotal2, countryTotal3, countryTotal4 As String
     Dim para As Paragraph
     Dim newFile As String
     Dim oldFile As String = Application.StartupPath & "\ITR5.pdf"
