@@ -17,7 +17,7 @@ Partial Public Class Form1
         fontSize = 10
         Dim l As Integer
         Dim c1, c2 As Double
-        Dim text, tempTanHalf1, tempTanHalf2 As String
+        Dim text As String
         Dim pdfReader As New PdfReader(oldFile)
         ' The output page size is taken from page 1, so page 28 is assumed to have the same size
         ' and rotation.
@@ -147,10 +147,8 @@ Partial Public Class Form1
                 text = ""
                 text = childnode.Item(strITRForm + "EmployerOrDeductorOrCollectDetl").LastChild.InnerText
                 text = childnode.Item(strITRForm + "EmployerOrDeductorOrCollectDetl/" + strITRForm + "EmployerOrDeductorOrCollecterName").InnerText
-                tempTanHalf1 = text
-                tempTanHalf2 = text
                 If text.Length <= 15 Then
-                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, tempTanHalf1.Substring(0, tempTanHalf1.Length), c1, c2, 0)
+                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text, c1, c2, 0)
                 End If
                 If text.Length > 15 Then
                     ' Names longer than 15 characters wrap. Characters 0–14 go one line (15
@@ -158,11 +156,11 @@ Partial Public Class Form1
                     ' anything past 30 characters is not drawn. A 20-character name puts
                     ' characters 15–19 on the row line.
                     c2 = c2 + 15
-                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, tempTanHalf1.Substring(0, 15), c1, c2, 0)
+                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text.Substring(0, 15), c1, c2, 0)
                     ' This restores the row baseline so the columns after the name line up with
                     ' the row.
                     c2 = c2 - 15
-                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, tempTanHalf2.Substring(15, Math.Min(15, tempTanHalf2.Length - 15)), c1, c2, 0)
+                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text.Substring(15, Math.Min(15, text.Length - 15)), c1, c2, 0)
                 End If
                 c1 = c1 + 80
                 text = childnode.Item(strITRForm + "UniqueTDSCerNo").InnerText
@@ -210,18 +208,16 @@ Partial Public Class Form1
                 c1 = c1 + 93
                 text = ""
                 text = childnode.SelectSingleNode(strITRForm + "EmployerOrDeductorOrCollectDetl/" + strITRForm + "EmployerOrDeductorOrCollecterName", nsmgr).InnerText
-                tempTanHalf1 = text
-                tempTanHalf2 = text
                 If text.Length <= 15 Then
-                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, tempTanHalf1.Substring(0, tempTanHalf1.Length), c1, c2, 0)
+                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text, c1, c2, 0)
                 End If
                 If text.Length > 15 Then
                     ' This uses the same two-line name wrap as the TDS table: the first 15
                     ' characters go above the row and up to 15 more go on it.
                     c2 = c2 + 15
-                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, tempTanHalf1.Substring(0, 15), c1, c2, 0)
+                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text.Substring(0, 15), c1, c2, 0)
                     c2 = c2 - 15
-                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, tempTanHalf2.Substring(15, Math.Min(15, tempTanHalf2.Length - 15)), c1, c2, 0)
+                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text.Substring(15, Math.Min(15, text.Length - 15)), c1, c2, 0)
                 End If
                 c1 = c1 + 101
                 text = childnode.Item(strITRForm + "DeductedYr").InnerText
