@@ -23,7 +23,7 @@ Partial Public Class Form1
         ' and rotation.
         Dim sizerect As iTextSharp.text.Rectangle = pdfReader.GetPageSizeWithRotation(1)
         Dim pdfDoc As New iTextSharp.text.Document(sizerect)
-        Dim pageNum As Integer = 0
+        Dim n As Integer = 0
         ' FileMode.Create overwrites an earlier output file of the same name.
         Dim fileStream As New System.IO.FileStream(newFile, System.IO.FileMode.Create, System.IO.FileAccess.Write)
         Dim writer As PdfWriter = PdfWriter.GetInstance(pdfDoc, fileStream)
@@ -68,9 +68,9 @@ Partial Public Class Form1
                 c1 = 70
                 ' This draws one character per box. The gap widens after the fifth character,
                 ' giving x = 70, 85, 100, 115, 130, 155, 180 for the seven characters.
-                For pageNum = 0 To 6
-                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text(pageNum), c1, c2, 0)
-                    If pageNum >= 4 Then
+                For n = 0 To 6
+                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text(n), c1, c2, 0)
+                    If n >= 4 Then
                         c1 = c1 + 25
                     Else
                         c1 = c1 + 15
@@ -82,9 +82,9 @@ Partial Public Class Form1
                 ' 315 after the wider gap before the last digit.
                 text = Format(CDate(childnode.Item(strITRForm + "DateDep").InnerText), "ddMMyyyy")
                 c1 = 200
-                For pageNum = 0 To 7
-                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text(pageNum), c1, c2, 0)
-                    If pageNum = 6 Then
+                For n = 0 To 7
+                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text(n), c1, c2, 0)
+                    If n = 6 Then
                         c1 = c1 + 25
                     Else
                         c1 = c1 + 15
@@ -94,9 +94,9 @@ Partial Public Class Form1
                 text = childnode.Item(strITRForm + "SrlNoOfChaln").InnerText
                 c1 = 330
                 ' This draws five characters at x = 330, 350, 375, 400 and 425.
-                For pageNum = 0 To 4
-                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text(pageNum), c1, c2, 0)
-                    If pageNum >= 1 Then
+                For n = 0 To 4
+                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text(n), c1, c2, 0)
+                    If n >= 1 Then
                         c1 = c1 + 25
                     Else
                         c1 = c1 + 20
@@ -108,7 +108,7 @@ Partial Public Class Form1
                 ' from the right. The bound is evaluated once, so "12345" gets three spaces and
                 ' becomes "   12345". Amounts of eight or more characters get no padding, and only
                 ' their first eight are drawn.
-                For pageNum = 0 To 7 - text.Length
+                For n = 0 To 7 - text.Length
                     text = " " + text
                 Next
                 cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text(0), 440, c2, 0)
@@ -132,7 +132,7 @@ Partial Public Class Form1
         ' The TDS rows start at y = 545 and step down 35 points, which leaves room for a wrapped
         ' name line above each row.
         c2 = 545
-        pageNum = 0
+        n = 0
         c1 = 80
         For Each childnode As XmlNode In xmlDoc.SelectNodes("//" + strITRForm + "ScheduleTDS2/" + strITRForm + "TDSonOthThanSal", nsmgr)
             c1 = 80
@@ -187,7 +187,7 @@ Partial Public Class Form1
                 text = childnode.Item(strITRForm + "AmtCarriedFwd").InnerText
                 cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, c1, c2, 0)
                 text = ""
-                pageNum = pageNum + 1
+                n = n + 1
                 c2 = c2 - 35
             Else
                 cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "Details as attached", 250, 550, 0)
@@ -196,7 +196,7 @@ Partial Public Class Form1
         Next
         ' The TCS table starts at y = 380 with the same 35-point row step.
         c2 = 380
-        pageNum = 0
+        n = 0
         c1 = 80
         For Each childnode As XmlNode In xmlDoc.SelectNodes("//" + strITRForm + "ScheduleTCS/" + strITRForm + "TCSDetails", nsmgr)
             c1 = 80
@@ -239,7 +239,7 @@ Partial Public Class Form1
                 text = childnode.Item(strITRForm + "AmtCarriedFwd").InnerText
                 cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, c1, c2, 0)
                 text = ""
-                pageNum = pageNum + 1
+                n = n + 1
                 c2 = c2 - 35
             Else
                 cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "Details as attached", 250, 370, 0)
@@ -249,13 +249,13 @@ Partial Public Class Form1
         text = ""
         cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text, 65, 705, 0)
 
-        pageNum = 0
+        n = 0
         For Each childnodeFSI As XmlNode In xmlDoc.SelectNodes("//" + strITRForm + "ItrScheduleFsiAy2014/" + strITRForm + "ScheduleFsiAy2014", nsmgr)
-            ' At most two country blocks fit. pageNum counts the blocks: the first goes in rows
+            ' At most two country blocks fit. n counts the blocks: the first goes in rows
             ' 210 down to 135 and the second in rows 120 down to 60.
             If childnodeFSI.ParentNode.ChildNodes.Count < 3 Then
-                pageNum = pageNum + 1
-                If pageNum = 1 Then
+                n = n + 1
+                If n = 1 Then
                     If childnodeFSI.HasChildNodes Then
                         For l = 0 To childnodeFSI.ChildNodes.Count - 1
                             text = ""
@@ -352,7 +352,7 @@ Partial Public Class Form1
                         Next
                     End If
                 End If
-                If pageNum = 2 Then
+                If n = 2 Then
                     If childnodeFSI.HasChildNodes Then
                         For r = 0 To childnodeFSI.ChildNodes.Count - 1
                             text = ""
