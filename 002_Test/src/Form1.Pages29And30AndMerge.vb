@@ -49,11 +49,9 @@ Partial Public Class Form1
 
         Dim x As Double
         Dim y As Double
-        Dim page_no_j = 0
         Dim node_j As XmlNode
 
         y = 680
-        page_no_j = 0
         x = 60
         For Each node_j In xmlDoc.SelectNodes("//" + strITRForm + "ScheduleTR1/" + strITRForm + "ScheduleTR", nsmgr)
             x = 80
@@ -90,7 +88,6 @@ Partial Public Class Form1
                 strText = node_j.Item(strITRForm + "ReliefClaimedUsSection").InnerText
                 cb.ShowTextAligned(0, strText, x, y, 0)
                 strText = ""
-                page_no_j += 1
                 ' Rows step down 15 points: 680, 665, 650.
                 y = y - 15
             Else
@@ -126,7 +123,6 @@ Partial Public Class Form1
         End If
 
         y = 420
-        page_no_j = 0
 
         For Each node_j In xmlDoc.SelectNodes("//" + strITRForm + "ScheduleFA/" + strITRForm + "DetailsForiegnBank", nsmgr)
             x = 70
@@ -172,7 +168,6 @@ Partial Public Class Form1
                 cb.ShowTextAligned(2, strText, x, y, 0)
                 strText = ""
 
-                page_no_j += 1
                 ' A 40-point step leaves room for the two-line entry. For example, row one is at
                 ' 420 with its address at 400, and row two is at 380.
                 y = y - 40
@@ -183,7 +178,6 @@ Partial Public Class Form1
         Next
 
         y = 300
-        page_no_j = 0
 
         For Each node_j In xmlDoc.SelectNodes("//" + strITRForm + "ScheduleFA/" + strITRForm + "DetailsFinancialInterest", nsmgr)
             x = 70
@@ -223,7 +217,6 @@ Partial Public Class Form1
                 cb.ShowTextAligned(2, strText, x, y, 0)
                 strText = ""
 
-                page_no_j += 1
                 y = y - 20
 
             Else
@@ -233,7 +226,6 @@ Partial Public Class Form1
         Next
 
         y = 220
-        page_no_j = 0
 
         For Each node_j In xmlDoc.SelectNodes("//" + strITRForm + "ScheduleFA/" + strITRForm + "DetailsImmovableProperty", nsmgr)
             x = 70
@@ -259,7 +251,6 @@ Partial Public Class Form1
                 cb.ShowTextAligned(2, strText, x, y, 0)
                 strText = ""
 
-                page_no_j += 1
                 y = y - 22
 
             Else
@@ -270,7 +261,6 @@ Partial Public Class Form1
         Next
 
         y = 130
-        page_no_j = 0
 
         For Each node_j In xmlDoc.SelectNodes("//" + strITRForm + "ScheduleFA/" + strITRForm + "DetailsOthAssets", nsmgr)
             x = 70
@@ -296,7 +286,6 @@ Partial Public Class Form1
                 cb.ShowTextAligned(2, strText, x, y, 0)
                 strText = ""
 
-                page_no_j += 1
                 y = y - 15
 
             Else
@@ -340,11 +329,9 @@ Partial Public Class Form1
         On Error Resume Next
         Dim x As Double
         Dim y As Double
-        Dim page_no_j = 0
         Dim node_j As XmlNode
 
         y = 800
-        page_no_j = 0
 
         ' These are the same rules as the ScheduleFA sections on page 29: the limit counts all
         ' ScheduleFA children, and the note replaces every row.
@@ -377,7 +364,6 @@ Partial Public Class Form1
                 cb.ShowTextAligned(2, text, x, y, 0)
                 text = ""
 
-                page_no_j += 1
                 y = y - 15
 
             Else
@@ -387,7 +373,6 @@ Partial Public Class Form1
         Next
 
         y = 720
-        page_no_j = 0
 
         For Each node_j In xmlDoc.SelectNodes("//" + strITRForm + "ScheduleFA/" + strITRForm + "DetailsOfTrustOutIndiaTrustee", nsmgr)
             x = 70
@@ -422,7 +407,6 @@ Partial Public Class Form1
                 cb.ShowTextAligned(0, text, x, y, 0)
                 text = ""
 
-                page_no_j += 1
                 ' Rows step down 15 points from 720, matching the spacing of the signing-authority
                 ' rows.
                 y = y - 15
