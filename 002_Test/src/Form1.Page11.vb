@@ -15,7 +15,7 @@ Partial Public Class Form1
         fontSize = 10
 
 
-        Dim ReadXml11Page As Dataset
+        Dim ds As Dataset
         Dim dt As DataTable
         Dim StocklessProd As Double
         Dim PurchaseQty As Double
@@ -60,10 +60,10 @@ Partial Public Class Form1
         ' drawn and the file is still closed.
         On Error Resume Next
 
-        ReadXml11Page = New DataSet()
+        ds = New DataSet()
         dt = New DataTable()
-        ReadXml11Page.ReadXml(New XmlNodeReader(nodeList(0)))
-        dt = ReadXml11Page.Tables(0)
+        ds.ReadXml(New XmlNodeReader(nodeList(0)))
+        dt = ds.Tables(0)
 
         ' For Each over the single RawMaterial element walks its child entries. Each named
         ' grandchild is summed across all entries. Name includes the namespace prefix, so

@@ -25,8 +25,8 @@ Partial Public Class Form1
         Dim reader As New PdfReader(oldFile)
         ' The output page takes the size of template page 1. Page 22 is placed unscaled at the
         ' origin, so it lines up only if it has the same size.
-        Dim considar As iTextSharp.text.Rectangle = reader.GetPageSizeWithRotation(1)
-        Dim pdfDoc As New Document(considar)
+        Dim size As iTextSharp.text.Rectangle = reader.GetPageSizeWithRotation(1)
+        Dim pdfDoc As New Document(size)
 
         ' The document writes into this stream. The file is complete only once pdfDoc.Close has
         ' run.

@@ -27,10 +27,10 @@ Partial Public Class Form1
         Dim reader As New PdfReader(oldFile)
         ' The page size is read from page 1 while page 3 is imported further down. The coordinates
         ' only land in the right places if both pages share the same size.
-        Dim m_pageRectangle As Rectangle = reader.GetPageSizeWithRotation(1)
-        Dim doc1 As New Document(m_pageRectangle)
-        Dim str5 As New FileStream(newFile, FileMode.Create, FileAccess.Write)
-        Dim writer1 As PdfWriter = PdfWriter.GetInstance(doc1, str5)
+        Dim pageSize As Rectangle = reader.GetPageSizeWithRotation(1)
+        Dim doc1 As New Document(pageSize)
+        Dim fs As New FileStream(newFile, FileMode.Create, FileAccess.Write)
+        Dim writer1 As PdfWriter = PdfWriter.GetInstance(doc1, fs)
         doc1.Open()
         Dim cb As PdfContentByte = writer1.DirectContent
         cb.SetColorFill(BaseColor.BLACK)
@@ -242,7 +242,7 @@ Partial Public Class Form1
         ' Closing the Document finishes the PDF. It has to happen before the file stream is
         ' closed, or the output will be incomplete.
         doc1.Close()
-        str5.Close()
+        fs.Close()
         reader.Close()
 
     End Sub

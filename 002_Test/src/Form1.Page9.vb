@@ -34,23 +34,23 @@ Partial Public Class Form1
         Dim pdfDocument As New Document(size)
 
         'create a new writer
-        Dim pdfFileWriter As FileStream = New FileStream(newFile, System.IO.FileMode.Create, System.IO.FileAccess.Write)
-        Dim pdfCopy As PdfWriter = PdfWriter.GetInstance(pdfDocument, pdfFileWriter)
+        Dim fs As FileStream = New FileStream(newFile, System.IO.FileMode.Create, System.IO.FileAccess.Write)
+        Dim writer As PdfWriter = PdfWriter.GetInstance(pdfDocument, fs)
 
         ' The document has to be open before the writer can import pages or accept direct content.
         pdfDocument.Open()
 
         ' Get access to the PDF's "direct content"
-        Dim cb As PdfContentByte = pdfCopy.DirectContent
+        Dim cb As PdfContentByte = writer.DirectContent
         ' The fill colour and the font apply to every ShowTextAligned call below, so they are set
         ' once before the text block.
         cb.SetColorFill(BaseColor.BLACK)
         cb.SetFontAndSize(bf, fontSize)
 
         ' Page numbers are 1-based, so oldFile needs at least nine pages.
-        Dim copy As PdfImportedPage = pdfCopy.GetImportedPage(pdfReader, 9)
+        Dim page As PdfImportedPage = writer.GetImportedPage(pdfReader, 9)
         ' The imported page is drawn first so the values are painted on top of it.
-        cb.AddTemplate(copy, 0, 0)
+        cb.AddTemplate(page, 0, 0)
         cb.BeginText()
         ' Until EndText any failing statement is skipped, so a missing XML node leaves its field
         ' blank. A failure in opening or writing the files reaches the caller.
@@ -227,7 +227,7 @@ Partial Public Class Form1
         ' The document is closed first so the page and the PDF structure are written out before
         ' the file stream is closed.
         pdfDocument.Close()
-        pdfFileWriter.Close()
+        fs.Close()
         pdfReader.Close()
 
     End Sub
