@@ -16,7 +16,6 @@ Partial Public Class Form1
 
 
         Dim ds As Dataset
-        Dim dt As DataTable
         Dim StocklessProd As Double
         Dim PurchaseQty As Double
         Dim PritYrConsum As Double
@@ -61,9 +60,7 @@ Partial Public Class Form1
         On Error Resume Next
 
         ds = New DataSet()
-        dt = New DataTable()
         ds.ReadXml(New XmlNodeReader(nodeList(0)))
-        dt = ds.Tables(0)
 
         ' For Each over the single RawMaterial element walks its child entries. Each named
         ' grandchild is summed across all entries. Name includes the namespace prefix, so

@@ -29,10 +29,8 @@ Partial Public Class Form1
         '==============================================
 
         Dim dst As New DataSet
-        Dim dt As New DataTable
         On Error Resume Next
         dst.ReadXml(New XmlNodeReader(nodeList(0)))  'nodelist.item(0) Specifies which topic to inset first
-        dt = dst.Tables(0)
         On Error GoTo 0
 
         '=====================================================================

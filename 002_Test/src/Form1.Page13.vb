@@ -22,12 +22,9 @@ Partial Public Class Form1
 
         cb.SetColorFill(BaseColor.BLACK)
         cb.SetFontAndSize(bf, fontSize)
-        Dim str As String
         Dim dsXml As New DataSet
-        Dim dt As New DataTable
         On Error Resume Next
         dsXml.ReadXml(New XmlNodeReader(nodeList.Item(0)))
-        dt = dsXml.Tables(0)
         On Error GoTo 0
         ' Page 13 of the source PDF is laid down at the origin as a background, and every value
         ' after this is drawn on top of it. The new page takes the size of source page 1.

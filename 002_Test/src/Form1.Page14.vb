@@ -36,7 +36,6 @@ Partial Public Class Form1
         fs = New FileStream(newFile, FileMode.Create, FileAccess.Write)
 
         Dim Ds As DataSet
-        Dim Dt As DataTable
         writer = PdfWriter.GetInstance(doc, fs)
         doc.Open()
 
@@ -53,13 +52,11 @@ Partial Public Class Form1
         directcontent.SetFontAndSize(bf, fontSize)
 
         Ds = New DataSet
-        Dt = New DataTable
 
         ' A missing XML element makes its .InnerText lookup fail. Execution then moves to the next
         ' statement, so that field is left blank and drawing carries on.
         On Error Resume Next
         Ds.ReadXml(New XmlNodeReader(nodeList.Item(0)))
-        Dt = Ds.Tables(0)
         directcontent.BeginText()
         c1 = 0
         ' This counts property entries and stops on the third one. This page only shows the third

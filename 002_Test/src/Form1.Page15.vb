@@ -31,7 +31,6 @@ Partial Public Class Form1
         Dim page As pdf.PdfImportedPage
 
         Dim out As String
-        Dim ds As New DataSet, dt As New DataTable
 
         document.Open()
         cb = writer.DirectContent

@@ -23,7 +23,6 @@ Partial Public Class Form1
         Dim over As PdfContentByte
         Dim document As Document
         Dim ds As DataSet
-        Dim dt As DataTable
         Dim fs As FileStream
         Dim importedPage As PdfImportedPage
         ' oldFile is the full blank form. Only its page 16 is copied, but the size comes from its
@@ -65,12 +64,9 @@ Partial Public Class Form1
 
         ds = New DataSet()
 
-        dt = New DataTable()
-
         ' Reads the first node of nodeList into a DataSet. If nodeList is empty this line fails
         ' and is skipped.
         ds.ReadXml(New XmlNodeReader(nodeList(0)))
-        dt = ds.Tables(0)
         ' Each step of the path carries the strITRForm prefix, which nsmgr must resolve. The
         ' leading "//" searches the whole document, and SelectSingleNode returns only the first
         ' match.

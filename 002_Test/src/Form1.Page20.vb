@@ -18,8 +18,7 @@ Partial Public Class Form1
         ' This local shadows the class field of the same name, so the field is left untouched by
         ' this page.
         Dim text As String
-        Dim existingFileName As String = oldFile
-        Dim rdr As New pdf.PdfReader(existingFileName)
+        Dim rdr As New pdf.PdfReader(oldFile)
         ' The new document takes its size and rotation from page 1, while the content is copied
         ' from page 20. The copy lines up only when both pages share that size.
         Dim rct As iTextSharp.text.Rectangle = rdr.GetPageSizeWithRotation(1)

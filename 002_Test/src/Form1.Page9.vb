@@ -58,9 +58,7 @@ Partial Public Class Form1
 
 
         Dim DS As New DataSet
-        Dim tbl As New DataTable
         DS.ReadXml(New XmlNodeReader(nodeList(0)))
-        tbl = DS.Tables(0)
 
         ' This local shadows the class-level text field, so the field is never changed here.
         Dim text As String
