@@ -247,19 +247,16 @@ Partial Public Class Form1
         ' Matching is exact and case-sensitive. A value other than "NO" or "YES" leaves both boxes
         ' unmarked.
         If textToAdd = "NO" Then
-            ' The ColumnText's Canvas is cb itself, so the image goes onto the same content layer
-            ' at the absolute position set on img.
-            Dim colNO As New ColumnText(cb)
+            ' The image goes onto the same content layer, cb, at the absolute position set on img.
             img.SetAbsolutePosition(497, 87)
             'Place this image into the specified location
-            colNO.Canvas.AddImage(img)
+            cb.AddImage(img)
 
         End If
 
         If textToAdd = "YES" Then
-            Dim colYES As New ColumnText(cb)
             img.SetAbsolutePosition(438, 87)
-            colYES.Canvas.AddImage(img)
+            cb.AddImage(img)
         End If
 
         On Error GoTo 0

@@ -149,11 +149,10 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 382, 0)
-                    Dim ct0 As ColumnText = New ColumnText(cb)
                     ' The single shared img is moved before each use. AddImage places it at the
                     ' position set just before the call.
                     img.SetAbsolutePosition(333, 382)
-                    ct0.Canvas.AddImage(img)
+                    cb.AddImage(img)
                 Case "5ADii"
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateInc").InnerText
@@ -161,9 +160,8 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 372, 0)
-                    Dim ct7 As ColumnText = New ColumnText(cb)
                     img.SetAbsolutePosition(333, 372)
-                    ct7.Canvas.AddImage(img)
+                    cb.AddImage(img)
                 Case "22"
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateInc").InnerText
@@ -171,9 +169,8 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 360, 0)
-                    Dim ct6 As ColumnText = New ColumnText(cb)
                     img.SetAbsolutePosition(333, 360)
-                    ct6.Canvas.AddImage(img)
+                    cb.AddImage(img)
                 Case "21ciii"
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateInc").InnerText
@@ -181,9 +178,8 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 347, 0)
-                    Dim ct5 As ColumnText = New ColumnText(cb)
                     img.SetAbsolutePosition(333, 347)
-                    ct5.Canvas.AddImage(img)
+                    cb.AddImage(img)
 
                 Case "5AB1b"
                     strValue = ""
@@ -192,9 +188,8 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 333, 0)
-                    Dim ct0 As ColumnText = New ColumnText(cb)
                     img.SetAbsolutePosition(333, 333)
-                    ct0.Canvas.AddImage(img)
+                    cb.AddImage(img)
 
                 Case "5AC1ab"
                     strValue = ""
@@ -203,9 +198,8 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 320, 0)
-                    Dim ct1 As ColumnText = New ColumnText(cb)
                     img.SetAbsolutePosition(333, 320)
-                    ct1.Canvas.AddImage(img)
+                    cb.AddImage(img)
 
                 Case "5ADiii"
                     strValue = ""
@@ -214,9 +208,8 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 310, 0)
-                    Dim ct2 As ColumnText = New ColumnText(cb)
                     img.SetAbsolutePosition(333, 310)
-                    ct2.Canvas.AddImage(img)
+                    cb.AddImage(img)
 
                 Case "21"
                     strValue = ""
@@ -225,9 +218,8 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 295, 0)
-                    Dim ct8 As ColumnText = New ColumnText(cb)
                     img.SetAbsolutePosition(333, 295)
-                    ct8.Canvas.AddImage(img)
+                    cb.AddImage(img)
 
                 Case "5ACA1a"
                     strValue = ""
@@ -236,9 +228,8 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 280, 0)
-                    Dim ct9 As ColumnText = New ColumnText(cb)
                     img.SetAbsolutePosition(333, 280)
-                    ct9.Canvas.AddImage(img)
+                    cb.AddImage(img)
 
                 Case "5BB"
                     strValue = ""
@@ -247,9 +238,8 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 262, 0)
-                    Dim ct3 As ColumnText = New ColumnText(cb)
                     img.SetAbsolutePosition(333, 262)
-                    ct3.Canvas.AddImage(img)
+                    cb.AddImage(img)
 
                 Case "5BBE"
                     strValue = ""
@@ -258,9 +248,8 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 248, 0)
-                    Dim ct4 As ColumnText = New ColumnText(cb)
                     img.SetAbsolutePosition(333, 248)
-                    ct4.Canvas.AddImage(img)
+                    cb.AddImage(img)
 
 
                 Case "5A1bA"
@@ -270,9 +259,8 @@ Partial Public Class Form1
                     strValue = ""
                     strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 238, 0)
-                    Dim tb As ColumnText = New ColumnText(cb)
                     img.SetAbsolutePosition(333, 238)
-                    tb.Canvas.AddImage(img)
+                    cb.AddImage(img)
 
                 ' Codes without a preprinted row also need their code and rate printed. The first
                 ' goes at y = 220 and the second at y = 207. A third or later one is counted but
@@ -292,9 +280,8 @@ Partial Public Class Form1
                         strValue = ""
                         strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 220, 0)
-                        Dim ct As ColumnText = New ColumnText(cb)
                         img.SetAbsolutePosition(333, 220)
-                        ct.Canvas.AddImage(img)
+                        cb.AddImage(img)
                     End If
                     If j = 2 Then
                         strValue = ""
@@ -309,9 +296,8 @@ Partial Public Class Form1
                         strValue = ""
                         strValue = node.Item(strITRForm + "SplRateIncTax").InnerText
                         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strValue, 570, 207, 0)
-                        Dim ct2 As ColumnText = New ColumnText(cb)
                         img.SetAbsolutePosition(333, 207)
-                        ct2.Canvas.AddImage(img)
+                        cb.AddImage(img)
                     End If
             End Select
         Next
