@@ -462,7 +462,6 @@ Partial Public Class Form1
         ' ScheduleUD rows are drawn at size 10.
         fontSize = 10
         pdfTmp.SetFontAndSize(bf, fontSize)
-        Dim cnt As Integer = 0
         Dim y As Double
         Dim x As Double
         ' The first row is at y 170 and each later row 15 points lower. The third row lands at 170
@@ -507,7 +506,6 @@ Partial Public Class Form1
                 strTemp = currNode.Item(strITRForm & "AllowBalCFNY").InnerText
                 pdfTmp.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, strTemp, x, y, 0)
                 strTemp = ""
-                cnt = cnt + 1
                 y = y - 15
             Else
                 ' Left-aligned, so x 250 is where the text starts.
