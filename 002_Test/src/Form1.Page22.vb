@@ -344,56 +344,56 @@ Partial Public Class Form1
         genString = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCYLA/" & strITRForm & "ProfitFrmRaceHorse/" & strITRForm & "IncCYLA/" & strITRForm & "IncOfCurYrAfterSetOff", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, genString, 570, 260, 0)
 
-        ' The total row reads its children from one node. If nomNode is Nothing, each .Item call
+        ' The total row reads its children from one node. If rowNode is Nothing, each .Item call
         ' fails and is skipped, and the reset "" is drawn instead.
-        Dim nomNode As XmlNode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCYLA/" & strITRForm & "TotalLossSetOff", nsmgr)
+        Dim rowNode As XmlNode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCYLA/" & strITRForm & "TotalLossSetOff", nsmgr)
         genString = ""
         ' Item(name) returns the first child element whose qualified name matches. The name
         ' therefore has to carry the same prefix as it does in the XML file.
-        genString = nomNode.Item(strITRForm & "TotHPlossCurYrSetoff").InnerText
+        genString = rowNode.Item(strITRForm & "TotHPlossCurYrSetoff").InnerText
         ' This row has no first or last column. It fills only x 360, 430 and 520, at y 240.
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, genString, 360, 240, 0)
 
 
         genString = ""
-        genString = nomNode.Item(strITRForm & "TotBusLossSetoff").InnerText
+        genString = rowNode.Item(strITRForm & "TotBusLossSetoff").InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, genString, 430, 240, 0)
 
 
         genString = ""
-        genString = nomNode.Item(strITRForm & "TotOthSrcLossNoRaceHorseSetoff").InnerText
+        genString = rowNode.Item(strITRForm & "TotOthSrcLossNoRaceHorseSetoff").InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, genString, 520, 240, 0)
 
         ' The loss remaining after set-off goes on the row under the totals, at y 225, in the same
         ' three columns.
-        nomNode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCYLA/" & strITRForm & "LossRemAftSetOff", nsmgr)
+        rowNode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCYLA/" & strITRForm & "LossRemAftSetOff", nsmgr)
         genString = ""
-        genString = nomNode.Item(strITRForm & "BalHPlossCurYrAftSetoff").InnerText
+        genString = rowNode.Item(strITRForm & "BalHPlossCurYrAftSetoff").InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, genString, 360, 225, 0)
 
 
         genString = ""
-        genString = nomNode.Item(strITRForm & "BalBusLossAftSetoff").InnerText
+        genString = rowNode.Item(strITRForm & "BalBusLossAftSetoff").InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, genString, 430, 225, 0)
 
 
         genString = ""
-        genString = nomNode.Item(strITRForm & "BalOthSrcLossNoRaceHorseAftSetoff").InnerText
+        genString = rowNode.Item(strITRForm & "BalOthSrcLossNoRaceHorseAftSetoff").InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, genString, 520, 225, 0)
 
         ' These figures are read last but print at y 475, above the HP row at 455. This row gives
         ' the current-year loss available under each of the three loss columns.
-        nomNode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCYLA/" & strITRForm & "TotalCurYr", nsmgr)
+        rowNode = xmlDoc.SelectSingleNode("//" & strITRForm & "ScheduleCYLA/" & strITRForm & "TotalCurYr", nsmgr)
         genString = ""
-        genString = nomNode.Item(strITRForm & "TotHPlossCurYr").InnerText
+        genString = rowNode.Item(strITRForm & "TotHPlossCurYr").InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, genString, 360, 475, 0)
 
         genString = ""
-        genString = nomNode.Item(strITRForm & "TotBusLoss").InnerText
+        genString = rowNode.Item(strITRForm & "TotBusLoss").InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, genString, 430, 475, 0)
 
         genString = ""
-        genString = nomNode.Item(strITRForm & "TotOthSrcLossNoRaceHorse").InnerText
+        genString = rowNode.Item(strITRForm & "TotOthSrcLossNoRaceHorse").InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, genString, 520, 475, 0)
 
         genString = ""
