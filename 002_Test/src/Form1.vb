@@ -10,10 +10,7 @@ Partial Public Class Form1
     Dim xmlDoc As XmlDocument
     Dim imgPath = System.IO.Path.Combine(Application.StartupPath, "tick_mark.png")
 
-    Public strVar As String
-
     Dim strITRForm As String = "ITRForm:"
-    Dim root As XmlNode
     Dim nodeList As XmlNodeList
     Dim fileName() As String = {"new1.pdf", "new2.pdf", "new3.pdf", "new4.pdf", "new5.pdf", "new6.pdf", "new7.pdf", "new8.pdf", "new9.pdf", "new10.pdf", _
                                 "new11.pdf", "new12.pdf", "new13.pdf", "new14.pdf", "new15.pdf", "new16.pdf", "new17.pdf", "new18.pdf", "new19.pdf", "new20.pdf", _
@@ -28,7 +25,7 @@ Partial Public Class Form1
 
     Dim img As iTextSharp.text.Image
     Dim text As String
-    Dim a1, a2, a3, a4 As String
+    Dim countryTotal1, countryTotal2, countryTotal3, countryTotal4 As String
     Dim para As Paragraph
     Dim newFile As String
     Dim oldFile As String = Application.StartupPath & "\ITR5.pdf"
@@ -106,8 +103,7 @@ Partial Public Class Form1
         img = Image.GetInstance(imgPath)
         ' ScaleToFit keeps the image's aspect ratio within an 8 by 8 point box.
         img.ScaleToFit(8.0F, 8.0F)
-        img.Alignment = 1
-        strVar = "ITRForm:"
+        img.Alignment = Image.MIDDLE_ALIGN
         If xmlDoc.DocumentElement Is Nothing Then
             MessageBox.Show("Invalid or Blank XML File, Could not Load File")
             Exit Sub

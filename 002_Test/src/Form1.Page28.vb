@@ -17,13 +17,13 @@ Partial Public Class Form1
         fontSize = 10
         Dim l As Integer
         Dim c1, c2 As Double
-        Dim text, tempTanHalf1, tempTanHalf2 As String
+        Dim text As String
         Dim pdfReader As New PdfReader(oldFile)
         ' The output page size is taken from page 1, so page 28 is assumed to have the same size
         ' and rotation.
         Dim sizerect As iTextSharp.text.Rectangle = pdfReader.GetPageSizeWithRotation(1)
         Dim pdfDoc As New iTextSharp.text.Document(sizerect)
-        Dim pageNum As Integer = 0
+        Dim n As Integer = 0
         ' FileMode.Create overwrites an earlier output file of the same name.
         Dim fileStream As New System.IO.FileStream(newFile, System.IO.FileMode.Create, System.IO.FileAccess.Write)
         Dim writer As PdfWriter = PdfWriter.GetInstance(pdfDoc, fileStream)
@@ -42,18 +42,18 @@ Partial Public Class Form1
         On Error Resume Next
         ' strITRForm is placed directly before each element name, so it must carry the prefix and
         ' colon registered in nsmgr.
-        text = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "TotalShareIncAOP", nsmgr).InnerText.ToString
+        text = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "TotalShareIncAOP", nsmgr).InnerText
         ' Coordinates are PDF points from the bottom-left corner. With ALIGN_RIGHT the x value is
         ' the right edge, so the three exempt-income figures line up on x = 560, 15 points apart.
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 560, 800, 0)
         text = ""
-        text = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "Others", nsmgr).InnerText.ToString
+        text = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "Others", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 560, 785, 0)
 
         ' Under Resume Next a failed read leaves text unchanged, so clearing it first makes a
         ' missing field print blank rather than repeat the previous value.
         text = ""
-        text = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "TotalExemptInc", nsmgr).InnerText.ToString
+        text = xmlDoc.SelectSingleNode("//" + strITRForm + "ScheduleEI/" + strITRForm + "TotalExemptInc", nsmgr).InnerText
         cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 560, 770, 0)
 
         text = ""
@@ -68,9 +68,9 @@ Partial Public Class Form1
                 c1 = 70
                 ' This draws one character per box. The gap widens after the fifth character,
                 ' giving x = 70, 85, 100, 115, 130, 155, 180 for the seven characters.
-                For pageNum = 0 To 6
-                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text(pageNum), c1, c2, 0)
-                    If pageNum >= 4 Then
+                For n = 0 To 6
+                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text(n), c1, c2, 0)
+                    If n >= 4 Then
                         c1 = c1 + 25
                     Else
                         c1 = c1 + 15
@@ -82,9 +82,9 @@ Partial Public Class Form1
                 ' 315 after the wider gap before the last digit.
                 text = Format(CDate(childnode.Item(strITRForm + "DateDep").InnerText), "ddMMyyyy")
                 c1 = 200
-                For pageNum = 0 To 7
-                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text(pageNum), c1, c2, 0)
-                    If pageNum = 6 Then
+                For n = 0 To 7
+                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text(n), c1, c2, 0)
+                    If n = 6 Then
                         c1 = c1 + 25
                     Else
                         c1 = c1 + 15
@@ -94,9 +94,9 @@ Partial Public Class Form1
                 text = childnode.Item(strITRForm + "SrlNoOfChaln").InnerText
                 c1 = 330
                 ' This draws five characters at x = 330, 350, 375, 400 and 425.
-                For pageNum = 0 To 4
-                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text(pageNum), c1, c2, 0)
-                    If pageNum >= 1 Then
+                For n = 0 To 4
+                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text(n), c1, c2, 0)
+                    If n >= 1 Then
                         c1 = c1 + 25
                     Else
                         c1 = c1 + 20
@@ -108,7 +108,7 @@ Partial Public Class Form1
                 ' from the right. The bound is evaluated once, so "12345" gets three spaces and
                 ' becomes "   12345". Amounts of eight or more characters get no padding, and only
                 ' their first eight are drawn.
-                For pageNum = 0 To 7 - text.Length
+                For n = 0 To 7 - text.Length
                     text = " " + text
                 Next
                 cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text(0), 440, c2, 0)
@@ -132,7 +132,7 @@ Partial Public Class Form1
         ' The TDS rows start at y = 545 and step down 35 points, which leaves room for a wrapped
         ' name line above each row.
         c2 = 545
-        pageNum = 0
+        n = 0
         c1 = 80
         For Each childnode As XmlNode In xmlDoc.SelectNodes("//" + strITRForm + "ScheduleTDS2/" + strITRForm + "TDSonOthThanSal", nsmgr)
             c1 = 80
@@ -147,10 +147,8 @@ Partial Public Class Form1
                 text = ""
                 text = childnode.Item(strITRForm + "EmployerOrDeductorOrCollectDetl").LastChild.InnerText
                 text = childnode.Item(strITRForm + "EmployerOrDeductorOrCollectDetl/" + strITRForm + "EmployerOrDeductorOrCollecterName").InnerText
-                tempTanHalf1 = text
-                tempTanHalf2 = text
                 If text.Length <= 15 Then
-                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, tempTanHalf1.Substring(0, tempTanHalf1.Length), c1, c2, 0)
+                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text, c1, c2, 0)
                 End If
                 If text.Length > 15 Then
                     ' Names longer than 15 characters wrap. Characters 0–14 go one line (15
@@ -158,11 +156,11 @@ Partial Public Class Form1
                     ' anything past 30 characters is not drawn. A 20-character name puts
                     ' characters 15–19 on the row line.
                     c2 = c2 + 15
-                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, tempTanHalf1.Substring(0, 15), c1, c2, 0)
+                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text.Substring(0, 15), c1, c2, 0)
                     ' This restores the row baseline so the columns after the name line up with
                     ' the row.
                     c2 = c2 - 15
-                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, tempTanHalf2.Substring(15, Math.Min(15, tempTanHalf2.Length - 15)), c1, c2, 0)
+                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text.Substring(15, Math.Min(15, text.Length - 15)), c1, c2, 0)
                 End If
                 c1 = c1 + 80
                 text = childnode.Item(strITRForm + "UniqueTDSCerNo").InnerText
@@ -189,7 +187,7 @@ Partial Public Class Form1
                 text = childnode.Item(strITRForm + "AmtCarriedFwd").InnerText
                 cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, c1, c2, 0)
                 text = ""
-                pageNum = pageNum + 1
+                n = n + 1
                 c2 = c2 - 35
             Else
                 cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "Details as attached", 250, 550, 0)
@@ -198,7 +196,7 @@ Partial Public Class Form1
         Next
         ' The TCS table starts at y = 380 with the same 35-point row step.
         c2 = 380
-        pageNum = 0
+        n = 0
         c1 = 80
         For Each childnode As XmlNode In xmlDoc.SelectNodes("//" + strITRForm + "ScheduleTCS/" + strITRForm + "TCSDetails", nsmgr)
             c1 = 80
@@ -210,18 +208,16 @@ Partial Public Class Form1
                 c1 = c1 + 93
                 text = ""
                 text = childnode.SelectSingleNode(strITRForm + "EmployerOrDeductorOrCollectDetl/" + strITRForm + "EmployerOrDeductorOrCollecterName", nsmgr).InnerText
-                tempTanHalf1 = text
-                tempTanHalf2 = text
                 If text.Length <= 15 Then
-                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, tempTanHalf1.Substring(0, tempTanHalf1.Length), c1, c2, 0)
+                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text, c1, c2, 0)
                 End If
                 If text.Length > 15 Then
                     ' This uses the same two-line name wrap as the TDS table: the first 15
                     ' characters go above the row and up to 15 more go on it.
                     c2 = c2 + 15
-                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, tempTanHalf1.Substring(0, 15), c1, c2, 0)
+                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text.Substring(0, 15), c1, c2, 0)
                     c2 = c2 - 15
-                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, tempTanHalf2.Substring(15, Math.Min(15, tempTanHalf2.Length - 15)), c1, c2, 0)
+                    cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text.Substring(15, Math.Min(15, text.Length - 15)), c1, c2, 0)
                 End If
                 c1 = c1 + 101
                 text = childnode.Item(strITRForm + "DeductedYr").InnerText
@@ -243,7 +239,7 @@ Partial Public Class Form1
                 text = childnode.Item(strITRForm + "AmtCarriedFwd").InnerText
                 cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, c1, c2, 0)
                 text = ""
-                pageNum = pageNum + 1
+                n = n + 1
                 c2 = c2 - 35
             Else
                 cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, "Details as attached", 250, 370, 0)
@@ -253,13 +249,13 @@ Partial Public Class Form1
         text = ""
         cb.ShowTextAligned(PdfContentByte.ALIGN_LEFT, text, 65, 705, 0)
 
-        pageNum = 0
+        n = 0
         For Each childnodeFSI As XmlNode In xmlDoc.SelectNodes("//" + strITRForm + "ItrScheduleFsiAy2014/" + strITRForm + "ScheduleFsiAy2014", nsmgr)
-            ' At most two country blocks fit. pageNum counts the blocks: the first goes in rows
+            ' At most two country blocks fit. n counts the blocks: the first goes in rows
             ' 210 down to 135 and the second in rows 120 down to 60.
             If childnodeFSI.ParentNode.ChildNodes.Count < 3 Then
-                pageNum = pageNum + 1
-                If pageNum = 1 Then
+                n = n + 1
+                If n = 1 Then
                     If childnodeFSI.HasChildNodes Then
                         For l = 0 To childnodeFSI.ChildNodes.Count - 1
                             text = ""
@@ -356,7 +352,7 @@ Partial Public Class Form1
                         Next
                     End If
                 End If
-                If pageNum = 2 Then
+                If n = 2 Then
                     If childnodeFSI.HasChildNodes Then
                         For r = 0 To childnodeFSI.ChildNodes.Count - 1
                             text = ""
@@ -432,11 +428,12 @@ Partial Public Class Form1
                                     cb.ShowTextAligned(PdfContentByte.ALIGN_RIGHT, text, 570, 60, 0)
                                 Case "TotalCountryWise"
                                     ' For the second country block the totals are kept in the
-                                    ' class fields a1–a4 and not drawn on this page.
-                                    a1 = childnodeFSI.ChildNodes.Item(r).ChildNodes(0).InnerText
-                                    a2 = childnodeFSI.ChildNodes.Item(r).ChildNodes(1).InnerText
-                                    a3 = childnodeFSI.ChildNodes.Item(r).ChildNodes(2).InnerText
-                                    a4 = childnodeFSI.ChildNodes.Item(r).ChildNodes(3).InnerText
+                                    ' class fields countryTotal1–countryTotal4 and not drawn on
+                                    ' this page.
+                                    countryTotal1 = childnodeFSI.ChildNodes.Item(r).ChildNodes(0).InnerText
+                                    countryTotal2 = childnodeFSI.ChildNodes.Item(r).ChildNodes(1).InnerText
+                                    countryTotal3 = childnodeFSI.ChildNodes.Item(r).ChildNodes(2).InnerText
+                                    countryTotal4 = childnodeFSI.ChildNodes.Item(r).ChildNodes(3).InnerText
                             End Select
                         Next
                     End If
