@@ -1,6 +1,7 @@
 ''' <summary>
-''' 001_FenreVex: every kind of CPC mail, each through the three readers (POP3 in Form1.5.vb, IMAP
-''' in Form1.6.vb, Outlook through the IMAP filing), from the program's start.
+''' 001_FenreVex: every kind of CPC mail, each through the three readers (POP3 in
+''' Form1.Pop3SslFiling.vb, IMAP in Form1.ImapFiling.vb, Outlook through the IMAP filing), from the
+''' program's start.
 ''' </summary>
 Public Class FilerKindTests
     Private Shared ReadOnly Readers As Reader() = {Reader.Pop3S, Reader.Imap, Reader.Outlook}

@@ -1,6 +1,7 @@
 ' Stand-in for the COM class Scripting.FileSystemObject (Windows Script Runtime), which the program
 ' reaches through CreateObject("Scripting.FileSystemObject") and uses late-bound. Only what
-' Form1.8.vb's DeleteZeroSizeFile calls: GetFolder, Folder.Files, File.Name and DeleteFile.
+' Form1.ZeroSizeFiles.vb's DeleteZeroSizeFile calls: GetFolder, Folder.Files, File.Name and
+' DeleteFile.
 Imports System.IO
 Imports System.Runtime.InteropServices
 
