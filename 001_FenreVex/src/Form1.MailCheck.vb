@@ -44,16 +44,16 @@ Partial Public Class Form1
         End If
 
 
-        Dim Com As String = My.Computer.Name
+        Dim LocalMachineName As String = My.Computer.Name
         ' Arguments are read by position. Index 2 is the mode, index 3 is the trigger flag ("1"),
         ' index 4 is the machine name the trigger is meant for, and index 1 is the user.
-        Dim varObj As Object = System.Environment.GetCommandLineArgs 'To check that this application is executed by query string or not
+        Dim CommandLineArgs As Object = System.Environment.GetCommandLineArgs 'To check that this application is executed by query string or not
         strTPITPath = RegistryAccess.GetKeyValue("Software\JalviDex\Shared", "TPIT Path")
 
         optOutlook.Checked = True
         blnClient = False
-        Dim NewT As String = RegistryAccess.GetKeyValue("Software\JalviDex\GalreRen IT", "IT Installation")
-        If NewT = "Client" Then
+        Dim InstallationType As String = RegistryAccess.GetKeyValue("Software\JalviDex\GalreRen IT", "IT Installation")
+        If InstallationType = "Client" Then
             blnClient = True
         End If
         ' A "Client" installation uses the server database path; any other installation uses the
@@ -87,14 +87,14 @@ Partial Public Class Form1
         ' Missing command-line arguments raise no error from here. A variable read past the end of
         ' the array stays empty and execution carries on.
         On Error Resume Next
-        Dim ComputerName As String = varObj(3)
-        If ComputerName = "1" Then
+        Dim Trigger As String = CommandLineArgs(3)
+        If Trigger = "1" Then
             blnTrigger = True
         End If
-        Dim MachineName As String = varObj(4)
+        Dim MachineName As String = CommandLineArgs(4)
         ' A triggered run goes ahead only on the named machine, compared without regard to case. A
         ' trigger with no machine name ends the process.
-        If Not UCase(MachineName) = UCase(Com) And blnTrigger = True Then
+        If Not UCase(MachineName) = UCase(LocalMachineName) And blnTrigger = True Then
             End
         End If
         If blnTrigger = True And MachineName = "" Then
@@ -112,7 +112,7 @@ Partial Public Class Form1
         Dim intUseIMAP As Int16 = 0
         Dim strGetDate As String = ""
 
-        Dim User As String = varObj(1)
+        Dim User As String = CommandLineArgs(1)
 
 
         ' The user argument is replaced by this fixed value, so the settings block below always
@@ -141,7 +141,7 @@ Partial Public Class Form1
                 txtAdditionalEmail.Text = IIf(IsDBNull(dtFilter.Rows(0).Item("AdditionalEmail")), "", dtFilter.Rows(0).Item("AdditionalEmail"))
             End If
 
-            Dim Mode As String = varObj(2) 'To check the Mode
+            Dim Mode As String = CommandLineArgs(2) 'To check the Mode
             ' Mode is compared with the number 1. An empty or non-numeric mode fails the
             ' conversion, and that error is skipped, leaving a silent run.
             If Mode = 1 Then
