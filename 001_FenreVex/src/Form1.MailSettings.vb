@@ -15,7 +15,7 @@ Partial Public Class Form1
     ''' unchanged. Each listed choice clears the user ID and password, so a login typed for one
     ''' provider is not kept when the server changes.
     ''' </summary>
-    Private Sub ComboBox1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboMailOn.SelectedIndexChanged
+    Private Sub cboMailOn_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboMailOn.SelectedIndexChanged
         Dim strMail As String
         strMail = cboMailOn.Text
         Select Case strMail
@@ -67,7 +67,7 @@ Partial Public Class Form1
     ''' CheckedChanged also fires when a button is unchecked. Acting only when Checked is True lets
     ''' the newly selected option set the layout.
     ''' </summary>
-    Private Sub RadioButton1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optOutlook.CheckedChanged
+    Private Sub optOutlook_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optOutlook.CheckedChanged
         If optOutlook.Checked = True Then
             btnCheckMail.Visible = True
             btnCheckPop3Mail.Visible = False
