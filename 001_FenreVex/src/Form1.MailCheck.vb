@@ -170,14 +170,14 @@ Partial Public Class Form1
             Else
                 txtITRVReceipt.Text = "Income Tax Return for PAN"
             End If
-            ' -1 means no settings, 0 calls CheckMail2, and 1 uses the server fields filled in
+            ' -1 means no settings, 0 calls CheckOutlookMail, and 1 uses the server fields filled in
             ' just below.
             If intSettingFlag = -1 Then
                 MsgBox("Please Provide the Setting for the mail checking of Intimation and Acknwledgement from CPC", MsgBoxStyle.Information)
                 Exit Sub
             ElseIf intSettingFlag = 0 Then
                 DeleteZeroSizeFile()
-                CheckMail2()
+                CheckOutlookMail()
             ElseIf intSettingFlag = 1 Then
                 If Not strPop3Host = "" Then
                     txtPop3Host.Text = strPop3Host

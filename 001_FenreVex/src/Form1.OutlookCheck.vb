@@ -99,7 +99,7 @@ Exit_Proc:
 Err_trap:
         Resume Exit_Proc
     End Sub
-    Private Sub CheckMail2()
+    Private Sub CheckOutlookMail()
         On Error GoTo Err_trap
         If blnManualRun = True Then
             MsgBox("Mail checking startted ...Please wait", MsgBoxStyle.Information + MsgBoxStyle.OkCancel)
@@ -177,7 +177,7 @@ Err_trap:
         If Not IsNothing(oNs) Then oNs.Logoff()
     End Sub
     Private Sub btnCheckMail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCheckMail.Click
-        CheckMail2()
+        CheckOutlookMail()
 
     End Sub
     ''' <summary>

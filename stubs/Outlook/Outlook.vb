@@ -4,7 +4,7 @@
 ' nested to any depth; each .eml file in a mail folder is one mail item, read with MimeKit, and
 ' each .ics file a meeting request (an item that is not a mail). A store's "Inbox" subfolder is
 ' its Inbox; the first store's (by name, ignoring case) is the default Inbox.
-' Only the members that 001_FenreVex calls (Form1.OutlookCheck.vb's CheckMail2 and
+' Only the members that 001_FenreVex calls (Form1.OutlookCheck.vb's CheckOutlookMail and
 ' RecursiveCheckMail), and MailItem.Body and SaveAs for handing a mail on to the CDO-based filing.
 Imports System.IO
 Imports MimeKit
