@@ -10,7 +10,7 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     Private Sub CheckIntimationAndAcknowledgementPop3SSLIMAP(ByVal msg As CDO.Message, ByVal msgBody As String)
-        On Error GoTo L1
+        On Error GoTo err_Handler
         Dim AssesseeNo As Long
         Dim pr_MsgBody As String
         Dim strData As Object
@@ -1046,7 +1046,7 @@ Partial Public Class Form1
             End If
         End If
         Exit Sub
-L1:
+err_Handler:
         ' The mail is not filed: a manual run says why, the search is closed and a row already
         ' inserted for this mail is taken back, so that a later run files the mail again.
         If blnManualRun = True Then MsgBox(Err.Description)

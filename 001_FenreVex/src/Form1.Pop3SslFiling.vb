@@ -14,7 +14,7 @@ Partial Public Class Form1
 
     Private Sub CheckIntimationAndAcknowledgementPop3SSL(ByVal msg As OpenPop.Mime.Message)
 
-        On Error GoTo L1
+        On Error GoTo err_Handler
         Dim AssessName As String
 
         Dim PAN As String
@@ -1418,7 +1418,7 @@ Partial Public Class Form1
             End If
         End If
         Exit Sub
-L1:
+err_Handler:
         ' The mail is not filed: a manual run says why, the search is closed and a row already
         ' inserted for this mail is taken back, so that a later run files the mail again.
         If blnManualRun = True Then MsgBox(Err.Description)

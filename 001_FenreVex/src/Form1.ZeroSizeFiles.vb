@@ -20,10 +20,10 @@ Partial Public Class Form1
     ''' path edited alike.
     ''' </summary>
     Private Sub DeleteZeroSizeFile()
-        ' Any error anywhere jumps to L1 and ends the whole routine. The folders still waiting are
-        ' skipped, so a single locked or unreadable file in an early folder leaves every later
-        ' folder unchecked.
-        On Error GoTo L1
+        ' Any error anywhere jumps to err_Handler and ends the whole routine. The folders still
+        ' waiting are skipped, so a single locked or unreadable file in an early folder leaves every
+        ' later folder unchecked.
+        On Error GoTo err_Handler
         Dim fso As Object, flder As Object, file As Object
         ' The objects are late bound, which needs Option Strict Off and the Scripting runtime
         ' registered on the machine. Member names such as Name and name are resolved at run time,
@@ -202,13 +202,13 @@ Partial Public Class Form1
                 End If
             Next
         End If
-L0:
+exit_Handler:
         ' Normal completion and the error path both leave through this line.
         Exit Sub
-L1:
+err_Handler:
         ' Resume clears the pending error before exiting, so the caller never sees a failure. An
         ' error can only be noticed by zero-size PDFs that remain afterwards.
-        Resume L0
+        Resume exit_Handler
     End Sub
 
 
