@@ -16,7 +16,7 @@ Partial Public Class Form1
         Dim strData As Object
         Dim olAttachmentItem As CDO.IBodyPart
         Dim objCmd As New OleDb.OleDbCommand
-        Dim objCmd1 As New OleDb.OleDbCommand
+        Dim objCmd1 As OleDb.OleDbCommand
         Dim objReader As OleDb.OleDbDataReader
         Dim email_sub As String
         Dim ackNo As String
@@ -210,10 +210,10 @@ Partial Public Class Form1
                 email_sub = email_sub.Replace("[SPAM]", "").Trim()
                 strData = pr_MsgBody
                 Dim xxxPos As Integer
-                xxxPos = CType(strData.ToString.IndexOf("xxxxx"), Integer)
+                xxxPos = strData.ToString.IndexOf("xxxxx")
                 PAN_No_Pos = Replace(strData.ToString.Substring(xxxPos - 3, 10), "xxxxx", "%")
                 Dim txtposition As Integer
-                txtposition = CType(strData.ToString.IndexOf("Year"), Integer)
+                txtposition = strData.ToString.IndexOf("Year")
                 AY = ToFileNamePart(strData.ToString.Substring(txtposition + 5, 4))
                 IntimationNo = strData.ToString.Substring(5, 6)
                 ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
@@ -362,10 +362,10 @@ Partial Public Class Form1
                     objCmd1 = Nothing
                 End If
             ElseIf Microsoft.VisualBasic.Left(msg.Subject.ToUpper.Replace("FW:", "").Trim, 43).ToUpper = Microsoft.VisualBasic.Left(txtITRV.Text.Trim, 43).ToUpper Or Microsoft.VisualBasic.Left(msg.Subject.ToUpper.Replace("FWD:", "").Trim, 43).ToUpper = Microsoft.VisualBasic.Left(txtITRV.Text.Trim, 43).ToUpper Then
-                email_sub = msg.Subject.ToString.Replace("FW:", "").Trim().Trim()
-                email_sub = email_sub.Replace("Fw:", "").Trim.Trim()
-                email_sub = email_sub.Replace("FWD:", "").Trim.Trim()
-                email_sub = email_sub.Replace("Fwd:", "").Trim.Trim()
+                email_sub = msg.Subject.ToString.Replace("FW:", "").Trim()
+                email_sub = email_sub.Replace("Fw:", "").Trim()
+                email_sub = email_sub.Replace("FWD:", "").Trim()
+                email_sub = email_sub.Replace("Fwd:", "").Trim()
                 email_sub = email_sub.Replace("[Bulk]", "").Trim()
                 email_sub = email_sub.Replace("[BULK]", "").Trim()
                 email_sub = email_sub.Replace("[Spam]", "").Trim()
@@ -487,7 +487,7 @@ Partial Public Class Form1
                     strData = pr_MsgBody.ToString
 
                     Dim txtposition As Integer
-                    txtposition = CType(strData.ToString.IndexOf("has been"), Integer)
+                    txtposition = strData.ToString.IndexOf("has been")
                     AY = ToFileNamePart(strData.ToString.Substring(txtposition - 5, 4))
 
                     ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")

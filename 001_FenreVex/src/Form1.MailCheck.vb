@@ -71,7 +71,7 @@ Partial Public Class Form1
         daAssessee.Fill(dsAssessee, "AssesseeInfo")
         dtAssessee = dsAssessee.Tables("AssesseeInfo")
         Dim dsFilter As DataSet = New DataSet
-        Dim dtFilter As DataTable = New DataTable
+        Dim dtFilter As DataTable
         strSql = "Select * From DocumentSetting"
         Dim daFilter As OleDb.OleDbDataAdapter = New OleDb.OleDbDataAdapter(strSql, strCnAssessee)
         daFilter.Fill(dsFilter, "DocumentSetting")
@@ -438,7 +438,7 @@ err_Handler:
             MsgBox("Mail checking startted ...Please wait or you can continue your other work untill you will get message like Checking Mail Completed Successfully", MsgBoxStyle.OkCancel + MsgBoxStyle.Information)
         End If
         ' SSL is used only when the setting is exactly 1.
-        pop3Client.Connect(txtPop3Host.Text, txtPort.Text, IIf(intUseSSLSetting = 1, True, False))
+        pop3Client.Connect(txtPop3Host.Text, txtPort.Text, intUseSSLSetting = 1)
         pop3Client.Authenticate(txtUserID.Text, txtPassword.Text)
         Dim strAdditionalEmail() As String
         If Not txtAdditionalEmail.Text.Trim = "" Then

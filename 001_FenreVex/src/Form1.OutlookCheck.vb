@@ -57,7 +57,7 @@ Partial Public Class Form1
                                 For ichk = 0 To strAdd.Length - 1
                                     ' This comparison is trimmed but case-sensitive; blank entries
                                     ' from stray commas are skipped.
-                                    If mail.SenderEmailAddress.ToString.Trim = strAdd(ichk).Trim And strAdd(ichk).Trim <> "" Then
+                                    If mail.SenderEmailAddress.Trim = strAdd(ichk).Trim And strAdd(ichk).Trim <> "" Then
                                         CheckIntimationAndAcknowledgement(mail)
                                     End If
                                 Next
@@ -146,7 +146,7 @@ Err_trap:
                     If Not IsNothing(strAdd) Then
                         For ichk = 0 To strAdd.Length - 1
                             ' Unlike the recursive scan, this comparison ignores case.
-                            If mail.SenderEmailAddress.ToString.Trim.ToLower = strAdd(ichk).Trim.ToLower And strAdd(ichk).Trim.ToLower <> "" Then
+                            If mail.SenderEmailAddress.Trim.ToLower = strAdd(ichk).Trim.ToLower And strAdd(ichk).Trim.ToLower <> "" Then
                                 CheckIntimationAndAcknowledgement(mail)
                             End If
                         Next
@@ -163,7 +163,6 @@ Err_trap:
         ' There is no WHERE clause, so every DocumentSetting row gets today's date, written as
         ' day/month/year text. cnAssessee must already be open.
         strSql = "Update DocumentSetting Set SearchDate='" & Date.Today.ToString("dd/MM/yyyy") & "'"
-        cmdMax = New OleDbCommand
         cmdMax = New OleDbCommand(strSql, cnAssessee)
         cmdMax.ExecuteNonQuery()
 

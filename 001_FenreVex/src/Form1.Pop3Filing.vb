@@ -30,7 +30,7 @@ Partial Public Class Form1
         Dim lngAssesseeNo As Long
         Dim varTemp As Object
         Dim cmd As New OleDbCommand
-        Dim cmdSearch As New OleDbCommand
+        Dim cmdSearch As OleDbCommand
         Dim drSearch As OleDbDataReader
         Dim strMailSubject As String
         Dim strURN As String

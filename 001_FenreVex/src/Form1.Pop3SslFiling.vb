@@ -28,7 +28,7 @@ Partial Public Class Form1
         Dim AY As String
         Dim AssesseeNoNew As Long
         Dim cmdAssessee As New OleDb.OleDbCommand
-        Dim cmdAssesseeSearch As New OleDb.OleDbCommand
+        Dim cmdAssesseeSearch As OleDb.OleDbCommand
         Dim readerAssesseeSearch As OleDb.OleDbDataReader
         Dim PDFFilePath As String
         Dim ITRVReceiptNo As String
@@ -470,10 +470,10 @@ Partial Public Class Form1
                 End If
             ElseIf Microsoft.VisualBasic.Left(msg.Headers.Subject.ToUpper.Replace("FW:", "").Trim, 43).ToUpper = Microsoft.VisualBasic.Left(txtITRV.Text.Trim, 43).ToUpper() Or _
             Microsoft.VisualBasic.Left(msg.Headers.Subject.ToUpper.Replace("FWD:", "").Trim, 43).ToUpper = Microsoft.VisualBasic.Left(txtITRV.Text.Trim, 43).ToUpper() Then
-                MailSubject = msg.Headers.Subject.ToString.Replace("FW:", "").Trim.Trim
-                MailSubject = MailSubject.Replace("Fw:", "").Trim.Trim
-                MailSubject = MailSubject.Replace("Fwd:", "").Trim.Trim
-                MailSubject = MailSubject.Replace("FWD:", "").Trim.Trim
+                MailSubject = msg.Headers.Subject.ToString.Replace("FW:", "").Trim
+                MailSubject = MailSubject.Replace("Fw:", "").Trim
+                MailSubject = MailSubject.Replace("Fwd:", "").Trim
+                MailSubject = MailSubject.Replace("FWD:", "").Trim
                 MailSubject = MailSubject.Replace("[Bulk]", "").Trim
                 MailSubject = MailSubject.Replace("[BULK]", "").Trim
                 MailSubject = MailSubject.Replace("[Spam]", "").Trim
