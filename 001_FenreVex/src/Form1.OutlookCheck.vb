@@ -159,12 +159,12 @@ Err_trap:
         If blnManualRun = True Then
             MsgBox("Checking Mail Completed Successfully", MsgBoxStyle.Information)
         End If
-        Dim cmdMax As OleDbCommand
+        Dim cmdUpdate As OleDbCommand
         ' There is no WHERE clause, so every DocumentSetting row gets today's date, written as
         ' day/month/year text. cnAssessee must already be open.
         strSql = "Update DocumentSetting Set SearchDate='" & Date.Today.ToString("dd/MM/yyyy") & "'"
-        cmdMax = New OleDbCommand(strSql, cnAssessee)
-        cmdMax.ExecuteNonQuery()
+        cmdUpdate = New OleDbCommand(strSql, cnAssessee)
+        cmdUpdate.ExecuteNonQuery()
 
         ' After logoff, End terminates the whole process, so Exit Sub is never reached.
         oNs.Logoff()
