@@ -57,131 +57,108 @@ Partial Public Class Form1
 
         Dim blnP As SmtPop.MimeAttachment
         Dim myStream As System.IO.MemoryStream
-        Dim binFw As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim fs As System.IO.FileStream
         Dim infP As System.IO.FileInfo
         Dim fsize As Long
         Dim ZP As SmtPop.MimeAttachment
         Dim myzStream As System.IO.MemoryStream
-        Dim binZw As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim zs As System.IO.FileStream
         Dim infZ As System.IO.FileInfo
         Dim zsize As Long
         Dim DP As SmtPop.MimeAttachment
         Dim myDStream As System.IO.MemoryStream
-        Dim binDw As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim Ds As System.IO.FileStream
         Dim infD As System.IO.FileInfo
         Dim Dsize As Long
         Dim PBP As SmtPop.MimeAttachment
         Dim myPBStream As System.IO.MemoryStream
-        Dim binPBw As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim PBs As System.IO.FileStream
 
         Dim BL As SmtPop.MimeAttachment
         Dim BS As System.IO.MemoryStream
-        Dim binBS As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim BFS As System.IO.FileStream
         Dim infBL As System.IO.FileInfo
         Dim BLsize As Long
         Dim ZFP As SmtPop.MimeAttachment
         Dim ZFS As System.IO.MemoryStream
-        Dim binZFW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim ZFSS As System.IO.FileStream
         Dim infZF As System.IO.FileInfo
         Dim ZFsize As Long
         Dim DVP As SmtPop.MimeAttachment
         Dim DVS As System.IO.MemoryStream
-        Dim binDVW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim DVSS As System.IO.FileStream
         Dim infDV As System.IO.FileInfo
         Dim DVsize As Long
         Dim IP As SmtPop.MimeAttachment
         Dim IMS As System.IO.MemoryStream
-        Dim binIW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim IFS As System.IO.FileStream
 
         Dim ZAP As SmtPop.MimeAttachment
         Dim ZACKS As System.IO.MemoryStream
-        Dim binZACKW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim ZACKSS As System.IO.FileStream
         Dim infZAP As System.IO.FileInfo
         Dim ZAPsize As Long
         Dim ZZP As SmtPop.MimeAttachment
         Dim myACKAStream As System.IO.MemoryStream
-        Dim binACKAW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim ACKAs As System.IO.FileStream
 
         Dim CAP As SmtPop.MimeAttachment
         Dim CZS As System.IO.MemoryStream
-        Dim binCZW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim CZFS As System.IO.FileStream
         Dim infCZ As System.IO.FileInfo
         Dim CZsize As Long
         Dim CPS As System.IO.MemoryStream
-        Dim binCPW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim CPFS As System.IO.FileStream
         Dim infCP As System.IO.FileInfo
         Dim CPsize As Long
         Dim CES As System.IO.MemoryStream
-        Dim binCEW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim CEFS As System.IO.FileStream
 
         Dim RP As SmtPop.MimeAttachment
         Dim RPS As System.IO.MemoryStream
-        Dim binRPW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim RPFS As System.IO.FileStream
         Dim infRP As System.IO.FileInfo
         Dim RPsize As Long
         Dim RZP As SmtPop.MimeAttachment
         Dim RZS As System.IO.MemoryStream
-        Dim binRZW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim RZFS As System.IO.FileStream
         Dim infRZ As System.IO.FileInfo
         Dim RZsize As Long
         Dim RDP As SmtPop.MimeAttachment
         Dim RDS As System.IO.MemoryStream
-        Dim binRDW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim RDFS As System.IO.FileStream
         Dim infRD As System.IO.FileInfo
         Dim RDsize As Long
         Dim REP As SmtPop.MimeAttachment
         Dim RES As System.IO.MemoryStream
-        Dim binREW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim REFS As System.IO.FileStream
 
         Dim RCP As SmtPop.MimeAttachment
         Dim RCS As System.IO.MemoryStream
-        Dim binRCW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim RCFS As System.IO.FileStream
         Dim infRC As System.IO.FileInfo
         Dim RCsize As Long
         Dim RCZP As SmtPop.MimeAttachment
         Dim RCZS As System.IO.MemoryStream
-        Dim binRCZW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim RCZFS As System.IO.FileStream
         Dim infRCZ As System.IO.FileInfo
         Dim RCZsize As Long
         Dim RCDP As SmtPop.MimeAttachment
         Dim RCDS As System.IO.MemoryStream
-        Dim binRCDW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim RCDFS As System.IO.FileStream
         Dim infRCD As System.IO.FileInfo
         Dim RCDsize As Long
         Dim RCEP As SmtPop.MimeAttachment
         Dim RCES As System.IO.MemoryStream
-        Dim binRCEW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim RCEFS As System.IO.FileStream
 
         Dim OTP As SmtPop.MimeAttachment
         Dim OTS As System.IO.MemoryStream
-        Dim binOTW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim OTFS As System.IO.FileStream
         Dim infOT As System.IO.FileInfo
         Dim OTsize As Long
         Dim OTEP As SmtPop.MimeAttachment
         Dim OTES As System.IO.MemoryStream
-        Dim binOTEW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim OTEFS As System.IO.FileStream
 
         strMailAddress = msg.m_header
@@ -326,7 +303,6 @@ Partial Public Class Form1
                                         ' MemoryStream.WriteTo copies the whole buffer, whatever
                                         ' the current stream position.
                                         myStream = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binFw = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         fs = System.IO.File.Create(strFilePath)
@@ -376,7 +352,6 @@ Partial Public Class Form1
                                         ZP = msg.Attachments(1) 'get the first attachment
 
                                         myzStream = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binZw = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         zs = System.IO.File.OpenWrite(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(ZP.Filename))
@@ -419,7 +394,6 @@ Partial Public Class Form1
                                         DP = msg.Attachments(1) 'get the first attachment
 
                                         myDStream = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binDw = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         Ds = System.IO.File.OpenWrite(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(DP.Filename).Replace(".dat", ".zip"))
@@ -514,7 +488,6 @@ Partial Public Class Form1
                                 PBP = msg.Attachments(1) 'get the first attachment
 
                                 myPBStream = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                binPBw = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                 'open the file at location specified
                                 PBs = System.IO.File.OpenWrite(strFilePath)
@@ -615,7 +588,6 @@ Partial Public Class Form1
                                         BL = msg.Attachments(1) 'get the first attachment
 
                                         BS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binBS = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         BFS = System.IO.File.Create(strFilePath)
@@ -644,7 +616,6 @@ Partial Public Class Form1
                                         ZFP = msg.Attachments(1) 'get the first attachment
 
                                         ZFS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binZFW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         ZFSS = System.IO.File.OpenWrite(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(ZFP.Filename))
@@ -678,7 +649,6 @@ Partial Public Class Form1
                                         DVP = msg.Attachments(1) 'get the first attachment
 
                                         DVS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binDVW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         DVSS = System.IO.File.OpenWrite(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(DVP.Filename).Replace(".dat", ".zip"))
@@ -765,7 +735,6 @@ Partial Public Class Form1
                                 IP = msg.Attachments(1) 'get the first attachment
 
                                 IMS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                binIW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                 'open the file at location specified
                                 IFS = System.IO.File.OpenWrite(strFilePath)
@@ -873,7 +842,6 @@ Partial Public Class Form1
                                     ZAP = msg.Attachments(1) 'get the first attachment
 
                                     ZACKS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                    binZACKW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                     'open the file at location specified
                                     ZACKSS = System.IO.File.OpenWrite(DBPath + "e-Return Ack\AY-" + strAY + "\" + ToFileNamePart(ZAP.Filename))
@@ -961,7 +929,6 @@ Partial Public Class Form1
                                 ZZP = msg.Attachments(1) 'get the first attachment
 
                                 myACKAStream = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                binACKAW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                 ACKAs = System.IO.File.OpenWrite(strFilePath)
                                 myACKAStream.WriteTo(ACKAs)
@@ -1055,7 +1022,6 @@ Partial Public Class Form1
                                         ' leaves the row without a file.
                                         If (msg.Attachments(1)).Filename.EndsWith(".zip") Then
                                             CZS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                            binCZW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                             'open the file at location specified
                                             CZFS = System.IO.File.OpenWrite(DBPath + "e-Return Ack\AY-" + strAY + "\" + ToFileNamePart(CAP.Filename))
@@ -1086,7 +1052,6 @@ Partial Public Class Form1
                                             End If
                                         ElseIf (msg.Attachments(1)).Filename.EndsWith(".pdf") Then
                                             CPS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                            binCPW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                             'open the file at location specified
                                             CPFS = System.IO.File.Create(strFilePath)
@@ -1169,7 +1134,6 @@ Partial Public Class Form1
                                 ' whatever its type.
                                 If Dir(strFilePath) = "" Then
                                     CES = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                    binCEW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                     CEFS = System.IO.File.OpenWrite(strFilePath)
                                     CES.WriteTo(CEFS)
@@ -1252,7 +1216,6 @@ Partial Public Class Form1
                                         RP = msg.Attachments(1) 'get the first attachment
 
                                         RPS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binRPW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         RPFS = System.IO.File.Create(strFilePath)
@@ -1284,7 +1247,6 @@ Partial Public Class Form1
                                         RZP = msg.Attachments(1) 'get the first attachment
 
                                         RZS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binRZW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         RZFS = System.IO.File.OpenWrite(DBPath + "e-Return Ack\AY-" + strAY + "\" + ToFileNamePart(RZP.Filename))
@@ -1317,7 +1279,6 @@ Partial Public Class Form1
                                         RDP = msg.Attachments(1) 'get the first attachment
 
                                         RDS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binRDW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         RDFS = System.IO.File.OpenWrite(DBPath + "e-Return Ack\AY-" + strAY + "\" + ToFileNamePart(RDP.Filename).Replace(".dat", ".zip"))
@@ -1397,7 +1358,6 @@ Partial Public Class Form1
                                 REP = msg.Attachments(1) 'get the first attachment
 
                                 RES = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                binREW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                 'open the file at location specified
                                 REFS = System.IO.File.OpenWrite(strFilePath)
@@ -1489,7 +1449,6 @@ Partial Public Class Form1
                                         RCP = msg.Attachments(1) 'get the first attachment
 
                                         RCS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binRCW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         RCFS = System.IO.File.Create(strFilePath)
@@ -1520,7 +1479,6 @@ Partial Public Class Form1
                                         RCZP = msg.Attachments(1) 'get the first attachment
 
                                         RCZS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binRCZW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         RCZFS = System.IO.File.OpenWrite(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(RCZP.Filename))
@@ -1553,7 +1511,6 @@ Partial Public Class Form1
                                         RCDP = msg.Attachments(1) 'get the first attachment
 
                                         RCDS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binRCDW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         RCDFS = System.IO.File.OpenWrite(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(RCDP.Filename).Replace(".dat", ".zip"))
@@ -1639,7 +1596,6 @@ Partial Public Class Form1
                                 RCEP = msg.Attachments(1) 'get the first attachment
 
                                 RCES = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                binRCEW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                 'open the file at location specified
                                 RCEFS = System.IO.File.OpenWrite(strFilePathTemp)
@@ -1745,7 +1701,6 @@ Partial Public Class Form1
                                     OTP = msg.Attachments(1) 'get the first attachment
 
                                     OTS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                    binOTW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                     'open the file at location specified
                                     OTFS = System.IO.File.Create(strFilePath)
@@ -1823,7 +1778,6 @@ Partial Public Class Form1
                                 OTEP = msg.Attachments(1) 'get the first attachment
 
                                 OTES = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                binOTEW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                 'open the file at location specified
                                 OTEFS = System.IO.File.OpenWrite(strFilePath)
