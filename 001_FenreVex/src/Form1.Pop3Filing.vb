@@ -55,7 +55,6 @@ Partial Public Class Form1
         Dim intPos As Short
         Dim strSearchString As String
 
-        Dim blnP As SmtPop.MimeAttachment
         Dim myStream As System.IO.MemoryStream
         Dim fs As System.IO.FileStream
         Dim infP As System.IO.FileInfo
@@ -70,11 +69,9 @@ Partial Public Class Form1
         Dim Ds As System.IO.FileStream
         Dim infD As System.IO.FileInfo
         Dim Dsize As Long
-        Dim PBP As SmtPop.MimeAttachment
         Dim myPBStream As System.IO.MemoryStream
         Dim PBs As System.IO.FileStream
 
-        Dim BL As SmtPop.MimeAttachment
         Dim BS As System.IO.MemoryStream
         Dim BFS As System.IO.FileStream
         Dim infBL As System.IO.FileInfo
@@ -89,7 +86,6 @@ Partial Public Class Form1
         Dim DVSS As System.IO.FileStream
         Dim infDV As System.IO.FileInfo
         Dim DVsize As Long
-        Dim IP As SmtPop.MimeAttachment
         Dim IMS As System.IO.MemoryStream
         Dim IFS As System.IO.FileStream
 
@@ -98,7 +94,6 @@ Partial Public Class Form1
         Dim ZACKSS As System.IO.FileStream
         Dim infZAP As System.IO.FileInfo
         Dim ZAPsize As Long
-        Dim ZZP As SmtPop.MimeAttachment
         Dim myACKAStream As System.IO.MemoryStream
         Dim ACKAs As System.IO.FileStream
 
@@ -114,7 +109,6 @@ Partial Public Class Form1
         Dim CES As System.IO.MemoryStream
         Dim CEFS As System.IO.FileStream
 
-        Dim RP As SmtPop.MimeAttachment
         Dim RPS As System.IO.MemoryStream
         Dim RPFS As System.IO.FileStream
         Dim infRP As System.IO.FileInfo
@@ -129,11 +123,9 @@ Partial Public Class Form1
         Dim RDFS As System.IO.FileStream
         Dim infRD As System.IO.FileInfo
         Dim RDsize As Long
-        Dim REP As SmtPop.MimeAttachment
         Dim RES As System.IO.MemoryStream
         Dim REFS As System.IO.FileStream
 
-        Dim RCP As SmtPop.MimeAttachment
         Dim RCS As System.IO.MemoryStream
         Dim RCFS As System.IO.FileStream
         Dim infRC As System.IO.FileInfo
@@ -148,16 +140,13 @@ Partial Public Class Form1
         Dim RCDFS As System.IO.FileStream
         Dim infRCD As System.IO.FileInfo
         Dim RCDsize As Long
-        Dim RCEP As SmtPop.MimeAttachment
         Dim RCES As System.IO.MemoryStream
         Dim RCEFS As System.IO.FileStream
 
-        Dim OTP As SmtPop.MimeAttachment
         Dim OTS As System.IO.MemoryStream
         Dim OTFS As System.IO.FileStream
         Dim infOT As System.IO.FileInfo
         Dim OTsize As Long
-        Dim OTEP As SmtPop.MimeAttachment
         Dim OTES As System.IO.MemoryStream
         Dim OTEFS As System.IO.FileStream
 
@@ -297,8 +286,6 @@ Partial Public Class Form1
                                     ' match none of the three branches, and the row stays without
                                     ' a file.
                                     If (msg.Attachments(1)).Filename.EndsWith(".pdf") Then
-
-                                        blnP = msg.Attachments(1) 'get the first attachment
 
                                         ' MemoryStream.WriteTo copies the whole buffer, whatever
                                         ' the current stream position.
@@ -485,8 +472,6 @@ Partial Public Class Form1
 
                             If Dir(strFilePath) = "" Then
 
-                                PBP = msg.Attachments(1) 'get the first attachment
-
                                 myPBStream = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
 
                                 'open the file at location specified
@@ -584,8 +569,6 @@ Partial Public Class Form1
                                 strFilePathTemp = DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Intimation245-" + strPAN + "-" + strReceiptDate + ".pdf"
                                 If Dir(strFilePathTemp) = "" Then
                                     If (msg.Attachments(1)).Filename.EndsWith(".pdf") Then
-
-                                        BL = msg.Attachments(1) 'get the first attachment
 
                                         BS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
 
@@ -731,8 +714,6 @@ Partial Public Class Form1
                             strFilePath = DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Intimation245-" + ToFileNamePart(strPAN) + "-" + strReceiptDate + ".pdf"
 
                             If Dir(strFilePath) = "" Then
-
-                                IP = msg.Attachments(1) 'get the first attachment
 
                                 IMS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
 
@@ -926,8 +907,6 @@ Partial Public Class Form1
                             strFilePath = DBPath + "e-Return Ack\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Ack-" + ToFileNamePart(strPAN) + "-" + strReceiptDate + ".zip"
 
                             If Dir(strFilePath) = "" Then
-                                ZZP = msg.Attachments(1) 'get the first attachment
-
                                 myACKAStream = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
 
                                 ACKAs = System.IO.File.OpenWrite(strFilePath)
@@ -1213,8 +1192,6 @@ Partial Public Class Form1
                                 strFilePathTemp = DBPath + "e-Return Ack\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Receipt-" + strPAN + "-" + strReceiptDate + ".pdf"
                                 If Dir(strFilePathTemp) = "" Then
                                     If (msg.Attachments(1)).Filename.EndsWith(".pdf") Then
-                                        RP = msg.Attachments(1) 'get the first attachment
-
                                         RPS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
 
                                         'open the file at location specified
@@ -1355,8 +1332,6 @@ Partial Public Class Form1
                             ' Written unprotected to a .pdf name, whatever the attachment's type.
                             strFilePath = DBPath + "e-Return Ack\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Receipt-" + ToFileNamePart(strPAN) + "-" + strReceiptDate + ".pdf"
                             If Dir(strFilePath) = "" Then
-                                REP = msg.Attachments(1) 'get the first attachment
-
                                 RES = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
 
                                 'open the file at location specified
@@ -1446,8 +1421,6 @@ Partial Public Class Form1
                                 ' Checks the protected copy, as in the acknowledgement branches.
                                 If Dir(strFilePathTemp) = "" Then
                                     If (msg.Attachments(1)).Filename.EndsWith(".pdf") Then
-                                        RCP = msg.Attachments(1) 'get the first attachment
-
                                         RCS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
 
                                         'open the file at location specified
@@ -1593,8 +1566,6 @@ Partial Public Class Form1
                             strFilePath = DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Intimation154-" + ToFileNamePart(strPAN) + "-" + strAY + ".pdf"
                             strFilePathTemp = DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Intimation154-" + ToFileNamePart(strPAN) + "-" + strReceiptDate + ".pdf"
                             If Dir(strFilePathTemp) = "" Then
-                                RCEP = msg.Attachments(1) 'get the first attachment
-
                                 RCES = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
 
                                 'open the file at location specified
@@ -1698,8 +1669,6 @@ Partial Public Class Form1
                                 ' The check is on the protected copy, and the attachment is
                                 ' written to a .pdf name whatever its type.
                                 If Dir(strFilePathTemp) = "" Then
-                                    OTP = msg.Attachments(1) 'get the first attachment
-
                                     OTS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
 
                                     'open the file at location specified
@@ -1775,8 +1744,6 @@ Partial Public Class Form1
                             End If
                             strFilePath = DBPath + "Document Manager\Others\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Others-" + ToFileNamePart(strPAN) + "-" + strReceiptDate + ".pdf"
                             If Dir(strFilePath) = "" Then
-                                OTEP = msg.Attachments(1) 'get the first attachment
-
                                 OTES = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
 
                                 'open the file at location specified
