@@ -49,7 +49,7 @@ Partial Public Class Form1
         Dim strReceiptDate As String
         Dim strReturnDate As String
         Dim strAttachName As String
-        Dim ay As Integer
+        Dim intIndex As Integer
         Dim RK As Integer
         Dim intLoop As Short
         Dim intPos As Short
@@ -207,17 +207,17 @@ Partial Public Class Form1
                 ' is a candidate. Each Select call re-runs the filter; the index lines up with the
                 ' same row only while dtAssessee is not changed inside the loop.
                 If dtAssessee.Select(strSearchString).Length > 0 Then
-                    For ay = 0 To (dtAssessee.Select(strSearchString).Length - 1)
+                    For intIndex = 0 To (dtAssessee.Select(strSearchString).Length - 1)
                         ' Val gives 0 when AssesseeNo is not numeric text, so such a row is filed
                         ' under number 0.
-                        lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(ay)("AssesseeNo"))
+                        lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(intIndex)("AssesseeNo"))
                         ' From here on strPAN is the full PAN from the master row. The duplicate
                         ' check, the file names and the password all use it rather than the masked
                         ' text from the mail.
-                        strPAN = dtAssessee.Select(strSearchString)(ay)("PAN")
+                        strPAN = dtAssessee.Select(strSearchString)(intIndex)("PAN")
 
-                        strDOB = IIf(IsDBNull(dtAssessee.Select(strSearchString)(ay)("Date_of_Birth")), "", dtAssessee.Select(strSearchString)(ay)("Date_of_Birth"))
-                        strAssesseeName = dtAssessee.Select(strSearchString)(ay)("Assessee_Name")
+                        strDOB = IIf(IsDBNull(dtAssessee.Select(strSearchString)(intIndex)("Date_of_Birth")), "", dtAssessee.Select(strSearchString)(intIndex)("Date_of_Birth"))
+                        strAssesseeName = dtAssessee.Select(strSearchString)(intIndex)("Assessee_Name")
                         ' A candidate without a birth date gets no row and no file. If every
                         ' candidate lacks one, the mail leaves no trace at all.
                         If strDOB = "" Then Continue For
@@ -502,13 +502,13 @@ Partial Public Class Form1
                 ' Here the masked PAN comes from the body: ten characters starting three before
                 ' the first lowercase "xxxxx". For "ABCxxxxx9Z" this gives "ABC%9Z". Without
                 ' "xxxxx" the start becomes -4 and Substring throws.
-                ay = (varTemp.ToString.IndexOf("xxxxx")) - 3
-                strPAN = Microsoft.VisualBasic.Replace(varTemp.ToString.Substring(ay, 10), "xxxxx", "%")
+                intIndex = (varTemp.ToString.IndexOf("xxxxx")) - 3
+                strPAN = Microsoft.VisualBasic.Replace(varTemp.ToString.Substring(intIndex, 10), "xxxxx", "%")
                 ' Skips "Year" and one more character, then keeps four. If "Year" is absent,
                 ' IndexOf gives -1, and characters 4 to 7 of the body are used as the AY without
                 ' any error.
-                ay = varTemp.ToString.IndexOf("Year") + 5
-                strAY = varTemp.ToString.Substring(ay, 4)
+                intIndex = varTemp.ToString.IndexOf("Year") + 5
+                strAY = varTemp.ToString.Substring(intIndex, 4)
                 strAY = ToFileNamePart(strAY)
 
                 strBirthDate = varTemp.ToString.Substring(5, 6)
@@ -1622,12 +1622,12 @@ Partial Public Class Form1
                 ' "ABC%9Z" still gives "PAN Like 'ABC%' And PAN Like '%9Z'".
                 strSearchString = "PAN Like '" + strPAN.Substring(0, 3) + "%' And PAN Like '%" + Microsoft.VisualBasic.Right(strPAN, 2) + "'"
                 If dtAssessee.Select(strSearchString).Length > 0 Then
-                    For ay = 0 To (dtAssessee.Select(strSearchString).Length - 1)
-                        lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(ay)("AssesseeNo"))
-                        strPAN = dtAssessee.Select(strSearchString)(ay)("PAN")
+                    For intIndex = 0 To (dtAssessee.Select(strSearchString).Length - 1)
+                        lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(intIndex)("AssesseeNo"))
+                        strPAN = dtAssessee.Select(strSearchString)(intIndex)("PAN")
 
-                        strDOB = IIf(IsDBNull(dtAssessee.Select(strSearchString)(ay)("Date_of_Birth")), "", dtAssessee.Select(strSearchString)(ay)("Date_of_Birth"))
-                        strAssesseeName = dtAssessee.Select(strSearchString)(ay)("Assessee_Name")
+                        strDOB = IIf(IsDBNull(dtAssessee.Select(strSearchString)(intIndex)("Date_of_Birth")), "", dtAssessee.Select(strSearchString)(intIndex)("Date_of_Birth"))
+                        strAssesseeName = dtAssessee.Select(strSearchString)(intIndex)("Assessee_Name")
                         If strDOB = "" Then Continue For
                         If strAY <> "" Then
                             strSql = "Select * From [Assessee Document Manager] Where  PAN =? And ReceiptDate =? And MailType ='Others' And AY =?"
