@@ -44,7 +44,6 @@ Partial Public Class Form1
         Dim parts() As String
         Dim strAssesseeName As String
         Dim strTitle As String = ""
-        Dim strMailAddress As String
         Dim strPassword As String
         Dim strReceiptDate As String
         Dim strReturnDate As String
@@ -150,13 +149,12 @@ Partial Public Class Form1
         Dim OTES As System.IO.MemoryStream
         Dim OTEFS As System.IO.FileStream
 
-        strMailAddress = msg.m_header
-        Dim arrEmailAddress As String() = strMailAddress.Split(New Char() {";"c})
+        Dim arrHeaderParts As String() = msg.m_header.Split(New Char() {";"c})
 
         ' msg.m_header is split on ';', and the first 17 characters after the first ';' must parse
         ' with CDate. A header without ';', or with a shorter second part, fails here and ends up
         ' in ErrHandler.
-        strInfo = arrEmailAddress(1).Substring(0, 17)
+        strInfo = arrHeaderParts(1).Substring(0, 17)
 
         ' Only mails strictly later than mskSearchDate are processed. A mail at exactly that
         ' moment is ignored like older ones, with no row and no file.
