@@ -23,7 +23,7 @@ Partial Public Class Form1
         Dim Body As String
         Dim AckNoIndex As Integer
         Dim AckNo As String
-        Dim ReceiptNo As String
+        Dim ReceiptDate As String
         Dim MailSubject As String
         Dim AY As String
         Dim AssesseeNoNew As Long
@@ -31,7 +31,7 @@ Partial Public Class Form1
         Dim cmdAssesseeSearch As OleDb.OleDbCommand
         Dim readerAssesseeSearch As OleDb.OleDbDataReader
         Dim PDFFilePath As String
-        Dim ITRVReceiptNo As String
+        Dim ReturnDate As String
         Dim ITRVFileName As String
 
 
@@ -73,7 +73,7 @@ Partial Public Class Form1
 
                 DOB = Body
                 DOBDDMMMYYYY = DOB.ToString.Substring(5, 6)
-                ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
+                ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
                 If dtAssessee.Select("PAN Like '" & PAN.Substring(0, 3) & "%' And PAN Like '%" & PAN.Substring(4, 2) & "'").Length > 0 Then
                     For i As Integer = 0 To (dtAssessee.Select("PAN Like '" & PAN.Substring(0, 3) & "%' And PAN Like '%" & PAN.Substring(4, 2) & "'").Length - 1)
@@ -95,7 +95,7 @@ Partial Public Class Form1
 
                         cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         cmdAssesseeSearch.Parameters.AddWithValue("@MailType", MailSubject.Substring(0, 21).ToString)
                         If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                         readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
@@ -106,7 +106,7 @@ Partial Public Class Form1
                             cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                             cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                             cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                             cmdAssessee.Parameters.AddWithValue("@MailType", MailSubject.Substring(0, 21).ToString)
                             cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                             cmdAssessee.Parameters.AddWithValue("@AY", AY)
@@ -125,7 +125,7 @@ Partial Public Class Form1
                                     Directory.CreateDirectory(DBPath & "Document Manager\Intimation\AY-" & AY)
                                 End If
                                 PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation-" & PANNumber & "-" & AY & ".pdf"
-                                Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                                Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation-" & PANNumber & "-" & ReceiptDate & ".pdf"
                                 If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     If msg.FindAllAttachments.Item(0).FileName.EndsWith(".pdf") = True Then
                                         Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
@@ -219,7 +219,7 @@ Partial Public Class Form1
 
                     cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                     cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                     cmdAssesseeSearch.Parameters.AddWithValue("@MailType", MailSubject.Substring(0, 21).ToString)
                     If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                     readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
@@ -230,7 +230,7 @@ Partial Public Class Form1
                         cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                         cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         cmdAssessee.Parameters.AddWithValue("@MailType", MailSubject.Substring(0, 21).ToString)
                         cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                         cmdAssessee.Parameters.AddWithValue("@AY", AY)
@@ -248,7 +248,7 @@ Partial Public Class Form1
                             If Not Directory.Exists(DBPath & "Document Manager\Intimation\AY-" & AY) Then
                                 Directory.CreateDirectory(DBPath & "Document Manager\Intimation\AY-" & AY)
                             End If
-                            PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                            PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation-" & PANNumber & "-" & ReceiptDate & ".pdf"
                             If Dir(PDFFilePath, FileAttribute.Normal) = "" Then
                                 Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
                                 msg.FindAllAttachments.Item(0).Save(PDFFileStream)
@@ -284,7 +284,7 @@ Partial Public Class Form1
                 AckNoIndex = DOB.ToString.IndexOf("Year")
                 AY = DOB.ToString.Substring(AckNoIndex + 5, 4)
                 DOBDDMMMYYYY = DOB.ToString.Substring(5, 6)
-                ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
+                ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
                 If dtAssessee.Select("PAN Like '" & PAN.Substring(0, 3) & "%' And PAN Like '%" & PAN.Substring(4, 2) & "'").Length > 0 Then
                     For i As Integer = 0 To (dtAssessee.Select("PAN Like '" & PAN.Substring(0, 3) & "%' And PAN Like '%" & PAN.Substring(4, 2) & "'").Length - 1)
@@ -306,7 +306,7 @@ Partial Public Class Form1
 
                         cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                         readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                         If readerAssesseeSearch.HasRows = False Then
@@ -316,7 +316,7 @@ Partial Public Class Form1
                             cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                             cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                             cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                             cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                             cmdAssessee.Parameters.AddWithValue("@AY", AY)
                             cmdAssessee.ExecuteNonQuery()
@@ -334,7 +334,7 @@ Partial Public Class Form1
                                     Directory.CreateDirectory(DBPath & "Document Manager\Intimation\AY-" & AY)
                                 End If
                                 PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation245-" & PANNumber & "-" & AY & ".pdf"
-                                Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation245-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                                Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation245-" & PANNumber & "-" & ReceiptDate & ".pdf"
                                 If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     If msg.FindAllAttachments.Item(0).FileName.EndsWith(".pdf") = True Then
                                         Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
@@ -427,7 +427,7 @@ Partial Public Class Form1
 
                     cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                     cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                     If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                     readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                     If readerAssesseeSearch.HasRows = False Then
@@ -437,7 +437,7 @@ Partial Public Class Form1
                         cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                         cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                         cmdAssessee.Parameters.AddWithValue("@AY", AY)
                         cmdAssessee.ExecuteNonQuery()
@@ -454,7 +454,7 @@ Partial Public Class Form1
                             If Not Directory.Exists(DBPath & "Document Manager\Intimation\AY-" & AY) Then
                                 Directory.CreateDirectory(DBPath & "Document Manager\Intimation\AY-" & AY)
                             End If
-                            PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation245-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                            PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation245-" & PANNumber & "-" & ReceiptDate & ".pdf"
                             If Dir(PDFFilePath, FileAttribute.Normal) = "" Then
                                 Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
                                 msg.FindAllAttachments.Item(0).Save(PDFFileStream)
@@ -482,8 +482,8 @@ Partial Public Class Form1
 
                 PANExplit = Split(MailSubject, " ")
                 AckNo = PANExplit(9)
-                ITRVReceiptNo = Microsoft.VisualBasic.Right(AckNo, 6)
-                ITRVReceiptNo = ITRVReceiptNo.Substring(0, 2) & "/" & ITRVReceiptNo.Substring(2, 2) & "/" & "20" & ITRVReceiptNo.Substring(4, 2)
+                ReturnDate = Microsoft.VisualBasic.Right(AckNo, 6)
+                ReturnDate = ReturnDate.Substring(0, 2) & "/" & ReturnDate.Substring(2, 2) & "/" & "20" & ReturnDate.Substring(4, 2)
 
                 PAN = Replace(Replace(PANExplit(12).ToUpper, "XXX", "%"), "X", "%")
 
@@ -491,7 +491,7 @@ Partial Public Class Form1
 
 
                 DOB = msg.MessagePart.Body
-                ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
+                ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
                 If dtAssessee.Select(MaskedPanFilter(PAN)).Length > 0 Then
                     For i As Short = 0 To (dtAssessee.Select(MaskedPanFilter(PAN)).Length - 1)
@@ -512,7 +512,7 @@ Partial Public Class Form1
                         End If
                         cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         cmdAssesseeSearch.Parameters.AddWithValue("@AckNo", AckNo)
                         If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                         readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
@@ -523,11 +523,11 @@ Partial Public Class Form1
                             cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                             cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                             cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                             cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                             cmdAssessee.Parameters.AddWithValue("@AY", AY)
                             cmdAssessee.Parameters.AddWithValue("@AckNo", AckNo)
-                            cmdAssessee.Parameters.AddWithValue("@ReturnDate", ITRVReceiptNo)
+                            cmdAssessee.Parameters.AddWithValue("@ReturnDate", ReturnDate)
                             cmdAssessee.ExecuteNonQuery()
 
                             PDFFilePath = ""
@@ -540,7 +540,7 @@ Partial Public Class Form1
                                     Directory.CreateDirectory(DBPath & "e-Return Ack\AY-" & AY)
                                 End If
                                 PDFFilePath = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & ".pdf"
-                                Dim PDFFilePathTemp As String = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                                Dim PDFFilePathTemp As String = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & "-" & ReceiptDate & ".pdf"
                                 If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     Dim PDFFileStream As FileStream = File.OpenWrite(DBPath & "e-Return Ack\AY-" & AY & "\" & AttachmentFileName(msg))
                                     msg.FindAllAttachments.Item(0).Save(PDFFileStream)
@@ -593,7 +593,7 @@ Partial Public Class Form1
 
                     cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                     cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                     If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                     readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                     If readerAssesseeSearch.HasRows = False Then
@@ -603,11 +603,11 @@ Partial Public Class Form1
                         cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                         cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                         cmdAssessee.Parameters.AddWithValue("@AY", AY)
                         cmdAssessee.Parameters.AddWithValue("@AckNo", AckNo)
-                        cmdAssessee.Parameters.AddWithValue("@ReturnDate", ITRVReceiptNo)
+                        cmdAssessee.Parameters.AddWithValue("@ReturnDate", ReturnDate)
                         cmdAssessee.ExecuteNonQuery()
 
                         PDFFilePath = ""
@@ -619,7 +619,7 @@ Partial Public Class Form1
                             If Not Directory.Exists(DBPath & "e-Return Ack\AY-" & AY) Then
                                 Directory.CreateDirectory(DBPath & "e-Return Ack\AY-" & AY)
                             End If
-                            PDFFilePath = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & "-" & ReceiptNo & ".zip"
+                            PDFFilePath = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & "-" & ReceiptDate & ".zip"
                             If Dir(PDFFilePath, FileAttribute.Normal) = "" Then
                                 Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
                                 msg.FindAllAttachments.Item(0).Save(PDFFileStream)
@@ -650,8 +650,8 @@ Partial Public Class Form1
 
                     PANExplit = Split(ITRVFileName, "_")
                     AckNo = ""
-                    ITRVReceiptNo = Microsoft.VisualBasic.Left(PANExplit(0), 8)
-                    ITRVReceiptNo = ITRVReceiptNo.Substring(0, 2) & "/" & ITRVReceiptNo.Substring(2, 2) & "/" & ITRVReceiptNo.Substring(4, 4)
+                    ReturnDate = Microsoft.VisualBasic.Left(PANExplit(0), 8)
+                    ReturnDate = ReturnDate.Substring(0, 2) & "/" & ReturnDate.Substring(2, 2) & "/" & ReturnDate.Substring(4, 4)
 
 
                     PAN = Replace(Replace(PANExplit(2).ToUpper, "XXX", "%"), "X", "%")
@@ -660,7 +660,7 @@ Partial Public Class Form1
                     DOB = Body
                     AY = DOB.ToString.Substring(DOB.ToString.IndexOf("has been") - 5, 4)
 
-                    ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
+                    ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
                     If dtAssessee.Select(MaskedPanFilter(PAN)).Length > 0 Then
                         For i As Short = 0 To (dtAssessee.Select(MaskedPanFilter(PAN)).Length - 1)
@@ -682,7 +682,7 @@ Partial Public Class Form1
 
                             cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                             cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                            cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                            cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                             cmdAssesseeSearch.Parameters.AddWithValue("@AckNo", AckNo)
                             If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                             readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
@@ -694,11 +694,11 @@ Partial Public Class Form1
                                 cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                                 cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                                 cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                                cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                                cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                                 cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                                 cmdAssessee.Parameters.AddWithValue("@AY", AY)
                                 cmdAssessee.Parameters.AddWithValue("@AckNo", AckNo)
-                                cmdAssessee.Parameters.AddWithValue("@ReturnDate", ITRVReceiptNo)
+                                cmdAssessee.Parameters.AddWithValue("@ReturnDate", ReturnDate)
                                 cmdAssessee.ExecuteNonQuery()
                                 PDFFilePath = ""
                                 If msg.FindAllAttachments.Count > 0 Then
@@ -709,7 +709,7 @@ Partial Public Class Form1
                                         Directory.CreateDirectory(DBPath & "e-Return Ack\AY-" & AY)
                                     End If
                                     PDFFilePath = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & ".pdf"
-                                    Dim PDFFilePathTemp As String = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                                    Dim PDFFilePathTemp As String = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & "-" & ReceiptDate & ".pdf"
                                     If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                         If msg.FindAllAttachments.Item(0).FileName.EndsWith(".zip") Then
 
@@ -788,7 +788,7 @@ Partial Public Class Form1
 
                         cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                         readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                         If readerAssesseeSearch.HasRows = False Then
@@ -799,11 +799,11 @@ Partial Public Class Form1
                             cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                             cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                             cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                             cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                             cmdAssessee.Parameters.AddWithValue("@AY", AY)
                             cmdAssessee.Parameters.AddWithValue("@AckNo", AckNo)
-                            cmdAssessee.Parameters.AddWithValue("@ReturnDate", ITRVReceiptNo)
+                            cmdAssessee.Parameters.AddWithValue("@ReturnDate", ReturnDate)
                             cmdAssessee.ExecuteNonQuery()
                             PDFFilePath = ""
                             If msg.FindAllAttachments.Count > 0 Then
@@ -813,7 +813,7 @@ Partial Public Class Form1
                                 If Not Directory.Exists(DBPath & "e-Return Ack\AY-" & AY) Then
                                     Directory.CreateDirectory(DBPath & "e-Return Ack\AY-" & AY)
                                 End If
-                                PDFFilePath = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & "-" & ReceiptNo & ".zip"
+                                PDFFilePath = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & "-" & ReceiptDate & ".zip"
                                 If Dir(PDFFilePath, FileAttribute.Normal) = "" Then
                                     Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
 
@@ -846,7 +846,7 @@ Partial Public Class Form1
                 PAN = Replace(Space(5).ToUpper, "XXXXX", "%")
                 AY = Space(7).Substring(0, 4)
                 DOB = msg.MessagePart.Body
-                ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
+                ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
                 If dtAssessee.Select("PAN Like '" & PAN.Substring(0, 3) & "%' And PAN Like '%" & PAN.Substring(4, 2) & "'").Length > 0 Then
                     For i As Short = 0 To (dtAssessee.Select("PAN Like '" & PAN.Substring(0, 3) & "%' And PAN Like '%" & PAN.Substring(4, 2) & "'").Length - 1)
@@ -868,7 +868,7 @@ Partial Public Class Form1
 
                         cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                         readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                         If readerAssesseeSearch.HasRows = False Then
@@ -878,7 +878,7 @@ Partial Public Class Form1
                             cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                             cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                             cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                             cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                             cmdAssessee.Parameters.AddWithValue("@AY", AY)
                             cmdAssessee.ExecuteNonQuery()
@@ -893,7 +893,7 @@ Partial Public Class Form1
                                     Directory.CreateDirectory(DBPath & "e-Return Ack\AY-" & AY)
                                 End If
                                 PDFFilePath = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Receipt-" & PANNumber & ".pdf"
-                                Dim PDFFilePathTemp As String = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Receipt-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                                Dim PDFFilePathTemp As String = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Receipt-" & PANNumber & "-" & ReceiptDate & ".pdf"
                                 If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     If msg.FindAllAttachments.Item(0).FileName.EndsWith(".pdf") = True Then
                                         Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
@@ -990,7 +990,7 @@ Partial Public Class Form1
 
                     cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                     cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                     If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                     readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                     If readerAssesseeSearch.HasRows = False Then
@@ -1000,7 +1000,7 @@ Partial Public Class Form1
                         cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                         cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                         cmdAssessee.Parameters.AddWithValue("@AY", AY)
                         cmdAssessee.ExecuteNonQuery()
@@ -1014,7 +1014,7 @@ Partial Public Class Form1
                             If Not Directory.Exists(DBPath & "e-Return Ack\AY-" & AY) Then
                                 Directory.CreateDirectory(DBPath & "e-Return Ack\AY-" & AY)
                             End If
-                            PDFFilePath = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Receipt-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                            PDFFilePath = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Receipt-" & PANNumber & "-" & ReceiptDate & ".pdf"
                             If Dir(PDFFilePath, FileAttribute.Normal) = "" Then
                                 Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
                                 msg.FindAllAttachments.Item(0).Save(PDFFileStream)
@@ -1051,7 +1051,7 @@ Partial Public Class Form1
 
 
                 DOB = msg.MessagePart.Body
-                ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
+                ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
                 If dtAssessee.Select("PAN Like '" & PAN.Substring(0, 4) & "' And PAN Like '" & PAN.Substring(3, 3) & "'").Length > 0 Then
                     For i As Short = 0 To (dtAssessee.Select("PAN Like '" & PAN.Substring(0, 4) & "' And PAN Like '" & PAN.Substring(3, 3) & "'").Length - 1)
@@ -1073,7 +1073,7 @@ Partial Public Class Form1
 
                         cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                         readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                         If readerAssesseeSearch.HasRows = False Then
@@ -1083,7 +1083,7 @@ Partial Public Class Form1
                             cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                             cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                             cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                             cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                             cmdAssessee.Parameters.AddWithValue("@AY", AY)
                             cmdAssessee.ExecuteNonQuery()
@@ -1102,7 +1102,7 @@ Partial Public Class Form1
                                 End If
                                 PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation154-" & PANNumber & "-" & AY & ".pdf"
 
-                                Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation154-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                                Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation154-" & PANNumber & "-" & ReceiptDate & ".pdf"
                                 If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     If msg.FindAllAttachments.Item(0).FileName.EndsWith(".pdf") = True Then
                                         Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
@@ -1199,7 +1199,7 @@ Partial Public Class Form1
 
                     cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                     cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                     If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                     readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                     If readerAssesseeSearch.HasRows = False Then
@@ -1209,7 +1209,7 @@ Partial Public Class Form1
                         cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                         cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                         cmdAssessee.Parameters.AddWithValue("@AY", AY)
                         cmdAssessee.ExecuteNonQuery()
@@ -1227,7 +1227,7 @@ Partial Public Class Form1
                                 Directory.CreateDirectory(DBPath & "Document Manager\Intimation\AY-" & AY)
                             End If
                             PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation154-" & PANNumber & "-" & AY & ".pdf"
-                            Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation154-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                            Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation154-" & PANNumber & "-" & ReceiptDate & ".pdf"
                             If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                 Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePathTemp)
                                 msg.FindAllAttachments.Item(0).Save(PDFFileStream)
@@ -1274,7 +1274,7 @@ Partial Public Class Form1
                 End If
 
 
-                ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
+                ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
                 If dtAssessee.Select("PAN Like '" & PAN.Substring(0, 3) & "%' And PAN Like '%" & Microsoft.VisualBasic.Right(PAN, 2) & "'").Length > 0 Then
                     For i As Integer = 0 To (dtAssessee.Select("PAN Like '" & PAN.Substring(0, 3) & "%' And PAN Like '%" & Microsoft.VisualBasic.Right(PAN, 2) & "'").Length - 1)
@@ -1296,7 +1296,7 @@ Partial Public Class Form1
 
                         cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                         readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                         If readerAssesseeSearch.HasRows = False Then
@@ -1306,7 +1306,7 @@ Partial Public Class Form1
                             cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                             cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                             cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                             cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                             cmdAssessee.Parameters.AddWithValue("@AY", AY)
                             cmdAssessee.ExecuteNonQuery()
@@ -1324,7 +1324,7 @@ Partial Public Class Form1
                                     Directory.CreateDirectory(DBPath & "Document Manager\Others\AY-" & AY)
                                 End If
                                 PDFFilePath = DBPath & "Document Manager\Others\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Others-" & PANNumber & ".pdf"
-                                Dim PDFFilePathTemp As String = DBPath & "Document Manager\Others\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Others-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                                Dim PDFFilePathTemp As String = DBPath & "Document Manager\Others\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Others-" & PANNumber & "-" & ReceiptDate & ".pdf"
                                 If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
                                     msg.FindAllAttachments.Item(0).Save(PDFFileStream)
@@ -1372,7 +1372,7 @@ Partial Public Class Form1
 
                     cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                     cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                     If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                     readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                     If readerAssesseeSearch.HasRows = False Then
@@ -1382,7 +1382,7 @@ Partial Public Class Form1
                         cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                         cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                         cmdAssessee.Parameters.AddWithValue("@AY", AY)
                         cmdAssessee.ExecuteNonQuery()
@@ -1399,7 +1399,7 @@ Partial Public Class Form1
                             If Not Directory.Exists(DBPath & "Document Manager\Others\AY-" & AY) Then
                                 Directory.CreateDirectory(DBPath & "Document Manager\Others\AY-" & AY)
                             End If
-                            PDFFilePath = DBPath & "Document Manager\Others\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Others-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                            PDFFilePath = DBPath & "Document Manager\Others\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Others-" & PANNumber & "-" & ReceiptDate & ".pdf"
                             If Dir(PDFFilePath, FileAttribute.Normal) = "" Then
                                 Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
                                 msg.FindAllAttachments.Item(0).Save(PDFFileStream)
@@ -1423,7 +1423,7 @@ err_Handler:
         ' inserted for this mail is taken back, so that a later run files the mail again.
         If blnManualRun = True Then MsgBox(Err.Description)
         If Not IsNothing(readerAssesseeSearch) Then readerAssesseeSearch.Close()
-        If cmdAssessee.CommandText <> "" Then TakeBackDocumentRow(PANNumber, ReceiptNo, MailSubject, AY)
+        If cmdAssessee.CommandText <> "" Then TakeBackDocumentRow(PANNumber, ReceiptDate, MailSubject, AY)
     End Sub
 
     Private Shared Function AttachmentFileName(ByVal msg As OpenPop.Mime.Message) As String
