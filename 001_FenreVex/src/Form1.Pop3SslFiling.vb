@@ -18,7 +18,7 @@ Partial Public Class Form1
         Dim AssessName As String
 
         Dim PAN As String
-        Dim DOB As Object
+        Dim MailBody As Object
         Dim DateOfBirth As String
         Dim Body As String
         Dim AckNoIndex As Integer
@@ -44,12 +44,12 @@ Partial Public Class Form1
 
         OwnerPassword = ""
 
-        Dim attachment As OpenPop.Mime.MessagePart
+        Dim PlainTextPart As OpenPop.Mime.MessagePart
         Dim Space() As String
 
 
-        attachment = msg.FindFirstPlainTextVersion()
-        Body = attachment.GetBodyAsText
+        PlainTextPart = msg.FindFirstPlainTextVersion()
+        Body = PlainTextPart.GetBodyAsText
 
         If msg.Headers.DateSent > CDate(mskSearchDate.Text) Then
 
@@ -71,8 +71,8 @@ Partial Public Class Form1
                 PAN = Replace(Space(5).ToUpper, "XXXXX", "%")
                 AY = Microsoft.VisualBasic.Right(MailSubject, 7).Substring(0, 4)
 
-                DOB = Body
-                DOBDDMMMYYYY = DOB.ToString.Substring(5, 6)
+                MailBody = Body
+                DOBDDMMMYYYY = MailBody.ToString.Substring(5, 6)
                 ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
                 If dtAssessee.Select("PAN Like '" & PAN.Substring(0, 3) & "%' And PAN Like '%" & PAN.Substring(4, 2) & "'").Length > 0 Then
@@ -275,15 +275,15 @@ Partial Public Class Form1
                 MailSubject = MailSubject.Replace("[SPAM]", "").Trim
 
 
-                DOB = Body
-                AckNoIndex = DOB.ToString.IndexOf("xxxxx")
+                MailBody = Body
+                AckNoIndex = MailBody.ToString.IndexOf("xxxxx")
 
-                PAN = Replace(DOB.ToString.Substring(AckNoIndex - 3, 10), "xxxxx", "%")
+                PAN = Replace(MailBody.ToString.Substring(AckNoIndex - 3, 10), "xxxxx", "%")
 
 
-                AckNoIndex = DOB.ToString.IndexOf("Year")
-                AY = DOB.ToString.Substring(AckNoIndex + 5, 4)
-                DOBDDMMMYYYY = DOB.ToString.Substring(5, 6)
+                AckNoIndex = MailBody.ToString.IndexOf("Year")
+                AY = MailBody.ToString.Substring(AckNoIndex + 5, 4)
+                DOBDDMMMYYYY = MailBody.ToString.Substring(5, 6)
                 ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
                 If dtAssessee.Select("PAN Like '" & PAN.Substring(0, 3) & "%' And PAN Like '%" & PAN.Substring(4, 2) & "'").Length > 0 Then
@@ -490,7 +490,7 @@ Partial Public Class Form1
                 AY = Microsoft.VisualBasic.Right(MailSubject, 9).Substring(0, 4)
 
 
-                DOB = msg.MessagePart.Body
+                MailBody = msg.MessagePart.Body
                 ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
                 If dtAssessee.Select(MaskedPanFilter(PAN)).Length > 0 Then
@@ -657,8 +657,8 @@ Partial Public Class Form1
                     PAN = Replace(Replace(PANExplit(2).ToUpper, "XXX", "%"), "X", "%")
 
                     'retrival of AY
-                    DOB = Body
-                    AY = DOB.ToString.Substring(DOB.ToString.IndexOf("has been") - 5, 4)
+                    MailBody = Body
+                    AY = MailBody.ToString.Substring(MailBody.ToString.IndexOf("has been") - 5, 4)
 
                     ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
@@ -845,7 +845,7 @@ Partial Public Class Form1
                 Space = Split(MailSubject, " ")
                 PAN = Replace(Space(5).ToUpper, "XXXXX", "%")
                 AY = Space(7).Substring(0, 4)
-                DOB = msg.MessagePart.Body
+                MailBody = msg.MessagePart.Body
                 ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
                 If dtAssessee.Select("PAN Like '" & PAN.Substring(0, 3) & "%' And PAN Like '%" & PAN.Substring(4, 2) & "'").Length > 0 Then
@@ -1050,7 +1050,7 @@ Partial Public Class Form1
                 AY = Microsoft.VisualBasic.Right(MailSubject, 7).Substring(0, 4)
 
 
-                DOB = msg.MessagePart.Body
+                MailBody = msg.MessagePart.Body
                 ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
                 If dtAssessee.Select("PAN Like '" & PAN.Substring(0, 4) & "' And PAN Like '" & PAN.Substring(3, 3) & "'").Length > 0 Then
@@ -1257,12 +1257,12 @@ Partial Public Class Form1
 
 
                 'retreval of AY
-                DOB = Body
-                AY = DOB.Substring(InStr(DOB, "Assessment Year ") + 14, 5).Trim
+                MailBody = Body
+                AY = MailBody.Substring(InStr(MailBody, "Assessment Year ") + 14, 5).Trim
                 AY = AY.Replace(":", "")
                 AY = AY.Replace("-", "")
                 If Not IsNumeric(AY) Then
-                    AY = DOB.Substring(InStr(DOB, "Year ") + 3, 5).Trim
+                    AY = MailBody.Substring(InStr(MailBody, "Year ") + 3, 5).Trim
                     AY = AY.Replace(":", "")
                     AY = AY.Replace("-", "")
 
