@@ -21,7 +21,7 @@ Partial Public Class Form1
         Dim MailBody As Object
         Dim DateOfBirth As String
         Dim Body As String
-        Dim AckNoIndex As Integer
+        Dim TextIndex As Integer
         Dim AckNo As String
         Dim ReceiptDate As String
         Dim MailSubject As String
@@ -35,7 +35,7 @@ Partial Public Class Form1
         Dim ITRVFileName As String
 
 
-        Dim PANExplit() As String
+        Dim Parts() As String
         Dim DOBDDMMMYYYY As String
         Dim PANNumber As String
         Dim OwnerPassword As String
@@ -45,7 +45,7 @@ Partial Public Class Form1
         OwnerPassword = ""
 
         Dim PlainTextPart As OpenPop.Mime.MessagePart
-        Dim Space() As String
+        Dim SubjectWords() As String
 
 
         PlainTextPart = msg.FindFirstPlainTextVersion()
@@ -67,8 +67,8 @@ Partial Public Class Form1
 
 
                 'retrival of PAN
-                Space = Split(MailSubject, " ")
-                PAN = Replace(Space(5).ToUpper, "XXXXX", "%")
+                SubjectWords = Split(MailSubject, " ")
+                PAN = Replace(SubjectWords(5).ToUpper, "XXXXX", "%")
                 AY = Microsoft.VisualBasic.Right(MailSubject, 7).Substring(0, 4)
 
                 MailBody = Body
@@ -204,7 +204,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = ToFileNamePart(Space(5))
+                    PANNumber = ToFileNamePart(SubjectWords(5))
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
@@ -276,13 +276,13 @@ Partial Public Class Form1
 
 
                 MailBody = Body
-                AckNoIndex = MailBody.ToString.IndexOf("xxxxx")
+                TextIndex = MailBody.ToString.IndexOf("xxxxx")
 
-                PAN = Replace(MailBody.ToString.Substring(AckNoIndex - 3, 10), "xxxxx", "%")
+                PAN = Replace(MailBody.ToString.Substring(TextIndex - 3, 10), "xxxxx", "%")
 
 
-                AckNoIndex = MailBody.ToString.IndexOf("Year")
-                AY = MailBody.ToString.Substring(AckNoIndex + 5, 4)
+                TextIndex = MailBody.ToString.IndexOf("Year")
+                AY = MailBody.ToString.Substring(TextIndex + 5, 4)
                 DOBDDMMMYYYY = MailBody.ToString.Substring(5, 6)
                 ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
@@ -480,12 +480,12 @@ Partial Public Class Form1
                 MailSubject = MailSubject.Replace("[SPAM]", "").Trim
 
 
-                PANExplit = Split(MailSubject, " ")
-                AckNo = PANExplit(9)
+                Parts = Split(MailSubject, " ")
+                AckNo = Parts(9)
                 ReturnDate = Microsoft.VisualBasic.Right(AckNo, 6)
                 ReturnDate = ReturnDate.Substring(0, 2) & "/" & ReturnDate.Substring(2, 2) & "/" & "20" & ReturnDate.Substring(4, 2)
 
-                PAN = Replace(Replace(PANExplit(12).ToUpper, "XXX", "%"), "X", "%")
+                PAN = Replace(Replace(Parts(12).ToUpper, "XXX", "%"), "X", "%")
 
                 AY = Microsoft.VisualBasic.Right(MailSubject, 9).Substring(0, 4)
 
@@ -578,7 +578,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = ToFileNamePart(PANExplit(12))
+                    PANNumber = ToFileNamePart(Parts(12))
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
@@ -648,13 +648,13 @@ Partial Public Class Form1
                     MailSubject = msg.Headers.Subject.Trim
                     ITRVFileName = msg.FindAllAttachments.Item(0).FileName
 
-                    PANExplit = Split(ITRVFileName, "_")
+                    Parts = Split(ITRVFileName, "_")
                     AckNo = ""
-                    ReturnDate = Microsoft.VisualBasic.Left(PANExplit(0), 8)
+                    ReturnDate = Microsoft.VisualBasic.Left(Parts(0), 8)
                     ReturnDate = ReturnDate.Substring(0, 2) & "/" & ReturnDate.Substring(2, 2) & "/" & ReturnDate.Substring(4, 4)
 
 
-                    PAN = Replace(Replace(PANExplit(2).ToUpper, "XXX", "%"), "X", "%")
+                    PAN = Replace(Replace(Parts(2).ToUpper, "XXX", "%"), "X", "%")
 
                     'retrival of AY
                     MailBody = Body
@@ -773,7 +773,7 @@ Partial Public Class Form1
 
                     Else
                         AssesseeNoNew = -1
-                        PANNumber = ToFileNamePart(PANExplit(2))
+                        PANNumber = ToFileNamePart(Parts(2))
                         DateOfBirth = ""
                         AssessName = "Unknown - Not Present In Master"
                         If AY <> "" Then
@@ -842,9 +842,9 @@ Partial Public Class Form1
                 MailSubject = MailSubject.Replace("[Spam]", "").Trim
                 MailSubject = MailSubject.Replace("[SPAM]", "").Trim
                 'retrival of PAN
-                Space = Split(MailSubject, " ")
-                PAN = Replace(Space(5).ToUpper, "XXXXX", "%")
-                AY = Space(7).Substring(0, 4)
+                SubjectWords = Split(MailSubject, " ")
+                PAN = Replace(SubjectWords(5).ToUpper, "XXXXX", "%")
+                AY = SubjectWords(7).Substring(0, 4)
                 MailBody = msg.MessagePart.Body
                 ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
@@ -975,7 +975,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = ToFileNamePart(Space(5))
+                    PANNumber = ToFileNamePart(SubjectWords(5))
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
@@ -1043,9 +1043,9 @@ Partial Public Class Form1
                 'retrival of PAN
 
 
-                AckNoIndex = MailSubject.IndexOf("xxxxx") - 3
+                TextIndex = MailSubject.IndexOf("xxxxx") - 3
 
-                PAN = Replace(MailSubject.Substring(AckNoIndex, 10).ToUpper, "XXXXX", "%")
+                PAN = Replace(MailSubject.Substring(TextIndex, 10).ToUpper, "XXXXX", "%")
                 'retreval of AY
                 AY = Microsoft.VisualBasic.Right(MailSubject, 7).Substring(0, 4)
 
@@ -1184,7 +1184,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = ToFileNamePart(MailSubject.Substring(AckNoIndex, 10).ToUpper)
+                    PANNumber = ToFileNamePart(MailSubject.Substring(TextIndex, 10).ToUpper)
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
