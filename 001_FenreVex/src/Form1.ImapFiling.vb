@@ -28,7 +28,7 @@ Partial Public Class Form1
         Dim AckArray() As String
         Dim ReceipDate As String
         Dim IntimationNo As String
-        Dim strFileName As String
+        Dim strUserPassword As String
         Dim strPassword As String = ""
         Dim FN As String
         Dim IM As String
@@ -94,10 +94,10 @@ Partial Public Class Form1
                                                 olAttachmentItem.SaveToFile(FN)
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             Dim pdfFileInfo As New FileInfo(IM)
                                             Dim FileLengthPDF As Long = pdfFileInfo.Length
@@ -116,10 +116,10 @@ Partial Public Class Form1
                                                 FN = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & FN
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName))
                                             Dim pdfFileInfo As New FileInfo(IM)
@@ -138,10 +138,10 @@ Partial Public Class Form1
                                                 FN = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & FN
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName).Replace(".dat", ".zip"))
                                             Dim pdfFileInfo As New FileInfo(IM)
@@ -256,10 +256,10 @@ Partial Public Class Form1
                                                 olAttachmentItem.SaveToFile(FN)
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             Dim pdfFileInfo As New FileInfo(IM)
                                             Dim FileLengthPDF As Long = pdfFileInfo.Length
@@ -278,10 +278,10 @@ Partial Public Class Form1
                                                 FN = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & FN
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName))
                                             Dim pdfFileInfo As New FileInfo(IM)
@@ -300,10 +300,10 @@ Partial Public Class Form1
                                                 FN = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & FN
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName).Replace(".dat", ".zip"))
                                             Dim pdfFileInfo As New FileInfo(IM)
@@ -417,10 +417,10 @@ Partial Public Class Form1
                                             FW = DBPath & "e-Return Ack\AY-" & AY & "\" & FW
                                         Next
                                         If IsDate(strDOB) = True Then
-                                            strFileName = ""
+                                            strUserPassword = ""
                                             strPassword = ""
-                                            strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                            TPPDF.AddPassword(FW, FM, strFileName, strPassword)
+                                            strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                            TPPDF.AddPassword(FW, FM, strUserPassword, strPassword)
                                         End If
                                         File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName))
                                         Dim pdfFileInfo As New FileInfo(FM)
@@ -529,10 +529,10 @@ Partial Public Class Form1
                                                     FW = DBPath & "e-Return Ack\AY-" & AY & "\" & FW
                                                 Next
                                                 If IsDate(strDOB) = True Then
-                                                    strFileName = ""
+                                                    strUserPassword = ""
                                                     strPassword = ""
-                                                    strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                    TPPDF.AddPassword(FW, FM, strFileName, strPassword)
+                                                    strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                    TPPDF.AddPassword(FW, FM, strUserPassword, strPassword)
                                                 End If
                                                 File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName))
                                                 Dim pdfFileInfo As New FileInfo(FM)
@@ -552,9 +552,9 @@ Partial Public Class Form1
                                                 Next
                                                 If IsDate(strDOB) = True Then
                                                     strPassword = ""
-                                                    strFileName = ""
-                                                    strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                    TPPDF.AddPassword(FW, FM, strFileName, strPassword)
+                                                    strUserPassword = ""
+                                                    strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                    TPPDF.AddPassword(FW, FM, strUserPassword, strPassword)
                                                 End If
                                             End If
                                             Dim pdfFileInfo As New FileInfo(FM)
@@ -661,9 +661,9 @@ Partial Public Class Form1
                                             Next
                                             If IsDate(strDOB) = True Then
                                                 strPassword = ""
-                                                strFileName = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, FM, strFileName, strPassword)
+                                                strUserPassword = ""
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, FM, strUserPassword, strPassword)
                                             End If
                                             Dim pdfFileInfo As New FileInfo(FM)
                                             Dim FileLengthPDF As Long = pdfFileInfo.Length
@@ -682,10 +682,10 @@ Partial Public Class Form1
                                                 FN = DBPath & "e-Return Ack\AY-" & AY & "\" & FN
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, FM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, FM, strUserPassword, strPassword)
                                             End If
                                             File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName))
                                             Dim pdfFileInfo As New FileInfo(FM)
@@ -704,10 +704,10 @@ Partial Public Class Form1
                                                 FN = DBPath & "e-Return Ack\AY-" & AY & "\" & FN
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, FM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, FM, strUserPassword, strPassword)
                                             End If
                                             File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName).Replace(".dat", ".zip"))
                                             Dim pdfFileInfo As New FileInfo(FM)
@@ -817,9 +817,9 @@ Partial Public Class Form1
                                             Next
                                             If IsDate(strDOB) = True Then
                                                 strPassword = ""
-                                                strFileName = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                                strUserPassword = ""
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             Dim pdfFileInfo As New FileInfo(IM)
                                             Dim FileLengthPDF As Long = pdfFileInfo.Length
@@ -838,10 +838,10 @@ Partial Public Class Form1
                                                 FN = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & FN
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName))
                                             Dim pdfFileInfo As New FileInfo(IM)
@@ -860,10 +860,10 @@ Partial Public Class Form1
                                                 FN = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & FN
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName).Replace(".dat", ".zip"))
                                             Dim pdfFileInfo As New FileInfo(IM)
@@ -983,10 +983,10 @@ Partial Public Class Form1
                                             olAttachmentItem.SaveToFile(FN)
                                         Next
                                         If IsDate(strDOB) = True Then
-                                            strFileName = ""
+                                            strUserPassword = ""
                                             strPassword = ""
-                                            strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                            TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                            strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                            TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                         End If
                                         Dim pdfFileInfo As New FileInfo(IM)
                                         Dim FileLengthPDF As Long = pdfFileInfo.Length
