@@ -34,9 +34,9 @@ Partial Public Class Form1
         Dim IM As String
         Dim FW As String
         Dim FM As String
-        Dim Pan_Number As String
+        Dim strSearchString As String
         Dim PAN_No_Pos As String
-        Dim NoOfFiles As String
+        Dim strAttachName As String
 
         pr_MsgBody = msgBody
         If msg.SentOn > CDate(mskSearchDate.Text) Then
@@ -55,10 +55,10 @@ Partial Public Class Form1
                 strData = pr_MsgBody
                 IntimationNo = strData.ToString.Substring(5, 6)
                 ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                Pan_Number = "PAN Like '" + PAN_No_Pos.Substring(0, 3) + "%' And PAN Like '%" + PAN_No_Pos.Substring(4, 2) + "'"
+                strSearchString = "PAN Like '" + PAN_No_Pos.Substring(0, 3) + "%' And PAN Like '%" + PAN_No_Pos.Substring(4, 2) + "'"
                 Dim dr As DataRow
-                If dtAssessee.Select(Pan_Number).Length > 0 Then
-                    For Each dr In dtAssessee.Select(Pan_Number)
+                If dtAssessee.Select(strSearchString).Length > 0 Then
+                    For Each dr In dtAssessee.Select(strSearchString)
                         AssesseeNo = Val(dr.Item("AssesseeNo"))
                         PAN_No = dr.Item("PAN")
                         strDOB = IIf(IsDBNull(dr.Item("Date_of_Birth")) = True, "", dr.Item("Date_of_Birth"))
@@ -217,10 +217,10 @@ Partial Public Class Form1
                 AY = ToFileNamePart(strData.ToString.Substring(txtposition + 5, 4))
                 IntimationNo = strData.ToString.Substring(5, 6)
                 ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                Pan_Number = "PAN Like '" + PAN_No_Pos.Substring(0, 3) + "%' And PAN Like '%" + PAN_No_Pos.Substring(4, 2) + "'"
+                strSearchString = "PAN Like '" + PAN_No_Pos.Substring(0, 3) + "%' And PAN Like '%" + PAN_No_Pos.Substring(4, 2) + "'"
                 Dim dr As DataRow
-                If dtAssessee.Select(Pan_Number).Length > 0 Then
-                    For Each dr In dtAssessee.Select(Pan_Number)
+                If dtAssessee.Select(strSearchString).Length > 0 Then
+                    For Each dr In dtAssessee.Select(strSearchString)
                         AssesseeNo = Val(dr.Item("AssesseeNo"))
                         PAN_No = dr.Item("PAN")
                         strDOB = IIf(IsDBNull(dr.Item("Date_of_Birth")) = True, "", dr.Item("Date_of_Birth"))
@@ -379,10 +379,10 @@ Partial Public Class Form1
                 AY = ToFileNamePart((Microsoft.VisualBasic.Right(email_sub, 9)).Substring(0, 4))
                 strData = pr_MsgBody
                 ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                Pan_Number = MaskedPanFilter(PAN_No_Pos)
+                strSearchString = MaskedPanFilter(PAN_No_Pos)
                 Dim dr As DataRow
-                If dtAssessee.Select(Pan_Number).Length > 0 Then
-                    For Each dr In dtAssessee.Select(Pan_Number)
+                If dtAssessee.Select(strSearchString).Length > 0 Then
+                    For Each dr In dtAssessee.Select(strSearchString)
                         AssesseeNo = Val(dr.Item("AssesseeNo"))
                         PAN_No = dr.Item("PAN")
                         strDOB = IIf(IsDBNull(dr.Item("Date_of_Birth")) = True, "", dr.Item("Date_of_Birth"))
@@ -478,8 +478,8 @@ Partial Public Class Form1
             ElseIf msg.Subject.ToUpper.Replace("[SPAM]", "").Trim.ToUpper = "Confirmation on submission of IT Return".ToUpper Or msg.Subject.ToUpper.Replace("[Spam]", "").Trim.ToUpper = "Confirmation on submission of IT Return".ToUpper Or msg.Subject.ToUpper.Replace("[BULK]", "").Trim.ToUpper = "Confirmation on submission of IT Return".ToUpper Or msg.Subject.ToUpper.Replace("[Bulk]", "").Trim.ToUpper = "Confirmation on submission of IT Return".ToUpper Or msg.Subject.ToUpper.Replace("FW:", "").Trim.ToUpper = "Confirmation on submission of IT Return".ToUpper Or msg.Subject.ToUpper.Replace("FWD:", "").Trim.ToUpper = "Confirmation on submission of IT Return".ToUpper Then
                 If msg.Attachments.Count > 0 Then
                     email_sub = msg.Subject.ToString()
-                    NoOfFiles = msg.Attachments(1).FileName
-                    AckArray = Split(NoOfFiles, "_")
+                    strAttachName = msg.Attachments(1).FileName
+                    AckArray = Split(strAttachName, "_")
                     ackNo = ""
                     AckDate = Microsoft.VisualBasic.Left(AckArray(0), 8)
                     AckDate = AckDate.Substring(0, 2) + "/" + AckDate.Substring(2, 2) + "/" + AckDate.Substring(4, 4)
@@ -491,10 +491,10 @@ Partial Public Class Form1
                     AY = ToFileNamePart(strData.ToString.Substring(txtposition - 5, 4))
 
                     ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                    Pan_Number = MaskedPanFilter(PAN_No_Pos)
+                    strSearchString = MaskedPanFilter(PAN_No_Pos)
                     Dim dr As DataRow
-                    If dtAssessee.Select(Pan_Number).Length > 0 Then
-                        For Each dr In dtAssessee.Select(Pan_Number)
+                    If dtAssessee.Select(strSearchString).Length > 0 Then
+                        For Each dr In dtAssessee.Select(strSearchString)
                             AssesseeNo = Val(dr.Item("AssesseeNo"))
                             PAN_No = dr.Item("PAN")
                             strDOB = IIf(IsDBNull(dr.Item("Date_of_Birth")) = True, "", dr.Item("Date_of_Birth"))
@@ -624,10 +624,10 @@ Partial Public Class Form1
                 AY = ToFileNamePart((AckArray(7)).Substring(0, 4))
                 strData = msg.TextBody.ToString
                 ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                Pan_Number = "PAN Like '" + PAN_No_Pos.Substring(0, 3) + "%' And PAN Like '%" + PAN_No_Pos.Substring(4, 2) + "'"
+                strSearchString = "PAN Like '" + PAN_No_Pos.Substring(0, 3) + "%' And PAN Like '%" + PAN_No_Pos.Substring(4, 2) + "'"
                 Dim dr As DataRow
-                If dtAssessee.Select(Pan_Number).Length > 0 Then
-                    For Each dr In dtAssessee.Select(Pan_Number)
+                If dtAssessee.Select(strSearchString).Length > 0 Then
+                    For Each dr In dtAssessee.Select(strSearchString)
                         AssesseeNo = Val(dr.Item("AssesseeNo"))
                         PAN_No = dr.Item("PAN")
                         strDOB = IIf(IsDBNull(dr.Item("Date_of_Birth")) = True, "", dr.Item("Date_of_Birth"))
@@ -777,10 +777,10 @@ Partial Public Class Form1
                 AY = ToFileNamePart((Microsoft.VisualBasic.Right(email_sub, 7)).Substring(0, 4))
                 strData = msg.TextBody.ToString
                 ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                Pan_Number = "PAN Like '" + PAN_No_Pos.Substring(0, 4) + "' And PAN Like '" + PAN_No_Pos.Substring(3, 3) + "'"
+                strSearchString = "PAN Like '" + PAN_No_Pos.Substring(0, 4) + "' And PAN Like '" + PAN_No_Pos.Substring(3, 3) + "'"
                 Dim dr As DataRow
-                If dtAssessee.Select(Pan_Number).Length > 0 Then
-                    For Each dr In dtAssessee.Select(Pan_Number)
+                If dtAssessee.Select(strSearchString).Length > 0 Then
+                    For Each dr In dtAssessee.Select(strSearchString)
                         AssesseeNo = Val(dr.Item("AssesseeNo"))
                         PAN_No = dr.Item("PAN")
                         strDOB = IIf(IsDBNull(dr.Item("Date_of_Birth")) = True, "", dr.Item("Date_of_Birth"))
@@ -945,10 +945,10 @@ Partial Public Class Form1
                     AY = "Unkonwn"
                 End If
                 ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                Pan_Number = "PAN Like '" + PAN_No_Pos.Substring(0, 3) + "%' And PAN Like '%" + Microsoft.VisualBasic.Right(PAN_No_Pos, 2) + "'"
+                strSearchString = "PAN Like '" + PAN_No_Pos.Substring(0, 3) + "%' And PAN Like '%" + Microsoft.VisualBasic.Right(PAN_No_Pos, 2) + "'"
                 Dim dr As DataRow
-                If dtAssessee.Select(Pan_Number).Length > 0 Then
-                    For Each dr In dtAssessee.Select(Pan_Number)
+                If dtAssessee.Select(strSearchString).Length > 0 Then
+                    For Each dr In dtAssessee.Select(strSearchString)
                         AssesseeNo = Val(dr.Item("AssesseeNo"))
                         PAN_No = dr.Item("PAN")
                         strDOB = IIf(IsDBNull(dr.Item("Date_of_Birth")) = True, "", dr.Item("Date_of_Birth"))
