@@ -12,7 +12,6 @@ Partial Public Class Form1
     Private Sub CheckIntimationAndAcknowledgementPop3SSLIMAP(ByVal msg As CDO.Message, ByVal msgBody As String)
         On Error GoTo err_Handler
         Dim AssesseeNo As Long
-        Dim pr_MsgBody As String
         Dim strData As Object
         Dim olAttachmentItem As CDO.IBodyPart
         Dim objCmd As New OleDb.OleDbCommand
@@ -38,7 +37,6 @@ Partial Public Class Form1
         Dim PAN_No_Pos As String
         Dim strAttachName As String
 
-        pr_MsgBody = msgBody
         If msg.SentOn > CDate(mskSearchDate.Text) Then
             If (Microsoft.VisualBasic.Left(msg.Subject.ToUpper.Replace("FW:", "").Trim, txtIntimation.Text.Trim.Length) = txtIntimation.Text.Trim.ToUpper Or Microsoft.VisualBasic.Left(msg.Subject.ToUpper.Replace("FWD:", "").Trim, txtIntimation.Text.Trim.Length) = txtIntimation.Text.Trim.ToUpper) And msg.Subject.Contains("143") Then
                 email_sub = msg.Subject.ToString.Replace("FW:", "").Trim()
@@ -52,7 +50,7 @@ Partial Public Class Form1
                 AckArray = Split(email_sub, " ")
                 PAN_No_Pos = Replace(AckArray(5).ToUpper, "XXXXX", "%")
                 AY = ToFileNamePart((Microsoft.VisualBasic.Right(email_sub, 7)).Substring(0, 4))
-                strData = pr_MsgBody
+                strData = msgBody
                 IntimationNo = strData.ToString.Substring(5, 6)
                 ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
                 strSearchString = "PAN Like '" + PAN_No_Pos.Substring(0, 3) + "%' And PAN Like '%" + PAN_No_Pos.Substring(4, 2) + "'"
@@ -208,7 +206,7 @@ Partial Public Class Form1
                 email_sub = email_sub.Replace("[BULK]", "").Trim()
                 email_sub = email_sub.Replace("[Spam]", "").Trim()
                 email_sub = email_sub.Replace("[SPAM]", "").Trim()
-                strData = pr_MsgBody
+                strData = msgBody
                 Dim xxxPos As Integer
                 xxxPos = strData.ToString.IndexOf("xxxxx")
                 PAN_No_Pos = Replace(strData.ToString.Substring(xxxPos - 3, 10), "xxxxx", "%")
@@ -377,7 +375,7 @@ Partial Public Class Form1
 
                 PAN_No_Pos = Replace(Replace(AckArray(12).ToUpper, "XXX", "%"), "X", "%")
                 AY = ToFileNamePart((Microsoft.VisualBasic.Right(email_sub, 9)).Substring(0, 4))
-                strData = pr_MsgBody
+                strData = msgBody
                 ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
                 strSearchString = MaskedPanFilter(PAN_No_Pos)
                 Dim dr As DataRow
@@ -484,7 +482,7 @@ Partial Public Class Form1
                     AckDate = Microsoft.VisualBasic.Left(AckArray(0), 8)
                     AckDate = AckDate.Substring(0, 2) + "/" + AckDate.Substring(2, 2) + "/" + AckDate.Substring(4, 4)
                     PAN_No_Pos = Replace(Replace(AckArray(2).ToUpper, "XXX", "%"), "X", "%")
-                    strData = pr_MsgBody.ToString
+                    strData = msgBody.ToString
 
                     Dim txtposition As Integer
                     txtposition = strData.ToString.IndexOf("has been")
@@ -932,7 +930,7 @@ Partial Public Class Form1
                 email_sub = email_sub.Replace("[Spam]", "").Trim()
                 email_sub = email_sub.Replace("[SPAM]", "").Trim()
                 PAN_No_Pos = Replace(email_sub.Substring(InStr(email_sub, "PAN") + 2, 11).Trim, "xxxxx", "%")
-                strData = pr_MsgBody
+                strData = msgBody
                 AY = strData.Substring(InStr(strData, "Assessment Year ") + 14, 5).Trim
                 AY = AY.Replace(":", "")
                 AY = AY.Replace("-", "")
