@@ -98,7 +98,6 @@ Partial Public Class Form1
                                                 TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             Dim pdfFileInfo As New FileInfo(IM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -121,7 +120,6 @@ Partial Public Class Form1
                                             End If
                                             File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName))
                                             Dim pdfFileInfo As New FileInfo(IM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -143,7 +141,6 @@ Partial Public Class Form1
                                             End If
                                             File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName).Replace(".dat", ".zip"))
                                             Dim pdfFileInfo As New FileInfo(IM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -260,7 +257,6 @@ Partial Public Class Form1
                                                 TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             Dim pdfFileInfo As New FileInfo(IM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -283,7 +279,6 @@ Partial Public Class Form1
                                             End If
                                             File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName))
                                             Dim pdfFileInfo As New FileInfo(IM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -305,7 +300,6 @@ Partial Public Class Form1
                                             End If
                                             File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName).Replace(".dat", ".zip"))
                                             Dim pdfFileInfo As New FileInfo(IM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -422,7 +416,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName))
                                         Dim pdfFileInfo As New FileInfo(FM)
-                                        Dim FileLengthPDF As Long = pdfFileInfo.Length
                                         If pdfFileInfo.Length > 0 Then
                                             objReader.Close()
                                             objCmd1 = Nothing
@@ -534,7 +527,6 @@ Partial Public Class Form1
                                                 End If
                                                 File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName))
                                                 Dim pdfFileInfo As New FileInfo(FM)
-                                                Dim FileLengthPDF As Long = pdfFileInfo.Length
                                                 If pdfFileInfo.Length > 0 Then
                                                     objReader.Close()
                                                     objCmd1 = Nothing
@@ -556,7 +548,6 @@ Partial Public Class Form1
                                                 End If
                                             End If
                                             Dim pdfFileInfo As New FileInfo(FM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -664,7 +655,6 @@ Partial Public Class Form1
                                                 TPPDF.AddPassword(FN, FM, strUserPassword, strPassword)
                                             End If
                                             Dim pdfFileInfo As New FileInfo(FM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -687,7 +677,6 @@ Partial Public Class Form1
                                             End If
                                             File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName))
                                             Dim pdfFileInfo As New FileInfo(FM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -709,7 +698,6 @@ Partial Public Class Form1
                                             End If
                                             File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName).Replace(".dat", ".zip"))
                                             Dim pdfFileInfo As New FileInfo(FM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -820,7 +808,6 @@ Partial Public Class Form1
                                                 TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             Dim pdfFileInfo As New FileInfo(IM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -843,7 +830,6 @@ Partial Public Class Form1
                                             End If
                                             File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName))
                                             Dim pdfFileInfo As New FileInfo(IM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -865,7 +851,6 @@ Partial Public Class Form1
                                             End If
                                             File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName).Replace(".dat", ".zip"))
                                             Dim pdfFileInfo As New FileInfo(IM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -987,7 +972,6 @@ Partial Public Class Form1
                                             TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                         End If
                                         Dim pdfFileInfo As New FileInfo(IM)
-                                        Dim FileLengthPDF As Long = pdfFileInfo.Length
                                         If pdfFileInfo.Length > 0 Then
                                             objReader.Close()
                                             objCmd1 = Nothing

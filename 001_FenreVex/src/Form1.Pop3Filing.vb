@@ -57,34 +57,28 @@ Partial Public Class Form1
         Dim myStream As System.IO.MemoryStream
         Dim fs As System.IO.FileStream
         Dim infP As System.IO.FileInfo
-        Dim fsize As Long
         Dim ZP As SmtPop.MimeAttachment
         Dim myzStream As System.IO.MemoryStream
         Dim zs As System.IO.FileStream
         Dim infZ As System.IO.FileInfo
-        Dim zsize As Long
         Dim DP As SmtPop.MimeAttachment
         Dim myDStream As System.IO.MemoryStream
         Dim Ds As System.IO.FileStream
         Dim infD As System.IO.FileInfo
-        Dim Dsize As Long
         Dim myPBStream As System.IO.MemoryStream
         Dim PBs As System.IO.FileStream
 
         Dim BS As System.IO.MemoryStream
         Dim BFS As System.IO.FileStream
         Dim infBL As System.IO.FileInfo
-        Dim BLsize As Long
         Dim ZFP As SmtPop.MimeAttachment
         Dim ZFS As System.IO.MemoryStream
         Dim ZFSS As System.IO.FileStream
         Dim infZF As System.IO.FileInfo
-        Dim ZFsize As Long
         Dim DVP As SmtPop.MimeAttachment
         Dim DVS As System.IO.MemoryStream
         Dim DVSS As System.IO.FileStream
         Dim infDV As System.IO.FileInfo
-        Dim DVsize As Long
         Dim IMS As System.IO.MemoryStream
         Dim IFS As System.IO.FileStream
 
@@ -92,7 +86,6 @@ Partial Public Class Form1
         Dim ZACKS As System.IO.MemoryStream
         Dim ZACKSS As System.IO.FileStream
         Dim infZAP As System.IO.FileInfo
-        Dim ZAPsize As Long
         Dim myACKAStream As System.IO.MemoryStream
         Dim ACKAs As System.IO.FileStream
 
@@ -100,52 +93,43 @@ Partial Public Class Form1
         Dim CZS As System.IO.MemoryStream
         Dim CZFS As System.IO.FileStream
         Dim infCZ As System.IO.FileInfo
-        Dim CZsize As Long
         Dim CPS As System.IO.MemoryStream
         Dim CPFS As System.IO.FileStream
         Dim infCP As System.IO.FileInfo
-        Dim CPsize As Long
         Dim CES As System.IO.MemoryStream
         Dim CEFS As System.IO.FileStream
 
         Dim RPS As System.IO.MemoryStream
         Dim RPFS As System.IO.FileStream
         Dim infRP As System.IO.FileInfo
-        Dim RPsize As Long
         Dim RZP As SmtPop.MimeAttachment
         Dim RZS As System.IO.MemoryStream
         Dim RZFS As System.IO.FileStream
         Dim infRZ As System.IO.FileInfo
-        Dim RZsize As Long
         Dim RDP As SmtPop.MimeAttachment
         Dim RDS As System.IO.MemoryStream
         Dim RDFS As System.IO.FileStream
         Dim infRD As System.IO.FileInfo
-        Dim RDsize As Long
         Dim RES As System.IO.MemoryStream
         Dim REFS As System.IO.FileStream
 
         Dim RCS As System.IO.MemoryStream
         Dim RCFS As System.IO.FileStream
         Dim infRC As System.IO.FileInfo
-        Dim RCsize As Long
         Dim RCZP As SmtPop.MimeAttachment
         Dim RCZS As System.IO.MemoryStream
         Dim RCZFS As System.IO.FileStream
         Dim infRCZ As System.IO.FileInfo
-        Dim RCZsize As Long
         Dim RCDP As SmtPop.MimeAttachment
         Dim RCDS As System.IO.MemoryStream
         Dim RCDFS As System.IO.FileStream
         Dim infRCD As System.IO.FileInfo
-        Dim RCDsize As Long
         Dim RCES As System.IO.MemoryStream
         Dim RCEFS As System.IO.FileStream
 
         Dim OTS As System.IO.MemoryStream
         Dim OTFS As System.IO.FileStream
         Dim infOT As System.IO.FileInfo
-        Dim OTsize As Long
         Dim OTES As System.IO.MemoryStream
         Dim OTEFS As System.IO.FileStream
 
@@ -314,7 +298,6 @@ Partial Public Class Form1
                                         ' does not exist, FileInfo.Length throws and the method
                                         ' ends in ErrHandler.
                                         infP = New System.IO.FileInfo(strFilePathTemp)
-                                        fsize = infP.Length
                                         ' A non-empty protected file ends the candidate loop, so
                                         ' at most one client receives the document. The reader is
                                         ' closed here because Exit For skips the close at the
@@ -362,7 +345,6 @@ Partial Public Class Form1
                                         ' the protected copy both stay in the folder.
                                         File.Delete(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(ZP.Filename))
                                         infZ = New System.IO.FileInfo(strFilePathTemp)
-                                        zsize = infZ.Length
                                         If infZ.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -399,7 +381,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(DP.Filename).Replace(".dat", ".zip"))
                                         infD = New System.IO.FileInfo(strFilePathTemp)
-                                        Dsize = infD.Length
                                         If infD.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -585,7 +566,6 @@ Partial Public Class Form1
 
                                         End If
                                         infBL = New System.IO.FileInfo(strFilePathTemp)
-                                        BLsize = infBL.Length
                                         If infBL.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -617,7 +597,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(ZFP.Filename))
                                         infZF = New System.IO.FileInfo(strFilePathTemp)
-                                        ZFsize = infZF.Length
                                         If infZF.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -650,7 +629,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(DVP.Filename).Replace(".dat", ".zip"))
                                         infDV = New System.IO.FileInfo(strFilePathTemp)
-                                        DVsize = infDV.Length
                                         If infDV.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -843,7 +821,6 @@ Partial Public Class Form1
                                     End If
                                     File.Delete(DBPath + "e-Return Ack\AY-" + strAY + "\" + ToFileNamePart(ZAP.Filename))
                                     infZAP = New System.IO.FileInfo(strFilePathTemp)
-                                    ZAPsize = infZAP.Length
                                     If infZAP.Length > 0 Then
                                         drSearch.Close()
                                         cmdSearch = Nothing
@@ -1019,7 +996,6 @@ Partial Public Class Form1
                                             End If
                                             File.Delete(DBPath + "e-Return Ack\AY-" + strAY + "\" + ToFileNamePart(CAP.Filename))
                                             infCZ = New System.IO.FileInfo(strFilePathTemp)
-                                            CZsize = infCZ.Length
                                             If infCZ.Length > 0 Then
                                                 drSearch.Close()
                                                 cmdSearch = Nothing
@@ -1049,7 +1025,6 @@ Partial Public Class Form1
 
                                             End If
                                             infCP = New System.IO.FileInfo(strFilePathTemp)
-                                            CPsize = infCP.Length
                                             If infCP.Length > 0 Then
                                                 drSearch.Close()
                                                 cmdSearch = Nothing
@@ -1210,7 +1185,6 @@ Partial Public Class Form1
 
                                         End If
                                         infRP = New System.IO.FileInfo(strFilePathTemp)
-                                        RPsize = infRP.Length
                                         If infRP.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -1242,7 +1216,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath + "e-Return Ack\AY-" + strAY + "\" + ToFileNamePart(RZP.Filename))
                                         infRZ = New System.IO.FileInfo(strFilePathTemp)
-                                        RZsize = infRZ.Length
                                         If infRZ.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -1274,7 +1247,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath + "e-Return Ack\AY-" + strAY + "\" + ToFileNamePart(RDP.Filename).Replace(".dat", ".zip"))
                                         infRD = New System.IO.FileInfo(strFilePathTemp)
-                                        RDsize = infRD.Length
                                         If infRD.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -1438,7 +1410,6 @@ Partial Public Class Form1
 
                                         End If
                                         infRC = New System.IO.FileInfo(strFilePathTemp)
-                                        RCsize = infRC.Length
                                         If infRC.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -1470,7 +1441,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(RCZP.Filename))
                                         infRCZ = New System.IO.FileInfo(strFilePathTemp)
-                                        RCZsize = infRCZ.Length
                                         If infRCZ.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -1502,7 +1472,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(RCDP.Filename).Replace(".dat", ".zip"))
                                         infRCD = New System.IO.FileInfo(strFilePathTemp)
-                                        RCDsize = infRCD.Length
                                         If infRCD.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -1684,7 +1653,6 @@ Partial Public Class Form1
 
                                     End If
                                     infOT = New System.IO.FileInfo(strFilePathTemp)
-                                    OTsize = infOT.Length
                                     If infOT.Length > 0 Then
                                         drSearch.Close()
                                         cmdSearch = Nothing

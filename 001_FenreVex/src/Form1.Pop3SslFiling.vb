@@ -138,7 +138,6 @@ Partial Public Class Form1
                                             TPPDF.AddPassword(PDFFilePath, PDFFilePathTemp, UserPassword, OwnerPassword)
                                         End If
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -163,7 +162,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AttachmentFileName(msg))
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -185,7 +183,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AttachmentFileName(msg).Replace(".dat", ".zip"))
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -347,7 +344,6 @@ Partial Public Class Form1
                                             TPPDF.AddPassword(PDFFilePath, PDFFilePathTemp, UserPassword, OwnerPassword)
                                         End If
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -371,7 +367,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AttachmentFileName(msg))
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -393,7 +388,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AttachmentFileName(msg).Replace(".dat", ".zip"))
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -556,7 +550,6 @@ Partial Public Class Form1
                                     End If
                                     File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & AttachmentFileName(msg))
                                     Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                    Dim FileLength As Long = MyFile.Length
                                     If MyFile.Length > 0 Then
                                         readerAssesseeSearch.Close()
                                         cmdAssesseeSearch = Nothing
@@ -727,7 +720,6 @@ Partial Public Class Form1
                                             End If
                                             File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & AttachmentFileName(msg))
                                             Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                            Dim FileLength As Long = MyFile.Length
                                             If MyFile.Length > 0 Then
                                                 readerAssesseeSearch.Close()
                                                 cmdAssesseeSearch = Nothing
@@ -752,7 +744,6 @@ Partial Public Class Form1
                                                 TPPDF.AddPassword(PDFFilePath, PDFFilePathTemp, UserPassword, OwnerPassword)
                                             End If
                                             Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                            Dim FileLength As Long = MyFile.Length
                                             If MyFile.Length > 0 Then
                                                 readerAssesseeSearch.Close()
                                                 cmdAssesseeSearch = Nothing
@@ -909,7 +900,6 @@ Partial Public Class Form1
                                             TPPDF.AddPassword(PDFFilePath, PDFFilePathTemp, UserPassword, OwnerPassword)
                                         End If
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -934,7 +924,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & AttachmentFileName(msg))
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -956,7 +945,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & AttachmentFileName(msg).Replace(".dat", ".zip"))
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -1118,7 +1106,6 @@ Partial Public Class Form1
                                             TPPDF.AddPassword(PDFFilePath, PDFFilePathTemp, UserPassword, OwnerPassword)
                                         End If
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -1143,7 +1130,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AttachmentFileName(msg))
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -1165,7 +1151,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AttachmentFileName(msg).Replace(".dat", ".zip"))
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -1335,7 +1320,6 @@ Partial Public Class Form1
                                         TPPDF.AddPassword(PDFFilePath, PDFFilePathTemp, UserPassword, OwnerPassword)
                                     End If
                                     Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                    Dim FileLength As Long = MyFile.Length
                                     If MyFile.Length > 0 Then
                                         readerAssesseeSearch.Close()
                                         cmdAssesseeSearch = Nothing
