@@ -49,7 +49,7 @@ Partial Public Class Form1
         Dim strReturnDate As String
         Dim strAttachName As String
         Dim intIndex As Integer
-        Dim RK As Integer
+        Dim intRow As Integer
         Dim intLoop As Short
         Dim intPos As Short
         Dim strSearchString As String
@@ -496,12 +496,12 @@ Partial Public Class Form1
 
                 strSearchString = "PAN Like '" + strPAN.Substring(0, 3) + "%' And PAN Like '%" + strPAN.Substring(4, 2) + "'"
                 If dtAssessee.Select(strSearchString).Length > 0 Then
-                    For RK = 0 To (dtAssessee.Select(strSearchString).Length - 1)
-                        lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(RK)("AssesseeNo"))
-                        strPAN = dtAssessee.Select(strSearchString)(RK)("PAN")
+                    For intRow = 0 To (dtAssessee.Select(strSearchString).Length - 1)
+                        lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(intRow)("AssesseeNo"))
+                        strPAN = dtAssessee.Select(strSearchString)(intRow)("PAN")
 
-                        strDOB = IIf(IsDBNull(dtAssessee.Select(strSearchString)(RK)("Date_of_Birth")), "", dtAssessee.Select(strSearchString)(RK)("Date_of_Birth"))
-                        strAssesseeName = dtAssessee.Select(strSearchString)(RK)("Assessee_Name")
+                        strDOB = IIf(IsDBNull(dtAssessee.Select(strSearchString)(intRow)("Date_of_Birth")), "", dtAssessee.Select(strSearchString)(intRow)("Date_of_Birth"))
+                        strAssesseeName = dtAssessee.Select(strSearchString)(intRow)("Assessee_Name")
                         ' Same birth-date rule as in the first branch: a candidate without one
                         ' gets no row.
                         If strDOB = "" Then Continue For
@@ -739,12 +739,12 @@ Partial Public Class Form1
                 strReceiptDate = CDate(strInfo).ToString("dd-MM-yyyy")
                 strSearchString = MaskedPanFilter(strPAN)
                 If dtAssessee.Select(strSearchString).Length > 0 Then
-                    For RK = 0 To (dtAssessee.Select(strSearchString).Length - 1)
-                        lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(RK)("AssesseeNo"))
-                        strPAN = dtAssessee.Select(strSearchString)(RK)("PAN")
+                    For intRow = 0 To (dtAssessee.Select(strSearchString).Length - 1)
+                        lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(intRow)("AssesseeNo"))
+                        strPAN = dtAssessee.Select(strSearchString)(intRow)("PAN")
 
-                        strDOB = IIf(IsDBNull(dtAssessee.Select(strSearchString)(RK)("Date_of_Birth")), "", dtAssessee.Select(strSearchString)(RK)("Date_of_Birth"))
-                        strAssesseeName = dtAssessee.Select(strSearchString)(RK)("Assessee_Name")
+                        strDOB = IIf(IsDBNull(dtAssessee.Select(strSearchString)(intRow)("Date_of_Birth")), "", dtAssessee.Select(strSearchString)(intRow)("Date_of_Birth"))
+                        strAssesseeName = dtAssessee.Select(strSearchString)(intRow)("Assessee_Name")
                         If strDOB = "" Then Continue For
                         If strAY <> "" Then
                             ' AckNo joins the duplicate key, so two acknowledgements for the same
