@@ -30,7 +30,7 @@ Partial Public Class Form1
         Dim lngAssesseeNo As Long
         Dim varTemp As Object
         Dim cmd As New OleDbCommand
-        Dim cmdSearch As New OleDbCommand
+        Dim cmdSearch As OleDbCommand
         Dim drSearch As OleDbDataReader
         Dim strMailSubject As String
         Dim strURN As String
@@ -44,153 +44,101 @@ Partial Public Class Form1
         Dim parts() As String
         Dim strAssesseeName As String
         Dim strTitle As String = ""
-        Dim strMailAddress As String
         Dim strPassword As String
         Dim strReceiptDate As String
         Dim strReturnDate As String
         Dim strAttachName As String
-        Dim ay As Integer
-        Dim RK As Integer
+        Dim intIndex As Integer
+        Dim intRow As Integer
         Dim intLoop As Short
         Dim intPos As Short
         Dim strSearchString As String
 
-        Dim blnP As SmtPop.MimeAttachment
         Dim myStream As System.IO.MemoryStream
-        Dim binFw As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim fs As System.IO.FileStream
         Dim infP As System.IO.FileInfo
-        Dim fsize As Long
         Dim ZP As SmtPop.MimeAttachment
         Dim myzStream As System.IO.MemoryStream
-        Dim binZw As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim zs As System.IO.FileStream
         Dim infZ As System.IO.FileInfo
-        Dim zsize As Long
         Dim DP As SmtPop.MimeAttachment
         Dim myDStream As System.IO.MemoryStream
-        Dim binDw As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim Ds As System.IO.FileStream
         Dim infD As System.IO.FileInfo
-        Dim Dsize As Long
-        Dim PBP As SmtPop.MimeAttachment
         Dim myPBStream As System.IO.MemoryStream
-        Dim binPBw As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim PBs As System.IO.FileStream
 
-        Dim BL As SmtPop.MimeAttachment
         Dim BS As System.IO.MemoryStream
-        Dim binBS As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim BFS As System.IO.FileStream
         Dim infBL As System.IO.FileInfo
-        Dim BLsize As Long
         Dim ZFP As SmtPop.MimeAttachment
         Dim ZFS As System.IO.MemoryStream
-        Dim binZFW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim ZFSS As System.IO.FileStream
         Dim infZF As System.IO.FileInfo
-        Dim ZFsize As Long
         Dim DVP As SmtPop.MimeAttachment
         Dim DVS As System.IO.MemoryStream
-        Dim binDVW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim DVSS As System.IO.FileStream
         Dim infDV As System.IO.FileInfo
-        Dim DVsize As Long
-        Dim IP As SmtPop.MimeAttachment
         Dim IMS As System.IO.MemoryStream
-        Dim binIW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim IFS As System.IO.FileStream
 
         Dim ZAP As SmtPop.MimeAttachment
         Dim ZACKS As System.IO.MemoryStream
-        Dim binZACKW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim ZACKSS As System.IO.FileStream
         Dim infZAP As System.IO.FileInfo
-        Dim ZAPsize As Long
-        Dim ZZP As SmtPop.MimeAttachment
         Dim myACKAStream As System.IO.MemoryStream
-        Dim binACKAW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim ACKAs As System.IO.FileStream
 
         Dim CAP As SmtPop.MimeAttachment
         Dim CZS As System.IO.MemoryStream
-        Dim binCZW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim CZFS As System.IO.FileStream
         Dim infCZ As System.IO.FileInfo
-        Dim CZsize As Long
         Dim CPS As System.IO.MemoryStream
-        Dim binCPW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim CPFS As System.IO.FileStream
         Dim infCP As System.IO.FileInfo
-        Dim CPsize As Long
         Dim CES As System.IO.MemoryStream
-        Dim binCEW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim CEFS As System.IO.FileStream
 
-        Dim RP As SmtPop.MimeAttachment
         Dim RPS As System.IO.MemoryStream
-        Dim binRPW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim RPFS As System.IO.FileStream
         Dim infRP As System.IO.FileInfo
-        Dim RPsize As Long
         Dim RZP As SmtPop.MimeAttachment
         Dim RZS As System.IO.MemoryStream
-        Dim binRZW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim RZFS As System.IO.FileStream
         Dim infRZ As System.IO.FileInfo
-        Dim RZsize As Long
         Dim RDP As SmtPop.MimeAttachment
         Dim RDS As System.IO.MemoryStream
-        Dim binRDW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim RDFS As System.IO.FileStream
         Dim infRD As System.IO.FileInfo
-        Dim RDsize As Long
-        Dim REP As SmtPop.MimeAttachment
         Dim RES As System.IO.MemoryStream
-        Dim binREW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim REFS As System.IO.FileStream
 
-        Dim RCP As SmtPop.MimeAttachment
         Dim RCS As System.IO.MemoryStream
-        Dim binRCW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim RCFS As System.IO.FileStream
         Dim infRC As System.IO.FileInfo
-        Dim RCsize As Long
         Dim RCZP As SmtPop.MimeAttachment
         Dim RCZS As System.IO.MemoryStream
-        Dim binRCZW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim RCZFS As System.IO.FileStream
         Dim infRCZ As System.IO.FileInfo
-        Dim RCZsize As Long
         Dim RCDP As SmtPop.MimeAttachment
         Dim RCDS As System.IO.MemoryStream
-        Dim binRCDW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim RCDFS As System.IO.FileStream
         Dim infRCD As System.IO.FileInfo
-        Dim RCDsize As Long
-        Dim RCEP As SmtPop.MimeAttachment
         Dim RCES As System.IO.MemoryStream
-        Dim binRCEW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim RCEFS As System.IO.FileStream
 
-        Dim OTP As SmtPop.MimeAttachment
         Dim OTS As System.IO.MemoryStream
-        Dim binOTW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim OTFS As System.IO.FileStream
         Dim infOT As System.IO.FileInfo
-        Dim OTsize As Long
-        Dim OTEP As SmtPop.MimeAttachment
         Dim OTES As System.IO.MemoryStream
-        Dim binOTEW As System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Dim OTEFS As System.IO.FileStream
 
-        strMailAddress = msg.m_header
-        Dim arrEmailAddress As String() = strMailAddress.Split(New Char() {";"c})
+        Dim arrHeaderParts As String() = msg.m_header.Split(New Char() {";"c})
 
         ' msg.m_header is split on ';', and the first 17 characters after the first ';' must parse
         ' with CDate. A header without ';', or with a shorter second part, fails here and ends up
         ' in ErrHandler.
-        strInfo = arrEmailAddress(1).Substring(0, 17)
+        strInfo = arrHeaderParts(1).Substring(0, 17)
 
         ' Only mails strictly later than mskSearchDate are processed. A mail at exactly that
         ' moment is ignored like older ones, with no row and no file.
@@ -241,17 +189,17 @@ Partial Public Class Form1
                 ' is a candidate. Each Select call re-runs the filter; the index lines up with the
                 ' same row only while dtAssessee is not changed inside the loop.
                 If dtAssessee.Select(strSearchString).Length > 0 Then
-                    For ay = 0 To (dtAssessee.Select(strSearchString).Length - 1)
+                    For intIndex = 0 To (dtAssessee.Select(strSearchString).Length - 1)
                         ' Val gives 0 when AssesseeNo is not numeric text, so such a row is filed
                         ' under number 0.
-                        lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(ay)("AssesseeNo"))
+                        lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(intIndex)("AssesseeNo"))
                         ' From here on strPAN is the full PAN from the master row. The duplicate
                         ' check, the file names and the password all use it rather than the masked
                         ' text from the mail.
-                        strPAN = dtAssessee.Select(strSearchString)(ay)("PAN")
+                        strPAN = dtAssessee.Select(strSearchString)(intIndex)("PAN")
 
-                        strDOB = IIf(IsDBNull(dtAssessee.Select(strSearchString)(ay)("Date_of_Birth")), "", dtAssessee.Select(strSearchString)(ay)("Date_of_Birth"))
-                        strAssesseeName = dtAssessee.Select(strSearchString)(ay)("Assessee_Name")
+                        strDOB = IIf(IsDBNull(dtAssessee.Select(strSearchString)(intIndex)("Date_of_Birth")), "", dtAssessee.Select(strSearchString)(intIndex)("Date_of_Birth"))
+                        strAssesseeName = dtAssessee.Select(strSearchString)(intIndex)("Assessee_Name")
                         ' A candidate without a birth date gets no row and no file. If every
                         ' candidate lacks one, the mail leaves no trace at all.
                         If strDOB = "" Then Continue For
@@ -321,12 +269,9 @@ Partial Public Class Form1
                                     ' a file.
                                     If (msg.Attachments(1)).Filename.EndsWith(".pdf") Then
 
-                                        blnP = msg.Attachments(1) 'get the first attachment
-
                                         ' MemoryStream.WriteTo copies the whole buffer, whatever
                                         ' the current stream position.
                                         myStream = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binFw = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         fs = System.IO.File.Create(strFilePath)
@@ -353,7 +298,6 @@ Partial Public Class Form1
                                         ' does not exist, FileInfo.Length throws and the method
                                         ' ends in ErrHandler.
                                         infP = New System.IO.FileInfo(strFilePathTemp)
-                                        fsize = infP.Length
                                         ' A non-empty protected file ends the candidate loop, so
                                         ' at most one client receives the document. The reader is
                                         ' closed here because Exit For skips the close at the
@@ -376,7 +320,6 @@ Partial Public Class Form1
                                         ZP = msg.Attachments(1) 'get the first attachment
 
                                         myzStream = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binZw = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         zs = System.IO.File.OpenWrite(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(ZP.Filename))
@@ -402,7 +345,6 @@ Partial Public Class Form1
                                         ' the protected copy both stay in the folder.
                                         File.Delete(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(ZP.Filename))
                                         infZ = New System.IO.FileInfo(strFilePathTemp)
-                                        zsize = infZ.Length
                                         If infZ.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -419,7 +361,6 @@ Partial Public Class Form1
                                         DP = msg.Attachments(1) 'get the first attachment
 
                                         myDStream = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binDw = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         Ds = System.IO.File.OpenWrite(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(DP.Filename).Replace(".dat", ".zip"))
@@ -440,7 +381,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(DP.Filename).Replace(".dat", ".zip"))
                                         infD = New System.IO.FileInfo(strFilePathTemp)
-                                        Dsize = infD.Length
                                         If infD.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -511,10 +451,7 @@ Partial Public Class Form1
 
                             If Dir(strFilePath) = "" Then
 
-                                PBP = msg.Attachments(1) 'get the first attachment
-
                                 myPBStream = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                binPBw = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                 'open the file at location specified
                                 PBs = System.IO.File.OpenWrite(strFilePath)
@@ -544,13 +481,13 @@ Partial Public Class Form1
                 ' Here the masked PAN comes from the body: ten characters starting three before
                 ' the first lowercase "xxxxx". For "ABCxxxxx9Z" this gives "ABC%9Z". Without
                 ' "xxxxx" the start becomes -4 and Substring throws.
-                ay = (varTemp.ToString.IndexOf("xxxxx")) - 3
-                strPAN = Microsoft.VisualBasic.Replace(varTemp.ToString.Substring(ay, 10), "xxxxx", "%")
+                intIndex = (varTemp.ToString.IndexOf("xxxxx")) - 3
+                strPAN = Microsoft.VisualBasic.Replace(varTemp.ToString.Substring(intIndex, 10), "xxxxx", "%")
                 ' Skips "Year" and one more character, then keeps four. If "Year" is absent,
                 ' IndexOf gives -1, and characters 4 to 7 of the body are used as the AY without
                 ' any error.
-                ay = varTemp.ToString.IndexOf("Year") + 5
-                strAY = varTemp.ToString.Substring(ay, 4)
+                intIndex = varTemp.ToString.IndexOf("Year") + 5
+                strAY = varTemp.ToString.Substring(intIndex, 4)
                 strAY = ToFileNamePart(strAY)
 
                 strBirthDate = varTemp.ToString.Substring(5, 6)
@@ -559,12 +496,12 @@ Partial Public Class Form1
 
                 strSearchString = "PAN Like '" + strPAN.Substring(0, 3) + "%' And PAN Like '%" + strPAN.Substring(4, 2) + "'"
                 If dtAssessee.Select(strSearchString).Length > 0 Then
-                    For RK = 0 To (dtAssessee.Select(strSearchString).Length - 1)
-                        lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(RK)("AssesseeNo"))
-                        strPAN = dtAssessee.Select(strSearchString)(RK)("PAN")
+                    For intRow = 0 To (dtAssessee.Select(strSearchString).Length - 1)
+                        lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(intRow)("AssesseeNo"))
+                        strPAN = dtAssessee.Select(strSearchString)(intRow)("PAN")
 
-                        strDOB = IIf(IsDBNull(dtAssessee.Select(strSearchString)(RK)("Date_of_Birth")), "", dtAssessee.Select(strSearchString)(RK)("Date_of_Birth"))
-                        strAssesseeName = dtAssessee.Select(strSearchString)(RK)("Assessee_Name")
+                        strDOB = IIf(IsDBNull(dtAssessee.Select(strSearchString)(intRow)("Date_of_Birth")), "", dtAssessee.Select(strSearchString)(intRow)("Date_of_Birth"))
+                        strAssesseeName = dtAssessee.Select(strSearchString)(intRow)("Assessee_Name")
                         ' Same birth-date rule as in the first branch: a candidate without one
                         ' gets no row.
                         If strDOB = "" Then Continue For
@@ -612,10 +549,7 @@ Partial Public Class Form1
                                 If Dir(strFilePathTemp) = "" Then
                                     If (msg.Attachments(1)).Filename.EndsWith(".pdf") Then
 
-                                        BL = msg.Attachments(1) 'get the first attachment
-
                                         BS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binBS = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         BFS = System.IO.File.Create(strFilePath)
@@ -632,7 +566,6 @@ Partial Public Class Form1
 
                                         End If
                                         infBL = New System.IO.FileInfo(strFilePathTemp)
-                                        BLsize = infBL.Length
                                         If infBL.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -644,7 +577,6 @@ Partial Public Class Form1
                                         ZFP = msg.Attachments(1) 'get the first attachment
 
                                         ZFS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binZFW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         ZFSS = System.IO.File.OpenWrite(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(ZFP.Filename))
@@ -665,7 +597,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(ZFP.Filename))
                                         infZF = New System.IO.FileInfo(strFilePathTemp)
-                                        ZFsize = infZF.Length
                                         If infZF.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -678,7 +609,6 @@ Partial Public Class Form1
                                         DVP = msg.Attachments(1) 'get the first attachment
 
                                         DVS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binDVW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         DVSS = System.IO.File.OpenWrite(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(DVP.Filename).Replace(".dat", ".zip"))
@@ -699,7 +629,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(DVP.Filename).Replace(".dat", ".zip"))
                                         infDV = New System.IO.FileInfo(strFilePathTemp)
-                                        DVsize = infDV.Length
                                         If infDV.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -762,10 +691,7 @@ Partial Public Class Form1
 
                             If Dir(strFilePath) = "" Then
 
-                                IP = msg.Attachments(1) 'get the first attachment
-
                                 IMS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                binIW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                 'open the file at location specified
                                 IFS = System.IO.File.OpenWrite(strFilePath)
@@ -813,12 +739,12 @@ Partial Public Class Form1
                 strReceiptDate = CDate(strInfo).ToString("dd-MM-yyyy")
                 strSearchString = MaskedPanFilter(strPAN)
                 If dtAssessee.Select(strSearchString).Length > 0 Then
-                    For RK = 0 To (dtAssessee.Select(strSearchString).Length - 1)
-                        lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(RK)("AssesseeNo"))
-                        strPAN = dtAssessee.Select(strSearchString)(RK)("PAN")
+                    For intRow = 0 To (dtAssessee.Select(strSearchString).Length - 1)
+                        lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(intRow)("AssesseeNo"))
+                        strPAN = dtAssessee.Select(strSearchString)(intRow)("PAN")
 
-                        strDOB = IIf(IsDBNull(dtAssessee.Select(strSearchString)(RK)("Date_of_Birth")), "", dtAssessee.Select(strSearchString)(RK)("Date_of_Birth"))
-                        strAssesseeName = dtAssessee.Select(strSearchString)(RK)("Assessee_Name")
+                        strDOB = IIf(IsDBNull(dtAssessee.Select(strSearchString)(intRow)("Date_of_Birth")), "", dtAssessee.Select(strSearchString)(intRow)("Date_of_Birth"))
+                        strAssesseeName = dtAssessee.Select(strSearchString)(intRow)("Assessee_Name")
                         If strDOB = "" Then Continue For
                         If strAY <> "" Then
                             ' AckNo joins the duplicate key, so two acknowledgements for the same
@@ -873,7 +799,6 @@ Partial Public Class Form1
                                     ZAP = msg.Attachments(1) 'get the first attachment
 
                                     ZACKS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                    binZACKW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                     'open the file at location specified
                                     ZACKSS = System.IO.File.OpenWrite(DBPath + "e-Return Ack\AY-" + strAY + "\" + ToFileNamePart(ZAP.Filename))
@@ -896,7 +821,6 @@ Partial Public Class Form1
                                     End If
                                     File.Delete(DBPath + "e-Return Ack\AY-" + strAY + "\" + ToFileNamePart(ZAP.Filename))
                                     infZAP = New System.IO.FileInfo(strFilePathTemp)
-                                    ZAPsize = infZAP.Length
                                     If infZAP.Length > 0 Then
                                         drSearch.Close()
                                         cmdSearch = Nothing
@@ -958,10 +882,7 @@ Partial Public Class Form1
                             strFilePath = DBPath + "e-Return Ack\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Ack-" + ToFileNamePart(strPAN) + "-" + strReceiptDate + ".zip"
 
                             If Dir(strFilePath) = "" Then
-                                ZZP = msg.Attachments(1) 'get the first attachment
-
                                 myACKAStream = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                binACKAW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                 ACKAs = System.IO.File.OpenWrite(strFilePath)
                                 myACKAStream.WriteTo(ACKAs)
@@ -1055,7 +976,6 @@ Partial Public Class Form1
                                         ' leaves the row without a file.
                                         If (msg.Attachments(1)).Filename.EndsWith(".zip") Then
                                             CZS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                            binCZW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                             'open the file at location specified
                                             CZFS = System.IO.File.OpenWrite(DBPath + "e-Return Ack\AY-" + strAY + "\" + ToFileNamePart(CAP.Filename))
@@ -1076,7 +996,6 @@ Partial Public Class Form1
                                             End If
                                             File.Delete(DBPath + "e-Return Ack\AY-" + strAY + "\" + ToFileNamePart(CAP.Filename))
                                             infCZ = New System.IO.FileInfo(strFilePathTemp)
-                                            CZsize = infCZ.Length
                                             If infCZ.Length > 0 Then
                                                 drSearch.Close()
                                                 cmdSearch = Nothing
@@ -1086,7 +1005,6 @@ Partial Public Class Form1
                                             End If
                                         ElseIf (msg.Attachments(1)).Filename.EndsWith(".pdf") Then
                                             CPS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                            binCPW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                             'open the file at location specified
                                             CPFS = System.IO.File.Create(strFilePath)
@@ -1107,7 +1025,6 @@ Partial Public Class Form1
 
                                             End If
                                             infCP = New System.IO.FileInfo(strFilePathTemp)
-                                            CPsize = infCP.Length
                                             If infCP.Length > 0 Then
                                                 drSearch.Close()
                                                 cmdSearch = Nothing
@@ -1169,7 +1086,6 @@ Partial Public Class Form1
                                 ' whatever its type.
                                 If Dir(strFilePath) = "" Then
                                     CES = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                    binCEW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                     CEFS = System.IO.File.OpenWrite(strFilePath)
                                     CES.WriteTo(CEFS)
@@ -1249,10 +1165,7 @@ Partial Public Class Form1
                                 strFilePathTemp = DBPath + "e-Return Ack\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Receipt-" + strPAN + "-" + strReceiptDate + ".pdf"
                                 If Dir(strFilePathTemp) = "" Then
                                     If (msg.Attachments(1)).Filename.EndsWith(".pdf") Then
-                                        RP = msg.Attachments(1) 'get the first attachment
-
                                         RPS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binRPW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         RPFS = System.IO.File.Create(strFilePath)
@@ -1272,7 +1185,6 @@ Partial Public Class Form1
 
                                         End If
                                         infRP = New System.IO.FileInfo(strFilePathTemp)
-                                        RPsize = infRP.Length
                                         If infRP.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -1284,7 +1196,6 @@ Partial Public Class Form1
                                         RZP = msg.Attachments(1) 'get the first attachment
 
                                         RZS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binRZW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         RZFS = System.IO.File.OpenWrite(DBPath + "e-Return Ack\AY-" + strAY + "\" + ToFileNamePart(RZP.Filename))
@@ -1305,7 +1216,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath + "e-Return Ack\AY-" + strAY + "\" + ToFileNamePart(RZP.Filename))
                                         infRZ = New System.IO.FileInfo(strFilePathTemp)
-                                        RZsize = infRZ.Length
                                         If infRZ.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -1317,7 +1227,6 @@ Partial Public Class Form1
                                         RDP = msg.Attachments(1) 'get the first attachment
 
                                         RDS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binRDW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         RDFS = System.IO.File.OpenWrite(DBPath + "e-Return Ack\AY-" + strAY + "\" + ToFileNamePart(RDP.Filename).Replace(".dat", ".zip"))
@@ -1338,7 +1247,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath + "e-Return Ack\AY-" + strAY + "\" + ToFileNamePart(RDP.Filename).Replace(".dat", ".zip"))
                                         infRD = New System.IO.FileInfo(strFilePathTemp)
-                                        RDsize = infRD.Length
                                         If infRD.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -1394,10 +1302,7 @@ Partial Public Class Form1
                             ' Written unprotected to a .pdf name, whatever the attachment's type.
                             strFilePath = DBPath + "e-Return Ack\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Receipt-" + ToFileNamePart(strPAN) + "-" + strReceiptDate + ".pdf"
                             If Dir(strFilePath) = "" Then
-                                REP = msg.Attachments(1) 'get the first attachment
-
                                 RES = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                binREW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                 'open the file at location specified
                                 REFS = System.IO.File.OpenWrite(strFilePath)
@@ -1486,10 +1391,7 @@ Partial Public Class Form1
                                 ' Checks the protected copy, as in the acknowledgement branches.
                                 If Dir(strFilePathTemp) = "" Then
                                     If (msg.Attachments(1)).Filename.EndsWith(".pdf") Then
-                                        RCP = msg.Attachments(1) 'get the first attachment
-
                                         RCS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binRCW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         RCFS = System.IO.File.Create(strFilePath)
@@ -1508,7 +1410,6 @@ Partial Public Class Form1
 
                                         End If
                                         infRC = New System.IO.FileInfo(strFilePathTemp)
-                                        RCsize = infRC.Length
                                         If infRC.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -1520,7 +1421,6 @@ Partial Public Class Form1
                                         RCZP = msg.Attachments(1) 'get the first attachment
 
                                         RCZS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binRCZW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         RCZFS = System.IO.File.OpenWrite(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(RCZP.Filename))
@@ -1541,7 +1441,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(RCZP.Filename))
                                         infRCZ = New System.IO.FileInfo(strFilePathTemp)
-                                        RCZsize = infRCZ.Length
                                         If infRCZ.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -1553,7 +1452,6 @@ Partial Public Class Form1
                                         RCDP = msg.Attachments(1) 'get the first attachment
 
                                         RCDS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                        binRCDW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                         'open the file at location specified
                                         RCDFS = System.IO.File.OpenWrite(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(RCDP.Filename).Replace(".dat", ".zip"))
@@ -1574,7 +1472,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + ToFileNamePart(RCDP.Filename).Replace(".dat", ".zip"))
                                         infRCD = New System.IO.FileInfo(strFilePathTemp)
-                                        RCDsize = infRCD.Length
                                         If infRCD.Length > 0 Then
                                             drSearch.Close()
                                             cmdSearch = Nothing
@@ -1636,10 +1533,7 @@ Partial Public Class Form1
                             strFilePath = DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Intimation154-" + ToFileNamePart(strPAN) + "-" + strAY + ".pdf"
                             strFilePathTemp = DBPath + "Document Manager\Intimation\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Intimation154-" + ToFileNamePart(strPAN) + "-" + strReceiptDate + ".pdf"
                             If Dir(strFilePathTemp) = "" Then
-                                RCEP = msg.Attachments(1) 'get the first attachment
-
                                 RCES = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                binRCEW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                 'open the file at location specified
                                 RCEFS = System.IO.File.OpenWrite(strFilePathTemp)
@@ -1695,12 +1589,12 @@ Partial Public Class Form1
                 ' "ABC%9Z" still gives "PAN Like 'ABC%' And PAN Like '%9Z'".
                 strSearchString = "PAN Like '" + strPAN.Substring(0, 3) + "%' And PAN Like '%" + Microsoft.VisualBasic.Right(strPAN, 2) + "'"
                 If dtAssessee.Select(strSearchString).Length > 0 Then
-                    For ay = 0 To (dtAssessee.Select(strSearchString).Length - 1)
-                        lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(ay)("AssesseeNo"))
-                        strPAN = dtAssessee.Select(strSearchString)(ay)("PAN")
+                    For intIndex = 0 To (dtAssessee.Select(strSearchString).Length - 1)
+                        lngAssesseeNo = Val(dtAssessee.Select(strSearchString)(intIndex)("AssesseeNo"))
+                        strPAN = dtAssessee.Select(strSearchString)(intIndex)("PAN")
 
-                        strDOB = IIf(IsDBNull(dtAssessee.Select(strSearchString)(ay)("Date_of_Birth")), "", dtAssessee.Select(strSearchString)(ay)("Date_of_Birth"))
-                        strAssesseeName = dtAssessee.Select(strSearchString)(ay)("Assessee_Name")
+                        strDOB = IIf(IsDBNull(dtAssessee.Select(strSearchString)(intIndex)("Date_of_Birth")), "", dtAssessee.Select(strSearchString)(intIndex)("Date_of_Birth"))
+                        strAssesseeName = dtAssessee.Select(strSearchString)(intIndex)("Assessee_Name")
                         If strDOB = "" Then Continue For
                         If strAY <> "" Then
                             strSql = "Select * From [Assessee Document Manager] Where  PAN =? And ReceiptDate =? And MailType ='Others' And AY =?"
@@ -1742,10 +1636,7 @@ Partial Public Class Form1
                                 ' The check is on the protected copy, and the attachment is
                                 ' written to a .pdf name whatever its type.
                                 If Dir(strFilePathTemp) = "" Then
-                                    OTP = msg.Attachments(1) 'get the first attachment
-
                                     OTS = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                    binOTW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                     'open the file at location specified
                                     OTFS = System.IO.File.Create(strFilePath)
@@ -1762,7 +1653,6 @@ Partial Public Class Form1
 
                                     End If
                                     infOT = New System.IO.FileInfo(strFilePathTemp)
-                                    OTsize = infOT.Length
                                     If infOT.Length > 0 Then
                                         drSearch.Close()
                                         cmdSearch = Nothing
@@ -1820,10 +1710,7 @@ Partial Public Class Form1
                             End If
                             strFilePath = DBPath + "Document Manager\Others\AY-" + strAY + "\" + lngAssesseeNo.ToString + "-Others-" + ToFileNamePart(strPAN) + "-" + strReceiptDate + ".pdf"
                             If Dir(strFilePath) = "" Then
-                                OTEP = msg.Attachments(1) 'get the first attachment
-
                                 OTES = msg.Attachments(1).GetStream 'create an IO.Stream to hold the data
-                                binOTEW = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
 
                                 'open the file at location specified
                                 OTEFS = System.IO.File.OpenWrite(strFilePath)

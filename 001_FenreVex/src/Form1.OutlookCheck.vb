@@ -57,7 +57,7 @@ Partial Public Class Form1
                                 For ichk = 0 To strAdd.Length - 1
                                     ' This comparison is trimmed but case-sensitive; blank entries
                                     ' from stray commas are skipped.
-                                    If mail.SenderEmailAddress.ToString.Trim = strAdd(ichk).Trim And strAdd(ichk).Trim <> "" Then
+                                    If mail.SenderEmailAddress.Trim = strAdd(ichk).Trim And strAdd(ichk).Trim <> "" Then
                                         CheckIntimationAndAcknowledgement(mail)
                                     End If
                                 Next
@@ -99,7 +99,7 @@ Exit_Proc:
 Err_trap:
         Resume Exit_Proc
     End Sub
-    Private Sub CheckMail2()
+    Private Sub CheckOutlookMail()
         On Error GoTo Err_trap
         If blnManualRun = True Then
             MsgBox("Mail checking startted ...Please wait", MsgBoxStyle.Information + MsgBoxStyle.OkCancel)
@@ -146,7 +146,7 @@ Err_trap:
                     If Not IsNothing(strAdd) Then
                         For ichk = 0 To strAdd.Length - 1
                             ' Unlike the recursive scan, this comparison ignores case.
-                            If mail.SenderEmailAddress.ToString.Trim.ToLower = strAdd(ichk).Trim.ToLower And strAdd(ichk).Trim.ToLower <> "" Then
+                            If mail.SenderEmailAddress.Trim.ToLower = strAdd(ichk).Trim.ToLower And strAdd(ichk).Trim.ToLower <> "" Then
                                 CheckIntimationAndAcknowledgement(mail)
                             End If
                         Next
@@ -159,13 +159,12 @@ Err_trap:
         If blnManualRun = True Then
             MsgBox("Checking Mail Completed Successfully", MsgBoxStyle.Information)
         End If
-        Dim cmdMax As OleDbCommand
+        Dim cmdUpdate As OleDbCommand
         ' There is no WHERE clause, so every DocumentSetting row gets today's date, written as
         ' day/month/year text. cnAssessee must already be open.
         strSql = "Update DocumentSetting Set SearchDate='" & Date.Today.ToString("dd/MM/yyyy") & "'"
-        cmdMax = New OleDbCommand
-        cmdMax = New OleDbCommand(strSql, cnAssessee)
-        cmdMax.ExecuteNonQuery()
+        cmdUpdate = New OleDbCommand(strSql, cnAssessee)
+        cmdUpdate.ExecuteNonQuery()
 
         ' After logoff, End terminates the whole process, so Exit Sub is never reached.
         oNs.Logoff()
@@ -177,7 +176,7 @@ Err_trap:
         If Not IsNothing(oNs) Then oNs.Logoff()
     End Sub
     Private Sub btnCheckMail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCheckMail.Click
-        CheckMail2()
+        CheckOutlookMail()
 
     End Sub
     ''' <summary>

@@ -14,28 +14,28 @@ Partial Public Class Form1
 
     Private Sub CheckIntimationAndAcknowledgementPop3SSL(ByVal msg As OpenPop.Mime.Message)
 
-        On Error GoTo L1
+        On Error GoTo err_Handler
         Dim AssessName As String
 
         Dim PAN As String
-        Dim DOB As Object
+        Dim MailBody As Object
         Dim DateOfBirth As String
         Dim Body As String
-        Dim AckNoIndex As Integer
+        Dim TextIndex As Integer
         Dim AckNo As String
-        Dim ReceiptNo As String
+        Dim ReceiptDate As String
         Dim MailSubject As String
         Dim AY As String
         Dim AssesseeNoNew As Long
         Dim cmdAssessee As New OleDb.OleDbCommand
-        Dim cmdAssesseeSearch As New OleDb.OleDbCommand
+        Dim cmdAssesseeSearch As OleDb.OleDbCommand
         Dim readerAssesseeSearch As OleDb.OleDbDataReader
         Dim PDFFilePath As String
-        Dim ITRVReceiptNo As String
+        Dim ReturnDate As String
         Dim ITRVFileName As String
 
 
-        Dim PANExplit() As String
+        Dim Parts() As String
         Dim DOBDDMMMYYYY As String
         Dim PANNumber As String
         Dim OwnerPassword As String
@@ -44,12 +44,12 @@ Partial Public Class Form1
 
         OwnerPassword = ""
 
-        Dim attachment As OpenPop.Mime.MessagePart
-        Dim Space() As String
+        Dim PlainTextPart As OpenPop.Mime.MessagePart
+        Dim SubjectWords() As String
 
 
-        attachment = msg.FindFirstPlainTextVersion()
-        Body = attachment.GetBodyAsText
+        PlainTextPart = msg.FindFirstPlainTextVersion()
+        Body = PlainTextPart.GetBodyAsText
 
         If msg.Headers.DateSent > CDate(mskSearchDate.Text) Then
 
@@ -67,13 +67,13 @@ Partial Public Class Form1
 
 
                 'retrival of PAN
-                Space = Split(MailSubject, " ")
-                PAN = Replace(Space(5).ToUpper, "XXXXX", "%")
+                SubjectWords = Split(MailSubject, " ")
+                PAN = Replace(SubjectWords(5).ToUpper, "XXXXX", "%")
                 AY = Microsoft.VisualBasic.Right(MailSubject, 7).Substring(0, 4)
 
-                DOB = Body
-                DOBDDMMMYYYY = DOB.ToString.Substring(5, 6)
-                ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
+                MailBody = Body
+                DOBDDMMMYYYY = MailBody.ToString.Substring(5, 6)
+                ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
                 If dtAssessee.Select("PAN Like '" & PAN.Substring(0, 3) & "%' And PAN Like '%" & PAN.Substring(4, 2) & "'").Length > 0 Then
                     For i As Integer = 0 To (dtAssessee.Select("PAN Like '" & PAN.Substring(0, 3) & "%' And PAN Like '%" & PAN.Substring(4, 2) & "'").Length - 1)
@@ -95,7 +95,7 @@ Partial Public Class Form1
 
                         cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         cmdAssesseeSearch.Parameters.AddWithValue("@MailType", MailSubject.Substring(0, 21).ToString)
                         If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                         readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
@@ -106,7 +106,7 @@ Partial Public Class Form1
                             cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                             cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                             cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                             cmdAssessee.Parameters.AddWithValue("@MailType", MailSubject.Substring(0, 21).ToString)
                             cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                             cmdAssessee.Parameters.AddWithValue("@AY", AY)
@@ -125,7 +125,7 @@ Partial Public Class Form1
                                     Directory.CreateDirectory(DBPath & "Document Manager\Intimation\AY-" & AY)
                                 End If
                                 PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation-" & PANNumber & "-" & AY & ".pdf"
-                                Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                                Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation-" & PANNumber & "-" & ReceiptDate & ".pdf"
                                 If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     If msg.FindAllAttachments.Item(0).FileName.EndsWith(".pdf") = True Then
                                         Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
@@ -138,7 +138,6 @@ Partial Public Class Form1
                                             TPPDF.AddPassword(PDFFilePath, PDFFilePathTemp, UserPassword, OwnerPassword)
                                         End If
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -163,7 +162,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AttachmentFileName(msg))
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -185,7 +183,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AttachmentFileName(msg).Replace(".dat", ".zip"))
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -204,7 +201,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = ToFileNamePart(Space(5))
+                    PANNumber = ToFileNamePart(SubjectWords(5))
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
@@ -219,7 +216,7 @@ Partial Public Class Form1
 
                     cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                     cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                     cmdAssesseeSearch.Parameters.AddWithValue("@MailType", MailSubject.Substring(0, 21).ToString)
                     If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                     readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
@@ -230,7 +227,7 @@ Partial Public Class Form1
                         cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                         cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         cmdAssessee.Parameters.AddWithValue("@MailType", MailSubject.Substring(0, 21).ToString)
                         cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                         cmdAssessee.Parameters.AddWithValue("@AY", AY)
@@ -248,7 +245,7 @@ Partial Public Class Form1
                             If Not Directory.Exists(DBPath & "Document Manager\Intimation\AY-" & AY) Then
                                 Directory.CreateDirectory(DBPath & "Document Manager\Intimation\AY-" & AY)
                             End If
-                            PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                            PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation-" & PANNumber & "-" & ReceiptDate & ".pdf"
                             If Dir(PDFFilePath, FileAttribute.Normal) = "" Then
                                 Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
                                 msg.FindAllAttachments.Item(0).Save(PDFFileStream)
@@ -275,16 +272,16 @@ Partial Public Class Form1
                 MailSubject = MailSubject.Replace("[SPAM]", "").Trim
 
 
-                DOB = Body
-                AckNoIndex = DOB.ToString.IndexOf("xxxxx")
+                MailBody = Body
+                TextIndex = MailBody.ToString.IndexOf("xxxxx")
 
-                PAN = Replace(DOB.ToString.Substring(AckNoIndex - 3, 10), "xxxxx", "%")
+                PAN = Replace(MailBody.ToString.Substring(TextIndex - 3, 10), "xxxxx", "%")
 
 
-                AckNoIndex = DOB.ToString.IndexOf("Year")
-                AY = DOB.ToString.Substring(AckNoIndex + 5, 4)
-                DOBDDMMMYYYY = DOB.ToString.Substring(5, 6)
-                ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
+                TextIndex = MailBody.ToString.IndexOf("Year")
+                AY = MailBody.ToString.Substring(TextIndex + 5, 4)
+                DOBDDMMMYYYY = MailBody.ToString.Substring(5, 6)
+                ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
                 If dtAssessee.Select("PAN Like '" & PAN.Substring(0, 3) & "%' And PAN Like '%" & PAN.Substring(4, 2) & "'").Length > 0 Then
                     For i As Integer = 0 To (dtAssessee.Select("PAN Like '" & PAN.Substring(0, 3) & "%' And PAN Like '%" & PAN.Substring(4, 2) & "'").Length - 1)
@@ -306,7 +303,7 @@ Partial Public Class Form1
 
                         cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                         readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                         If readerAssesseeSearch.HasRows = False Then
@@ -316,7 +313,7 @@ Partial Public Class Form1
                             cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                             cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                             cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                             cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                             cmdAssessee.Parameters.AddWithValue("@AY", AY)
                             cmdAssessee.ExecuteNonQuery()
@@ -334,7 +331,7 @@ Partial Public Class Form1
                                     Directory.CreateDirectory(DBPath & "Document Manager\Intimation\AY-" & AY)
                                 End If
                                 PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation245-" & PANNumber & "-" & AY & ".pdf"
-                                Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation245-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                                Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation245-" & PANNumber & "-" & ReceiptDate & ".pdf"
                                 If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     If msg.FindAllAttachments.Item(0).FileName.EndsWith(".pdf") = True Then
                                         Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
@@ -347,7 +344,6 @@ Partial Public Class Form1
                                             TPPDF.AddPassword(PDFFilePath, PDFFilePathTemp, UserPassword, OwnerPassword)
                                         End If
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -371,7 +367,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AttachmentFileName(msg))
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -393,7 +388,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AttachmentFileName(msg).Replace(".dat", ".zip"))
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -427,7 +421,7 @@ Partial Public Class Form1
 
                     cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                     cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                     If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                     readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                     If readerAssesseeSearch.HasRows = False Then
@@ -437,7 +431,7 @@ Partial Public Class Form1
                         cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                         cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                         cmdAssessee.Parameters.AddWithValue("@AY", AY)
                         cmdAssessee.ExecuteNonQuery()
@@ -454,7 +448,7 @@ Partial Public Class Form1
                             If Not Directory.Exists(DBPath & "Document Manager\Intimation\AY-" & AY) Then
                                 Directory.CreateDirectory(DBPath & "Document Manager\Intimation\AY-" & AY)
                             End If
-                            PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation245-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                            PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation245-" & PANNumber & "-" & ReceiptDate & ".pdf"
                             If Dir(PDFFilePath, FileAttribute.Normal) = "" Then
                                 Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
                                 msg.FindAllAttachments.Item(0).Save(PDFFileStream)
@@ -470,28 +464,28 @@ Partial Public Class Form1
                 End If
             ElseIf Microsoft.VisualBasic.Left(msg.Headers.Subject.ToUpper.Replace("FW:", "").Trim, 43).ToUpper = Microsoft.VisualBasic.Left(txtITRV.Text.Trim, 43).ToUpper() Or _
             Microsoft.VisualBasic.Left(msg.Headers.Subject.ToUpper.Replace("FWD:", "").Trim, 43).ToUpper = Microsoft.VisualBasic.Left(txtITRV.Text.Trim, 43).ToUpper() Then
-                MailSubject = msg.Headers.Subject.ToString.Replace("FW:", "").Trim.Trim
-                MailSubject = MailSubject.Replace("Fw:", "").Trim.Trim
-                MailSubject = MailSubject.Replace("Fwd:", "").Trim.Trim
-                MailSubject = MailSubject.Replace("FWD:", "").Trim.Trim
+                MailSubject = msg.Headers.Subject.ToString.Replace("FW:", "").Trim
+                MailSubject = MailSubject.Replace("Fw:", "").Trim
+                MailSubject = MailSubject.Replace("Fwd:", "").Trim
+                MailSubject = MailSubject.Replace("FWD:", "").Trim
                 MailSubject = MailSubject.Replace("[Bulk]", "").Trim
                 MailSubject = MailSubject.Replace("[BULK]", "").Trim
                 MailSubject = MailSubject.Replace("[Spam]", "").Trim
                 MailSubject = MailSubject.Replace("[SPAM]", "").Trim
 
 
-                PANExplit = Split(MailSubject, " ")
-                AckNo = PANExplit(9)
-                ITRVReceiptNo = Microsoft.VisualBasic.Right(AckNo, 6)
-                ITRVReceiptNo = ITRVReceiptNo.Substring(0, 2) & "/" & ITRVReceiptNo.Substring(2, 2) & "/" & "20" & ITRVReceiptNo.Substring(4, 2)
+                Parts = Split(MailSubject, " ")
+                AckNo = Parts(9)
+                ReturnDate = Microsoft.VisualBasic.Right(AckNo, 6)
+                ReturnDate = ReturnDate.Substring(0, 2) & "/" & ReturnDate.Substring(2, 2) & "/" & "20" & ReturnDate.Substring(4, 2)
 
-                PAN = Replace(Replace(PANExplit(12).ToUpper, "XXX", "%"), "X", "%")
+                PAN = Replace(Replace(Parts(12).ToUpper, "XXX", "%"), "X", "%")
 
                 AY = Microsoft.VisualBasic.Right(MailSubject, 9).Substring(0, 4)
 
 
-                DOB = msg.MessagePart.Body
-                ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
+                MailBody = msg.MessagePart.Body
+                ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
                 If dtAssessee.Select(MaskedPanFilter(PAN)).Length > 0 Then
                     For i As Short = 0 To (dtAssessee.Select(MaskedPanFilter(PAN)).Length - 1)
@@ -512,7 +506,7 @@ Partial Public Class Form1
                         End If
                         cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         cmdAssesseeSearch.Parameters.AddWithValue("@AckNo", AckNo)
                         If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                         readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
@@ -523,11 +517,11 @@ Partial Public Class Form1
                             cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                             cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                             cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                             cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                             cmdAssessee.Parameters.AddWithValue("@AY", AY)
                             cmdAssessee.Parameters.AddWithValue("@AckNo", AckNo)
-                            cmdAssessee.Parameters.AddWithValue("@ReturnDate", ITRVReceiptNo)
+                            cmdAssessee.Parameters.AddWithValue("@ReturnDate", ReturnDate)
                             cmdAssessee.ExecuteNonQuery()
 
                             PDFFilePath = ""
@@ -540,7 +534,7 @@ Partial Public Class Form1
                                     Directory.CreateDirectory(DBPath & "e-Return Ack\AY-" & AY)
                                 End If
                                 PDFFilePath = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & ".pdf"
-                                Dim PDFFilePathTemp As String = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                                Dim PDFFilePathTemp As String = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & "-" & ReceiptDate & ".pdf"
                                 If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     Dim PDFFileStream As FileStream = File.OpenWrite(DBPath & "e-Return Ack\AY-" & AY & "\" & AttachmentFileName(msg))
                                     msg.FindAllAttachments.Item(0).Save(PDFFileStream)
@@ -556,7 +550,6 @@ Partial Public Class Form1
                                     End If
                                     File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & AttachmentFileName(msg))
                                     Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                    Dim FileLength As Long = MyFile.Length
                                     If MyFile.Length > 0 Then
                                         readerAssesseeSearch.Close()
                                         cmdAssesseeSearch = Nothing
@@ -578,7 +571,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = ToFileNamePart(PANExplit(12))
+                    PANNumber = ToFileNamePart(Parts(12))
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
@@ -593,7 +586,7 @@ Partial Public Class Form1
 
                     cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                     cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                     If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                     readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                     If readerAssesseeSearch.HasRows = False Then
@@ -603,11 +596,11 @@ Partial Public Class Form1
                         cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                         cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                         cmdAssessee.Parameters.AddWithValue("@AY", AY)
                         cmdAssessee.Parameters.AddWithValue("@AckNo", AckNo)
-                        cmdAssessee.Parameters.AddWithValue("@ReturnDate", ITRVReceiptNo)
+                        cmdAssessee.Parameters.AddWithValue("@ReturnDate", ReturnDate)
                         cmdAssessee.ExecuteNonQuery()
 
                         PDFFilePath = ""
@@ -619,7 +612,7 @@ Partial Public Class Form1
                             If Not Directory.Exists(DBPath & "e-Return Ack\AY-" & AY) Then
                                 Directory.CreateDirectory(DBPath & "e-Return Ack\AY-" & AY)
                             End If
-                            PDFFilePath = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & "-" & ReceiptNo & ".zip"
+                            PDFFilePath = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & "-" & ReceiptDate & ".zip"
                             If Dir(PDFFilePath, FileAttribute.Normal) = "" Then
                                 Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
                                 msg.FindAllAttachments.Item(0).Save(PDFFileStream)
@@ -648,19 +641,19 @@ Partial Public Class Form1
                     MailSubject = msg.Headers.Subject.Trim
                     ITRVFileName = msg.FindAllAttachments.Item(0).FileName
 
-                    PANExplit = Split(ITRVFileName, "_")
+                    Parts = Split(ITRVFileName, "_")
                     AckNo = ""
-                    ITRVReceiptNo = Microsoft.VisualBasic.Left(PANExplit(0), 8)
-                    ITRVReceiptNo = ITRVReceiptNo.Substring(0, 2) & "/" & ITRVReceiptNo.Substring(2, 2) & "/" & ITRVReceiptNo.Substring(4, 4)
+                    ReturnDate = Microsoft.VisualBasic.Left(Parts(0), 8)
+                    ReturnDate = ReturnDate.Substring(0, 2) & "/" & ReturnDate.Substring(2, 2) & "/" & ReturnDate.Substring(4, 4)
 
 
-                    PAN = Replace(Replace(PANExplit(2).ToUpper, "XXX", "%"), "X", "%")
+                    PAN = Replace(Replace(Parts(2).ToUpper, "XXX", "%"), "X", "%")
 
                     'retrival of AY
-                    DOB = Body
-                    AY = DOB.ToString.Substring(DOB.ToString.IndexOf("has been") - 5, 4)
+                    MailBody = Body
+                    AY = MailBody.ToString.Substring(MailBody.ToString.IndexOf("has been") - 5, 4)
 
-                    ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
+                    ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
                     If dtAssessee.Select(MaskedPanFilter(PAN)).Length > 0 Then
                         For i As Short = 0 To (dtAssessee.Select(MaskedPanFilter(PAN)).Length - 1)
@@ -682,7 +675,7 @@ Partial Public Class Form1
 
                             cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                             cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                            cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                            cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                             cmdAssesseeSearch.Parameters.AddWithValue("@AckNo", AckNo)
                             If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                             readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
@@ -694,11 +687,11 @@ Partial Public Class Form1
                                 cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                                 cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                                 cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                                cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                                cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                                 cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                                 cmdAssessee.Parameters.AddWithValue("@AY", AY)
                                 cmdAssessee.Parameters.AddWithValue("@AckNo", AckNo)
-                                cmdAssessee.Parameters.AddWithValue("@ReturnDate", ITRVReceiptNo)
+                                cmdAssessee.Parameters.AddWithValue("@ReturnDate", ReturnDate)
                                 cmdAssessee.ExecuteNonQuery()
                                 PDFFilePath = ""
                                 If msg.FindAllAttachments.Count > 0 Then
@@ -709,7 +702,7 @@ Partial Public Class Form1
                                         Directory.CreateDirectory(DBPath & "e-Return Ack\AY-" & AY)
                                     End If
                                     PDFFilePath = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & ".pdf"
-                                    Dim PDFFilePathTemp As String = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                                    Dim PDFFilePathTemp As String = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & "-" & ReceiptDate & ".pdf"
                                     If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                         If msg.FindAllAttachments.Item(0).FileName.EndsWith(".zip") Then
 
@@ -727,7 +720,6 @@ Partial Public Class Form1
                                             End If
                                             File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & AttachmentFileName(msg))
                                             Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                            Dim FileLength As Long = MyFile.Length
                                             If MyFile.Length > 0 Then
                                                 readerAssesseeSearch.Close()
                                                 cmdAssesseeSearch = Nothing
@@ -752,7 +744,6 @@ Partial Public Class Form1
                                                 TPPDF.AddPassword(PDFFilePath, PDFFilePathTemp, UserPassword, OwnerPassword)
                                             End If
                                             Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                            Dim FileLength As Long = MyFile.Length
                                             If MyFile.Length > 0 Then
                                                 readerAssesseeSearch.Close()
                                                 cmdAssesseeSearch = Nothing
@@ -773,7 +764,7 @@ Partial Public Class Form1
 
                     Else
                         AssesseeNoNew = -1
-                        PANNumber = ToFileNamePart(PANExplit(2))
+                        PANNumber = ToFileNamePart(Parts(2))
                         DateOfBirth = ""
                         AssessName = "Unknown - Not Present In Master"
                         If AY <> "" Then
@@ -788,7 +779,7 @@ Partial Public Class Form1
 
                         cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                         readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                         If readerAssesseeSearch.HasRows = False Then
@@ -799,11 +790,11 @@ Partial Public Class Form1
                             cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                             cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                             cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                             cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                             cmdAssessee.Parameters.AddWithValue("@AY", AY)
                             cmdAssessee.Parameters.AddWithValue("@AckNo", AckNo)
-                            cmdAssessee.Parameters.AddWithValue("@ReturnDate", ITRVReceiptNo)
+                            cmdAssessee.Parameters.AddWithValue("@ReturnDate", ReturnDate)
                             cmdAssessee.ExecuteNonQuery()
                             PDFFilePath = ""
                             If msg.FindAllAttachments.Count > 0 Then
@@ -813,7 +804,7 @@ Partial Public Class Form1
                                 If Not Directory.Exists(DBPath & "e-Return Ack\AY-" & AY) Then
                                     Directory.CreateDirectory(DBPath & "e-Return Ack\AY-" & AY)
                                 End If
-                                PDFFilePath = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & "-" & ReceiptNo & ".zip"
+                                PDFFilePath = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Ack-" & PANNumber & "-" & ReceiptDate & ".zip"
                                 If Dir(PDFFilePath, FileAttribute.Normal) = "" Then
                                     Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
 
@@ -842,11 +833,11 @@ Partial Public Class Form1
                 MailSubject = MailSubject.Replace("[Spam]", "").Trim
                 MailSubject = MailSubject.Replace("[SPAM]", "").Trim
                 'retrival of PAN
-                Space = Split(MailSubject, " ")
-                PAN = Replace(Space(5).ToUpper, "XXXXX", "%")
-                AY = Space(7).Substring(0, 4)
-                DOB = msg.MessagePart.Body
-                ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
+                SubjectWords = Split(MailSubject, " ")
+                PAN = Replace(SubjectWords(5).ToUpper, "XXXXX", "%")
+                AY = SubjectWords(7).Substring(0, 4)
+                MailBody = msg.MessagePart.Body
+                ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
                 If dtAssessee.Select("PAN Like '" & PAN.Substring(0, 3) & "%' And PAN Like '%" & PAN.Substring(4, 2) & "'").Length > 0 Then
                     For i As Short = 0 To (dtAssessee.Select("PAN Like '" & PAN.Substring(0, 3) & "%' And PAN Like '%" & PAN.Substring(4, 2) & "'").Length - 1)
@@ -868,7 +859,7 @@ Partial Public Class Form1
 
                         cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                         readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                         If readerAssesseeSearch.HasRows = False Then
@@ -878,7 +869,7 @@ Partial Public Class Form1
                             cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                             cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                             cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                             cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                             cmdAssessee.Parameters.AddWithValue("@AY", AY)
                             cmdAssessee.ExecuteNonQuery()
@@ -893,7 +884,7 @@ Partial Public Class Form1
                                     Directory.CreateDirectory(DBPath & "e-Return Ack\AY-" & AY)
                                 End If
                                 PDFFilePath = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Receipt-" & PANNumber & ".pdf"
-                                Dim PDFFilePathTemp As String = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Receipt-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                                Dim PDFFilePathTemp As String = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Receipt-" & PANNumber & "-" & ReceiptDate & ".pdf"
                                 If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     If msg.FindAllAttachments.Item(0).FileName.EndsWith(".pdf") = True Then
                                         Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
@@ -909,7 +900,6 @@ Partial Public Class Form1
                                             TPPDF.AddPassword(PDFFilePath, PDFFilePathTemp, UserPassword, OwnerPassword)
                                         End If
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -934,7 +924,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & AttachmentFileName(msg))
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -956,7 +945,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & AttachmentFileName(msg).Replace(".dat", ".zip"))
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -975,7 +963,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = ToFileNamePart(Space(5))
+                    PANNumber = ToFileNamePart(SubjectWords(5))
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
@@ -990,7 +978,7 @@ Partial Public Class Form1
 
                     cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                     cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                     If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                     readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                     If readerAssesseeSearch.HasRows = False Then
@@ -1000,7 +988,7 @@ Partial Public Class Form1
                         cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                         cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                         cmdAssessee.Parameters.AddWithValue("@AY", AY)
                         cmdAssessee.ExecuteNonQuery()
@@ -1014,7 +1002,7 @@ Partial Public Class Form1
                             If Not Directory.Exists(DBPath & "e-Return Ack\AY-" & AY) Then
                                 Directory.CreateDirectory(DBPath & "e-Return Ack\AY-" & AY)
                             End If
-                            PDFFilePath = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Receipt-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                            PDFFilePath = DBPath & "e-Return Ack\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Receipt-" & PANNumber & "-" & ReceiptDate & ".pdf"
                             If Dir(PDFFilePath, FileAttribute.Normal) = "" Then
                                 Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
                                 msg.FindAllAttachments.Item(0).Save(PDFFileStream)
@@ -1043,15 +1031,15 @@ Partial Public Class Form1
                 'retrival of PAN
 
 
-                AckNoIndex = MailSubject.IndexOf("xxxxx") - 3
+                TextIndex = MailSubject.IndexOf("xxxxx") - 3
 
-                PAN = Replace(MailSubject.Substring(AckNoIndex, 10).ToUpper, "XXXXX", "%")
+                PAN = Replace(MailSubject.Substring(TextIndex, 10).ToUpper, "XXXXX", "%")
                 'retreval of AY
                 AY = Microsoft.VisualBasic.Right(MailSubject, 7).Substring(0, 4)
 
 
-                DOB = msg.MessagePart.Body
-                ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
+                MailBody = msg.MessagePart.Body
+                ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
                 If dtAssessee.Select("PAN Like '" & PAN.Substring(0, 4) & "' And PAN Like '" & PAN.Substring(3, 3) & "'").Length > 0 Then
                     For i As Short = 0 To (dtAssessee.Select("PAN Like '" & PAN.Substring(0, 4) & "' And PAN Like '" & PAN.Substring(3, 3) & "'").Length - 1)
@@ -1073,7 +1061,7 @@ Partial Public Class Form1
 
                         cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                         readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                         If readerAssesseeSearch.HasRows = False Then
@@ -1083,7 +1071,7 @@ Partial Public Class Form1
                             cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                             cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                             cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                             cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                             cmdAssessee.Parameters.AddWithValue("@AY", AY)
                             cmdAssessee.ExecuteNonQuery()
@@ -1102,7 +1090,7 @@ Partial Public Class Form1
                                 End If
                                 PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation154-" & PANNumber & "-" & AY & ".pdf"
 
-                                Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation154-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                                Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation154-" & PANNumber & "-" & ReceiptDate & ".pdf"
                                 If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     If msg.FindAllAttachments.Item(0).FileName.EndsWith(".pdf") = True Then
                                         Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
@@ -1118,7 +1106,6 @@ Partial Public Class Form1
                                             TPPDF.AddPassword(PDFFilePath, PDFFilePathTemp, UserPassword, OwnerPassword)
                                         End If
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -1143,7 +1130,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AttachmentFileName(msg))
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -1165,7 +1151,6 @@ Partial Public Class Form1
                                         End If
                                         File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AttachmentFileName(msg).Replace(".dat", ".zip"))
                                         Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                        Dim FileLength As Long = MyFile.Length
                                         If MyFile.Length > 0 Then
                                             readerAssesseeSearch.Close()
                                             cmdAssesseeSearch = Nothing
@@ -1184,7 +1169,7 @@ Partial Public Class Form1
 
                 Else
                     AssesseeNoNew = -1
-                    PANNumber = ToFileNamePart(MailSubject.Substring(AckNoIndex, 10).ToUpper)
+                    PANNumber = ToFileNamePart(MailSubject.Substring(TextIndex, 10).ToUpper)
                     DateOfBirth = ""
                     AssessName = "Unknown - Not Present In Master"
                     If AY <> "" Then
@@ -1199,7 +1184,7 @@ Partial Public Class Form1
 
                     cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                     cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                     If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                     readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                     If readerAssesseeSearch.HasRows = False Then
@@ -1209,7 +1194,7 @@ Partial Public Class Form1
                         cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                         cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                         cmdAssessee.Parameters.AddWithValue("@AY", AY)
                         cmdAssessee.ExecuteNonQuery()
@@ -1227,7 +1212,7 @@ Partial Public Class Form1
                                 Directory.CreateDirectory(DBPath & "Document Manager\Intimation\AY-" & AY)
                             End If
                             PDFFilePath = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation154-" & PANNumber & "-" & AY & ".pdf"
-                            Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation154-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                            Dim PDFFilePathTemp As String = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Intimation154-" & PANNumber & "-" & ReceiptDate & ".pdf"
                             If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                 Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePathTemp)
                                 msg.FindAllAttachments.Item(0).Save(PDFFileStream)
@@ -1257,12 +1242,12 @@ Partial Public Class Form1
 
 
                 'retreval of AY
-                DOB = Body
-                AY = DOB.Substring(InStr(DOB, "Assessment Year ") + 14, 5).Trim
+                MailBody = Body
+                AY = MailBody.Substring(InStr(MailBody, "Assessment Year ") + 14, 5).Trim
                 AY = AY.Replace(":", "")
                 AY = AY.Replace("-", "")
                 If Not IsNumeric(AY) Then
-                    AY = DOB.Substring(InStr(DOB, "Year ") + 3, 5).Trim
+                    AY = MailBody.Substring(InStr(MailBody, "Year ") + 3, 5).Trim
                     AY = AY.Replace(":", "")
                     AY = AY.Replace("-", "")
 
@@ -1274,7 +1259,7 @@ Partial Public Class Form1
                 End If
 
 
-                ReceiptNo = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
+                ReceiptDate = CDate(msg.Headers.DateSent).ToString("dd-MM-yyyy")
 
                 If dtAssessee.Select("PAN Like '" & PAN.Substring(0, 3) & "%' And PAN Like '%" & Microsoft.VisualBasic.Right(PAN, 2) & "'").Length > 0 Then
                     For i As Integer = 0 To (dtAssessee.Select("PAN Like '" & PAN.Substring(0, 3) & "%' And PAN Like '%" & Microsoft.VisualBasic.Right(PAN, 2) & "'").Length - 1)
@@ -1296,7 +1281,7 @@ Partial Public Class Form1
 
                         cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                         readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                         If readerAssesseeSearch.HasRows = False Then
@@ -1306,7 +1291,7 @@ Partial Public Class Form1
                             cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                             cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                             cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                            cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                             cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                             cmdAssessee.Parameters.AddWithValue("@AY", AY)
                             cmdAssessee.ExecuteNonQuery()
@@ -1324,7 +1309,7 @@ Partial Public Class Form1
                                     Directory.CreateDirectory(DBPath & "Document Manager\Others\AY-" & AY)
                                 End If
                                 PDFFilePath = DBPath & "Document Manager\Others\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Others-" & PANNumber & ".pdf"
-                                Dim PDFFilePathTemp As String = DBPath & "Document Manager\Others\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Others-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                                Dim PDFFilePathTemp As String = DBPath & "Document Manager\Others\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Others-" & PANNumber & "-" & ReceiptDate & ".pdf"
                                 If Dir(PDFFilePathTemp, FileAttribute.Normal) = "" Then
                                     Dim PDFFileStream As FileStream = File.Create(PDFFilePath)
                                     msg.FindAllAttachments.Item(0).Save(PDFFileStream)
@@ -1335,7 +1320,6 @@ Partial Public Class Form1
                                         TPPDF.AddPassword(PDFFilePath, PDFFilePathTemp, UserPassword, OwnerPassword)
                                     End If
                                     Dim MyFile As New FileInfo(PDFFilePathTemp)
-                                    Dim FileLength As Long = MyFile.Length
                                     If MyFile.Length > 0 Then
                                         readerAssesseeSearch.Close()
                                         cmdAssesseeSearch = Nothing
@@ -1372,7 +1356,7 @@ Partial Public Class Form1
 
                     cmdAssesseeSearch = New OleDb.OleDbCommand(strSql, cnAssessee)
                     cmdAssesseeSearch.Parameters.AddWithValue("@PAN", PANNumber)
-                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                    cmdAssesseeSearch.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                     If AY <> "" Then cmdAssesseeSearch.Parameters.AddWithValue("@AY", AY)
                     readerAssesseeSearch = cmdAssesseeSearch.ExecuteReader
                     If readerAssesseeSearch.HasRows = False Then
@@ -1382,7 +1366,7 @@ Partial Public Class Form1
                         cmdAssessee = New OleDb.OleDbCommand(strSql, cnAssessee)
                         cmdAssessee.Parameters.AddWithValue("@PAN", PANNumber)
                         cmdAssessee.Parameters.AddWithValue("@Assessee_Name", AssessName)
-                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptNo)
+                        cmdAssessee.Parameters.AddWithValue("@ReceiptDate", ReceiptDate)
                         cmdAssessee.Parameters.AddWithValue("@MailSubject", MailSubject.ToString)
                         cmdAssessee.Parameters.AddWithValue("@AY", AY)
                         cmdAssessee.ExecuteNonQuery()
@@ -1399,7 +1383,7 @@ Partial Public Class Form1
                             If Not Directory.Exists(DBPath & "Document Manager\Others\AY-" & AY) Then
                                 Directory.CreateDirectory(DBPath & "Document Manager\Others\AY-" & AY)
                             End If
-                            PDFFilePath = DBPath & "Document Manager\Others\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Others-" & PANNumber & "-" & ReceiptNo & ".pdf"
+                            PDFFilePath = DBPath & "Document Manager\Others\AY-" & AY & "\" & AssesseeNoNew.ToString & "-Others-" & PANNumber & "-" & ReceiptDate & ".pdf"
                             If Dir(PDFFilePath, FileAttribute.Normal) = "" Then
                                 Dim PDFFileStream As FileStream = File.OpenWrite(PDFFilePath)
                                 msg.FindAllAttachments.Item(0).Save(PDFFileStream)
@@ -1418,12 +1402,12 @@ Partial Public Class Form1
             End If
         End If
         Exit Sub
-L1:
+err_Handler:
         ' The mail is not filed: a manual run says why, the search is closed and a row already
         ' inserted for this mail is taken back, so that a later run files the mail again.
         If blnManualRun = True Then MsgBox(Err.Description)
         If Not IsNothing(readerAssesseeSearch) Then readerAssesseeSearch.Close()
-        If cmdAssessee.CommandText <> "" Then TakeBackDocumentRow(PANNumber, ReceiptNo, MailSubject, AY)
+        If cmdAssessee.CommandText <> "" Then TakeBackDocumentRow(PANNumber, ReceiptDate, MailSubject, AY)
     End Sub
 
     Private Shared Function AttachmentFileName(ByVal msg As OpenPop.Mime.Message) As String

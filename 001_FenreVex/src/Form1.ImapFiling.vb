@@ -10,13 +10,12 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     Private Sub CheckIntimationAndAcknowledgementPop3SSLIMAP(ByVal msg As CDO.Message, ByVal msgBody As String)
-        On Error GoTo L1
+        On Error GoTo err_Handler
         Dim AssesseeNo As Long
-        Dim pr_MsgBody As String
         Dim strData As Object
         Dim olAttachmentItem As CDO.IBodyPart
         Dim objCmd As New OleDb.OleDbCommand
-        Dim objCmd1 As New OleDb.OleDbCommand
+        Dim objCmd1 As OleDb.OleDbCommand
         Dim objReader As OleDb.OleDbDataReader
         Dim email_sub As String
         Dim ackNo As String
@@ -28,17 +27,16 @@ Partial Public Class Form1
         Dim AckArray() As String
         Dim ReceipDate As String
         Dim IntimationNo As String
-        Dim strFileName As String
+        Dim strUserPassword As String
         Dim strPassword As String = ""
         Dim FN As String
         Dim IM As String
         Dim FW As String
         Dim FM As String
-        Dim Pan_Number As String
+        Dim strSearchString As String
         Dim PAN_No_Pos As String
-        Dim NoOfFiles As String
+        Dim strAttachName As String
 
-        pr_MsgBody = msgBody
         If msg.SentOn > CDate(mskSearchDate.Text) Then
             If (Microsoft.VisualBasic.Left(msg.Subject.ToUpper.Replace("FW:", "").Trim, txtIntimation.Text.Trim.Length) = txtIntimation.Text.Trim.ToUpper Or Microsoft.VisualBasic.Left(msg.Subject.ToUpper.Replace("FWD:", "").Trim, txtIntimation.Text.Trim.Length) = txtIntimation.Text.Trim.ToUpper) And msg.Subject.Contains("143") Then
                 email_sub = msg.Subject.ToString.Replace("FW:", "").Trim()
@@ -52,13 +50,13 @@ Partial Public Class Form1
                 AckArray = Split(email_sub, " ")
                 PAN_No_Pos = Replace(AckArray(5).ToUpper, "XXXXX", "%")
                 AY = ToFileNamePart((Microsoft.VisualBasic.Right(email_sub, 7)).Substring(0, 4))
-                strData = pr_MsgBody
+                strData = msgBody
                 IntimationNo = strData.ToString.Substring(5, 6)
                 ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                Pan_Number = "PAN Like '" + PAN_No_Pos.Substring(0, 3) + "%' And PAN Like '%" + PAN_No_Pos.Substring(4, 2) + "'"
+                strSearchString = "PAN Like '" + PAN_No_Pos.Substring(0, 3) + "%' And PAN Like '%" + PAN_No_Pos.Substring(4, 2) + "'"
                 Dim dr As DataRow
-                If dtAssessee.Select(Pan_Number).Length > 0 Then
-                    For Each dr In dtAssessee.Select(Pan_Number)
+                If dtAssessee.Select(strSearchString).Length > 0 Then
+                    For Each dr In dtAssessee.Select(strSearchString)
                         AssesseeNo = Val(dr.Item("AssesseeNo"))
                         PAN_No = dr.Item("PAN")
                         strDOB = IIf(IsDBNull(dr.Item("Date_of_Birth")) = True, "", dr.Item("Date_of_Birth"))
@@ -94,13 +92,12 @@ Partial Public Class Form1
                                                 olAttachmentItem.SaveToFile(FN)
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             Dim pdfFileInfo As New FileInfo(IM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -116,14 +113,13 @@ Partial Public Class Form1
                                                 FN = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & FN
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName))
                                             Dim pdfFileInfo As New FileInfo(IM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -138,14 +134,13 @@ Partial Public Class Form1
                                                 FN = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & FN
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName).Replace(".dat", ".zip"))
                                             Dim pdfFileInfo As New FileInfo(IM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -208,19 +203,19 @@ Partial Public Class Form1
                 email_sub = email_sub.Replace("[BULK]", "").Trim()
                 email_sub = email_sub.Replace("[Spam]", "").Trim()
                 email_sub = email_sub.Replace("[SPAM]", "").Trim()
-                strData = pr_MsgBody
+                strData = msgBody
                 Dim xxxPos As Integer
-                xxxPos = CType(strData.ToString.IndexOf("xxxxx"), Integer)
+                xxxPos = strData.ToString.IndexOf("xxxxx")
                 PAN_No_Pos = Replace(strData.ToString.Substring(xxxPos - 3, 10), "xxxxx", "%")
                 Dim txtposition As Integer
-                txtposition = CType(strData.ToString.IndexOf("Year"), Integer)
+                txtposition = strData.ToString.IndexOf("Year")
                 AY = ToFileNamePart(strData.ToString.Substring(txtposition + 5, 4))
                 IntimationNo = strData.ToString.Substring(5, 6)
                 ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                Pan_Number = "PAN Like '" + PAN_No_Pos.Substring(0, 3) + "%' And PAN Like '%" + PAN_No_Pos.Substring(4, 2) + "'"
+                strSearchString = "PAN Like '" + PAN_No_Pos.Substring(0, 3) + "%' And PAN Like '%" + PAN_No_Pos.Substring(4, 2) + "'"
                 Dim dr As DataRow
-                If dtAssessee.Select(Pan_Number).Length > 0 Then
-                    For Each dr In dtAssessee.Select(Pan_Number)
+                If dtAssessee.Select(strSearchString).Length > 0 Then
+                    For Each dr In dtAssessee.Select(strSearchString)
                         AssesseeNo = Val(dr.Item("AssesseeNo"))
                         PAN_No = dr.Item("PAN")
                         strDOB = IIf(IsDBNull(dr.Item("Date_of_Birth")) = True, "", dr.Item("Date_of_Birth"))
@@ -256,13 +251,12 @@ Partial Public Class Form1
                                                 olAttachmentItem.SaveToFile(FN)
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             Dim pdfFileInfo As New FileInfo(IM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -278,14 +272,13 @@ Partial Public Class Form1
                                                 FN = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & FN
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName))
                                             Dim pdfFileInfo As New FileInfo(IM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -300,14 +293,13 @@ Partial Public Class Form1
                                                 FN = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & FN
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName).Replace(".dat", ".zip"))
                                             Dim pdfFileInfo As New FileInfo(IM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -362,10 +354,10 @@ Partial Public Class Form1
                     objCmd1 = Nothing
                 End If
             ElseIf Microsoft.VisualBasic.Left(msg.Subject.ToUpper.Replace("FW:", "").Trim, 43).ToUpper = Microsoft.VisualBasic.Left(txtITRV.Text.Trim, 43).ToUpper Or Microsoft.VisualBasic.Left(msg.Subject.ToUpper.Replace("FWD:", "").Trim, 43).ToUpper = Microsoft.VisualBasic.Left(txtITRV.Text.Trim, 43).ToUpper Then
-                email_sub = msg.Subject.ToString.Replace("FW:", "").Trim().Trim()
-                email_sub = email_sub.Replace("Fw:", "").Trim.Trim()
-                email_sub = email_sub.Replace("FWD:", "").Trim.Trim()
-                email_sub = email_sub.Replace("Fwd:", "").Trim.Trim()
+                email_sub = msg.Subject.ToString.Replace("FW:", "").Trim()
+                email_sub = email_sub.Replace("Fw:", "").Trim()
+                email_sub = email_sub.Replace("FWD:", "").Trim()
+                email_sub = email_sub.Replace("Fwd:", "").Trim()
                 email_sub = email_sub.Replace("[Bulk]", "").Trim()
                 email_sub = email_sub.Replace("[BULK]", "").Trim()
                 email_sub = email_sub.Replace("[Spam]", "").Trim()
@@ -377,12 +369,12 @@ Partial Public Class Form1
 
                 PAN_No_Pos = Replace(Replace(AckArray(12).ToUpper, "XXX", "%"), "X", "%")
                 AY = ToFileNamePart((Microsoft.VisualBasic.Right(email_sub, 9)).Substring(0, 4))
-                strData = pr_MsgBody
+                strData = msgBody
                 ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                Pan_Number = MaskedPanFilter(PAN_No_Pos)
+                strSearchString = MaskedPanFilter(PAN_No_Pos)
                 Dim dr As DataRow
-                If dtAssessee.Select(Pan_Number).Length > 0 Then
-                    For Each dr In dtAssessee.Select(Pan_Number)
+                If dtAssessee.Select(strSearchString).Length > 0 Then
+                    For Each dr In dtAssessee.Select(strSearchString)
                         AssesseeNo = Val(dr.Item("AssesseeNo"))
                         PAN_No = dr.Item("PAN")
                         strDOB = IIf(IsDBNull(dr.Item("Date_of_Birth")) = True, "", dr.Item("Date_of_Birth"))
@@ -417,14 +409,13 @@ Partial Public Class Form1
                                             FW = DBPath & "e-Return Ack\AY-" & AY & "\" & FW
                                         Next
                                         If IsDate(strDOB) = True Then
-                                            strFileName = ""
+                                            strUserPassword = ""
                                             strPassword = ""
-                                            strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                            TPPDF.AddPassword(FW, FM, strFileName, strPassword)
+                                            strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                            TPPDF.AddPassword(FW, FM, strUserPassword, strPassword)
                                         End If
                                         File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName))
                                         Dim pdfFileInfo As New FileInfo(FM)
-                                        Dim FileLengthPDF As Long = pdfFileInfo.Length
                                         If pdfFileInfo.Length > 0 Then
                                             objReader.Close()
                                             objCmd1 = Nothing
@@ -478,23 +469,23 @@ Partial Public Class Form1
             ElseIf msg.Subject.ToUpper.Replace("[SPAM]", "").Trim.ToUpper = "Confirmation on submission of IT Return".ToUpper Or msg.Subject.ToUpper.Replace("[Spam]", "").Trim.ToUpper = "Confirmation on submission of IT Return".ToUpper Or msg.Subject.ToUpper.Replace("[BULK]", "").Trim.ToUpper = "Confirmation on submission of IT Return".ToUpper Or msg.Subject.ToUpper.Replace("[Bulk]", "").Trim.ToUpper = "Confirmation on submission of IT Return".ToUpper Or msg.Subject.ToUpper.Replace("FW:", "").Trim.ToUpper = "Confirmation on submission of IT Return".ToUpper Or msg.Subject.ToUpper.Replace("FWD:", "").Trim.ToUpper = "Confirmation on submission of IT Return".ToUpper Then
                 If msg.Attachments.Count > 0 Then
                     email_sub = msg.Subject.ToString()
-                    NoOfFiles = msg.Attachments(1).FileName
-                    AckArray = Split(NoOfFiles, "_")
+                    strAttachName = msg.Attachments(1).FileName
+                    AckArray = Split(strAttachName, "_")
                     ackNo = ""
                     AckDate = Microsoft.VisualBasic.Left(AckArray(0), 8)
                     AckDate = AckDate.Substring(0, 2) + "/" + AckDate.Substring(2, 2) + "/" + AckDate.Substring(4, 4)
                     PAN_No_Pos = Replace(Replace(AckArray(2).ToUpper, "XXX", "%"), "X", "%")
-                    strData = pr_MsgBody.ToString
+                    strData = msgBody.ToString
 
                     Dim txtposition As Integer
-                    txtposition = CType(strData.ToString.IndexOf("has been"), Integer)
+                    txtposition = strData.ToString.IndexOf("has been")
                     AY = ToFileNamePart(strData.ToString.Substring(txtposition - 5, 4))
 
                     ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                    Pan_Number = MaskedPanFilter(PAN_No_Pos)
+                    strSearchString = MaskedPanFilter(PAN_No_Pos)
                     Dim dr As DataRow
-                    If dtAssessee.Select(Pan_Number).Length > 0 Then
-                        For Each dr In dtAssessee.Select(Pan_Number)
+                    If dtAssessee.Select(strSearchString).Length > 0 Then
+                        For Each dr In dtAssessee.Select(strSearchString)
                             AssesseeNo = Val(dr.Item("AssesseeNo"))
                             PAN_No = dr.Item("PAN")
                             strDOB = IIf(IsDBNull(dr.Item("Date_of_Birth")) = True, "", dr.Item("Date_of_Birth"))
@@ -529,14 +520,13 @@ Partial Public Class Form1
                                                     FW = DBPath & "e-Return Ack\AY-" & AY & "\" & FW
                                                 Next
                                                 If IsDate(strDOB) = True Then
-                                                    strFileName = ""
+                                                    strUserPassword = ""
                                                     strPassword = ""
-                                                    strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                    TPPDF.AddPassword(FW, FM, strFileName, strPassword)
+                                                    strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                    TPPDF.AddPassword(FW, FM, strUserPassword, strPassword)
                                                 End If
                                                 File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName))
                                                 Dim pdfFileInfo As New FileInfo(FM)
-                                                Dim FileLengthPDF As Long = pdfFileInfo.Length
                                                 If pdfFileInfo.Length > 0 Then
                                                     objReader.Close()
                                                     objCmd1 = Nothing
@@ -552,13 +542,12 @@ Partial Public Class Form1
                                                 Next
                                                 If IsDate(strDOB) = True Then
                                                     strPassword = ""
-                                                    strFileName = ""
-                                                    strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                    TPPDF.AddPassword(FW, FM, strFileName, strPassword)
+                                                    strUserPassword = ""
+                                                    strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                    TPPDF.AddPassword(FW, FM, strUserPassword, strPassword)
                                                 End If
                                             End If
                                             Dim pdfFileInfo As New FileInfo(FM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -624,10 +613,10 @@ Partial Public Class Form1
                 AY = ToFileNamePart((AckArray(7)).Substring(0, 4))
                 strData = msg.TextBody.ToString
                 ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                Pan_Number = "PAN Like '" + PAN_No_Pos.Substring(0, 3) + "%' And PAN Like '%" + PAN_No_Pos.Substring(4, 2) + "'"
+                strSearchString = "PAN Like '" + PAN_No_Pos.Substring(0, 3) + "%' And PAN Like '%" + PAN_No_Pos.Substring(4, 2) + "'"
                 Dim dr As DataRow
-                If dtAssessee.Select(Pan_Number).Length > 0 Then
-                    For Each dr In dtAssessee.Select(Pan_Number)
+                If dtAssessee.Select(strSearchString).Length > 0 Then
+                    For Each dr In dtAssessee.Select(strSearchString)
                         AssesseeNo = Val(dr.Item("AssesseeNo"))
                         PAN_No = dr.Item("PAN")
                         strDOB = IIf(IsDBNull(dr.Item("Date_of_Birth")) = True, "", dr.Item("Date_of_Birth"))
@@ -661,12 +650,11 @@ Partial Public Class Form1
                                             Next
                                             If IsDate(strDOB) = True Then
                                                 strPassword = ""
-                                                strFileName = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, FM, strFileName, strPassword)
+                                                strUserPassword = ""
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, FM, strUserPassword, strPassword)
                                             End If
                                             Dim pdfFileInfo As New FileInfo(FM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -682,14 +670,13 @@ Partial Public Class Form1
                                                 FN = DBPath & "e-Return Ack\AY-" & AY & "\" & FN
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, FM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, FM, strUserPassword, strPassword)
                                             End If
                                             File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName))
                                             Dim pdfFileInfo As New FileInfo(FM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -704,14 +691,13 @@ Partial Public Class Form1
                                                 FN = DBPath & "e-Return Ack\AY-" & AY & "\" & FN
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, FM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, FM, strUserPassword, strPassword)
                                             End If
                                             File.Delete(DBPath & "e-Return Ack\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName).Replace(".dat", ".zip"))
                                             Dim pdfFileInfo As New FileInfo(FM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -777,10 +763,10 @@ Partial Public Class Form1
                 AY = ToFileNamePart((Microsoft.VisualBasic.Right(email_sub, 7)).Substring(0, 4))
                 strData = msg.TextBody.ToString
                 ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                Pan_Number = "PAN Like '" + PAN_No_Pos.Substring(0, 4) + "' And PAN Like '" + PAN_No_Pos.Substring(3, 3) + "'"
+                strSearchString = "PAN Like '" + PAN_No_Pos.Substring(0, 4) + "' And PAN Like '" + PAN_No_Pos.Substring(3, 3) + "'"
                 Dim dr As DataRow
-                If dtAssessee.Select(Pan_Number).Length > 0 Then
-                    For Each dr In dtAssessee.Select(Pan_Number)
+                If dtAssessee.Select(strSearchString).Length > 0 Then
+                    For Each dr In dtAssessee.Select(strSearchString)
                         AssesseeNo = Val(dr.Item("AssesseeNo"))
                         PAN_No = dr.Item("PAN")
                         strDOB = IIf(IsDBNull(dr.Item("Date_of_Birth")) = True, "", dr.Item("Date_of_Birth"))
@@ -817,12 +803,11 @@ Partial Public Class Form1
                                             Next
                                             If IsDate(strDOB) = True Then
                                                 strPassword = ""
-                                                strFileName = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                                strUserPassword = ""
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             Dim pdfFileInfo As New FileInfo(IM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -838,14 +823,13 @@ Partial Public Class Form1
                                                 FN = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & FN
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName))
                                             Dim pdfFileInfo As New FileInfo(IM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -860,14 +844,13 @@ Partial Public Class Form1
                                                 FN = DBPath & "Document Manager\Intimation\AY-" & AY & "\" & FN
                                             Next
                                             If IsDate(strDOB) = True Then
-                                                strFileName = ""
+                                                strUserPassword = ""
                                                 strPassword = ""
-                                                strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                                TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                                strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                                TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                             End If
                                             File.Delete(DBPath & "Document Manager\Intimation\AY-" & AY & "\" & ToFileNamePart(olAttachmentItem.FileName).Replace(".dat", ".zip"))
                                             Dim pdfFileInfo As New FileInfo(IM)
-                                            Dim FileLengthPDF As Long = pdfFileInfo.Length
                                             If pdfFileInfo.Length > 0 Then
                                                 objReader.Close()
                                                 objCmd1 = Nothing
@@ -932,7 +915,7 @@ Partial Public Class Form1
                 email_sub = email_sub.Replace("[Spam]", "").Trim()
                 email_sub = email_sub.Replace("[SPAM]", "").Trim()
                 PAN_No_Pos = Replace(email_sub.Substring(InStr(email_sub, "PAN") + 2, 11).Trim, "xxxxx", "%")
-                strData = pr_MsgBody
+                strData = msgBody
                 AY = strData.Substring(InStr(strData, "Assessment Year ") + 14, 5).Trim
                 AY = AY.Replace(":", "")
                 AY = AY.Replace("-", "")
@@ -945,10 +928,10 @@ Partial Public Class Form1
                     AY = "Unkonwn"
                 End If
                 ReceipDate = msg.SentOn.ToString("dd-MM-yyyy")
-                Pan_Number = "PAN Like '" + PAN_No_Pos.Substring(0, 3) + "%' And PAN Like '%" + Microsoft.VisualBasic.Right(PAN_No_Pos, 2) + "'"
+                strSearchString = "PAN Like '" + PAN_No_Pos.Substring(0, 3) + "%' And PAN Like '%" + Microsoft.VisualBasic.Right(PAN_No_Pos, 2) + "'"
                 Dim dr As DataRow
-                If dtAssessee.Select(Pan_Number).Length > 0 Then
-                    For Each dr In dtAssessee.Select(Pan_Number)
+                If dtAssessee.Select(strSearchString).Length > 0 Then
+                    For Each dr In dtAssessee.Select(strSearchString)
                         AssesseeNo = Val(dr.Item("AssesseeNo"))
                         PAN_No = dr.Item("PAN")
                         strDOB = IIf(IsDBNull(dr.Item("Date_of_Birth")) = True, "", dr.Item("Date_of_Birth"))
@@ -983,13 +966,12 @@ Partial Public Class Form1
                                             olAttachmentItem.SaveToFile(FN)
                                         Next
                                         If IsDate(strDOB) = True Then
-                                            strFileName = ""
+                                            strUserPassword = ""
                                             strPassword = ""
-                                            strFileName = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
-                                            TPPDF.AddPassword(FN, IM, strFileName, strPassword)
+                                            strUserPassword = LCase(PAN_No) + CDate(strDOB).ToString("ddMMyyyy")
+                                            TPPDF.AddPassword(FN, IM, strUserPassword, strPassword)
                                         End If
                                         Dim pdfFileInfo As New FileInfo(IM)
-                                        Dim FileLengthPDF As Long = pdfFileInfo.Length
                                         If pdfFileInfo.Length > 0 Then
                                             objReader.Close()
                                             objCmd1 = Nothing
@@ -1046,7 +1028,7 @@ Partial Public Class Form1
             End If
         End If
         Exit Sub
-L1:
+err_Handler:
         ' The mail is not filed: a manual run says why, the search is closed and a row already
         ' inserted for this mail is taken back, so that a later run files the mail again.
         If blnManualRun = True Then MsgBox(Err.Description)
